@@ -1,0 +1,11 @@
+Imports THEMEPROCBSFRW.FRW
+Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports THEMEPROCBSFRW.FRW.TTFunctions
+Imports TTDataAccess.FRW
+Imports TTDataAccess.FRW.TTDataAccess
+Imports THEMEPROCBS.THEMEPROCBSGEN
+''' <summary>
+''' Declared under THEMEPROCBS, not THEMEPROCBS.BL_CustInfo like the other screen classes.
+''' </summary>
+Public Class BL_DSAgentCreation
+End Class

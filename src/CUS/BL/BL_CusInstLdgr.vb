@@ -1,0 +1,149 @@
+Imports System
+Imports System.IO
+Imports System.Data
+Imports System.Data.SqlClient
+Imports System.Xml
+Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+Imports WELNONO.BL_CustInfo
+Imports THEMEPROCBS.THEMEPROCBSGEN
+Namespace CUS.BL
+''' <summary>
+''' Validates key fields and record data for the customer instalment ledger screen.
+''' </summary>
+Public Class BL_CusInstLdgr
+
+    Dim IntResult As Integer
+    Dim strMnuID, strOPRTN, strBusnDt As String
+    Dim StrRet(2), StrLclRet(2), StrErrMsg, XMLSchema, strBsnsXML, strLang As String
+    Dim dsHdrDet, dsDep As DataSet
+    Dim colParam As Collection
+    Dim ColnEntVar As Collection()
+    Dim inti As Integer
+    Private objXMLMsg As New clsXMLMessage
+    Dim objBSyGen As New clsTHEMEPROCBSGEN
+    Dim objBLVldn As New clsBLBusnValidation
+    Private objTDll As New StrManip
+    ''' <summary>
+    ''' Message texts are read from resources in en-US for every call made on this instance.
+    ''' </summary>
+    Public Sub New()
+        strLang = "en-US"
+    End Sub
+    Public Property ScrXmlSchema() As String
+        Get
+            Return XMLSchema
+        End Get
+        Set(ByVal value As String)
+            XMLSchema = value
+        End Set
+    End Property
+    ''' <summary>
+    ''' Checks the branch, product and account keys. Element 0 of the result is "-1" when all checks
+    ''' pass and "0" otherwise. Element 1 is the XML with any appended messages.
+    ''' </summary>
+    Public Function FnKeyFieldValdtion(ByVal strUniqueID As String, ByVal strXML As String, ByVal strOprBrID As String) As String()
+        Try
+            IntResult = -1
+            StrLclRet(0) = "-1"
+            dsDep = New DataSet
+            ''1)VALUE FROM XML
+            '--- Retrieve Data from XML into a dataset
+            objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
+            ' The TBLCONTROL table must have a first row with a BOXML column.
+            strBsnsXML = dsDep.Tables("TBLCONTROL").Rows(0).Item("BOXML")
+            '--- Build the header information
+            dsHdrDet = New DataSet
+
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+                'check bracnh configured or not
+                If objBLVldn.Fn_sSelBrName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID")) = "" Then
+                    StrLclRet(0) = "0"
+                End If
+                If StrLclRet(0) <> "-1" Then
+                    IntResult = 0
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "PROCESS", objTDll.FNReadResource("V012", strLang, "MSG"), "")
+                End If
+
+                ' An empty product name counts as a failed product check and leads to V009.
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then
+                    StrLclRet(0) = "0"
+                End If
+                If StrLclRet(0) <> "-1" Then
+                    IntResult = 0
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
+                End If
+
+                ' An empty result for the branch, product and account combination leads to V015.
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then
+                    StrLclRet(0) = "0"
+                End If
+                If StrLclRet(0) <> "-1" Then
+                    IntResult = 0
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strLang, "MSG"), "")
+                End If
+
+            Next
+            ''2)RETURN
+            StrRet(0) = IntResult
+            StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, StrErrMsg)
+            Return StrRet
+
+        Catch ex As Exception
+            Throw
+        End Try
+    End Function
+    ''' <summary>
+    ''' With no menu ID, a maturity date before today sets the result to "0" without appending a
+    ''' message. Menu DM14 adds no checks.
+    ''' </summary>
+    Public Function FnRecordValdtion(ByVal strxml As String) As String()
+
+        Try
+            IntResult = -1
+            StrLclRet(0) = "-1"
+            dsDep = New DataSet
+            ''1)VALUE FROM XML
+            objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
+
+            'Common validation for all the menu            
+            strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
+            strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
+
+            ''--- Start Validation check
+            ''2)COLNENTVAR
+            If strMnuID = "" Then
+
+                ' An empty maturity date skips the date check.
+                If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
+                    ' The date is parsed with the current culture and compared with the server
+                    ' date, not with evBusnsDt. For example, a MatDt of yesterday gives "0".
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < DateTime.Today Then
+                        StrLclRet(0) = "0"
+                    End If
+                End If
+
+                If StrLclRet(0) = "0" Then
+                    IntResult = 0
+                End If
+
+            ElseIf strMnuID = "DM14" Then
+
+            End If
+            '''--- There is no Validation info from the XML file
+
+            ''3)RETURN
+            StrRet(0) = IntResult
+            ' Returns the XML rebuilt from the entry values and the dataset, with any appended
+            ' messages.
+            StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, StrErrMsg)
+            Return StrRet
+
+        Catch ex As Exception
+            Throw
+        End Try
+    End Function
+
+End Class
+End Namespace
