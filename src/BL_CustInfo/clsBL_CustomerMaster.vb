@@ -275,8 +275,6 @@ Namespace BL_CustInfo
                             End If
                             If errDescription(0) = "0" Then
                                 strValues(0) = "0"
-                            Else
-                                strValues(0) = "-1"
                             End If
                         End If
                         'End of Added for ID Proof
