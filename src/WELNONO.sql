@@ -8,3 +8,8 @@ CREATE TABLE CUS_tCusMst (CusID TEXT PRIMARY KEY, BrID TEXT, CheckSum TEXT);
 CREATE TABLE CUS_tConstitution (ConstCode TEXT PRIMARY KEY, ConstType TEXT);
 CREATE TABLE CUS_tConstituent (ConsCode TEXT PRIMARY KEY);
 CREATE TABLE CUS_tIdentities (ShrtDescr TEXT PRIMARY KEY);
+-- issue 9: loan revaluation, change of customer ID, link letter and salary account link.
+ALTER TABLE CUS_tCusMst ADD COLUMN MemId TEXT;
+ALTER TABLE PAY_tEmpMst ADD COLUMN PayoutPrdID TEXT;
+CREATE TABLE LON_tSecurity (BrID TEXT, AcctID TEXT, SecID TEXT);
+CREATE TABLE CUS_tLinkletter (CusID TEXT, Purpose TEXT, ImgType TEXT, ImgPath TEXT);

@@ -117,7 +117,7 @@ Public Class BL_Linkletter
 
             strerrmsg1 = ObjTTdll.FNReadResource("V023", strlang, "MSG")
             strvalue = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strvalue, "")
+            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strvalue, "")
             StrLclRet(1) = strerrmsg
             StrRet(0) = "-1"
 

@@ -8,6 +8,7 @@ Namespace WELNONOGEN
         ''' filled, "" when the screen did not send it.
         ''' </summary>
         Public Function FnRtnEntColValue(ByVal arrNodeValueColl() As Collection, ByVal strName As String) As String
+            If arrNodeValueColl Is Nothing Then Return ""
             For Each colNode As Collection In arrNodeValueColl
                 If colNode("Name") = strName Then Return colNode("Value")
             Next
