@@ -8,3 +8,14 @@ CREATE TABLE CUS_tCusMst (CusID TEXT PRIMARY KEY, BrID TEXT, CheckSum TEXT);
 CREATE TABLE CUS_tConstitution (ConstCode TEXT PRIMARY KEY, ConstType TEXT);
 CREATE TABLE CUS_tConstituent (ConsCode TEXT PRIMARY KEY);
 CREATE TABLE CUS_tIdentities (ShrtDescr TEXT PRIMARY KEY);
+-- issue 7: customer detail screens (income, expenses, preferred investments, other banks, share account).
+-- A customer's saved record on each screen, by branch and customer.
+CREATE TABLE CUS_tSrcofIncome (BrID TEXT, CusID TEXT);
+CREATE TABLE CUS_tExpenses (BrID TEXT, CusID TEXT);
+CREATE TABLE CUS_tMemPrefInvestments (BrID TEXT, CusID TEXT);
+CREATE TABLE CUS_tOthBnkAcct (BrID TEXT, CusID TEXT);
+CREATE TABLE CUS_tShrAcctMst (BrID TEXT, CusID TEXT);
+-- The preferred investments, asset types and account types that the grids and fields may name.
+CREATE TABLE CUS_tPrefInvestments (InvShrtDescr TEXT PRIMARY KEY);
+CREATE TABLE CUS_tAssetTypes (AssetType TEXT PRIMARY KEY);
+CREATE TABLE CUS_tAcTypes (AcType TEXT PRIMARY KEY);
