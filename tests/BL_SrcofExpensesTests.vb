@@ -1,0 +1,24 @@
+Imports WELNONO.BL_CustInfo
+
+Public Class BL_SrcofExpensesTests
+    Private Function FnValidate(ByVal strCusID As String) As String()
+        Return New BL_SrcofExpenses With {.ScrXmlCaption = DETAIL_CAPTIONS}.FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", strCusID))
+    End Function
+
+    <Fact>
+    Public Sub UnknownCustomerFailsWithV002()
+        FnSeedCustomer()
+        Dim arrRet() As String = FnValidate("C9")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal({"V002"}, FnMsgNos(arrRet(1)))
+        Assert.Contains("Customer is not valid.", arrRet(1))
+    End Sub
+
+    <Fact>
+    Public Sub GoodCustomerPassesAndSavedRecordGives1()
+        FnSeedCustomer()
+        Assert.Equal("-1", FnValidate("C1")(0))
+        FnAddRow("CUS_tExpenses", "BrID", "001", "CusID", "C1")
+        Assert.Equal("1", FnValidate("C1")(0))
+    End Sub
+End Class
