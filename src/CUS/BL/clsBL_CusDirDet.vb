@@ -161,8 +161,8 @@ Namespace CUS.BL
                 ElseIf (intretval = "1" And strretval = "-1") Then
                     StrRet(0) = "1"
                 Else
-                    ' On failure, element 1 is replaced by the message FnchkFlds returned.
-                    StrRet(1) = StrLclRet(1)
+                    ' On failure, element 1 is the messages of the failed checks.
+                    StrRet(1) = strerrmsg
                     StrRet(0) = "0"
                 End If
                 Return StrRet
