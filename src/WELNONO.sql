@@ -4,10 +4,10 @@ CREATE TABLE SAM_tBrMst (BrID TEXT PRIMARY KEY, BrName TEXT);
 CREATE TABLE SAM_tBrAccess (OprBrID TEXT, BrID TEXT, MnuID TEXT);
 CREATE TABLE SAM_tPrdMst (PrdID TEXT PRIMARY KEY);
 CREATE TABLE PAY_tEmpMst (EmpId TEXT PRIMARY KEY, PayoutPrdID TEXT);
-CREATE TABLE CUS_tCusMst (CusID TEXT PRIMARY KEY, BrID TEXT, CheckSum TEXT, MemId TEXT);
-CREATE TABLE CUS_tConstitution (ConstCode TEXT PRIMARY KEY, ConstType TEXT);
-CREATE TABLE CUS_tConstituent (ConsCode TEXT PRIMARY KEY);
-CREATE TABLE CUS_tIdentities (ShrtDescr TEXT PRIMARY KEY);
+CREATE TABLE CUS_tCusMst (CusID TEXT PRIMARY KEY, BrID TEXT, CheckSum TEXT, MemId TEXT, CusName TEXT, ConstCode TEXT);
+CREATE TABLE CUS_tConstitution (ConstCode TEXT PRIMARY KEY, ConstType TEXT, Descr TEXT);
+CREATE TABLE CUS_tConstituent (ConsCode TEXT PRIMARY KEY, Descr TEXT);
+CREATE TABLE CUS_tIdentities (ShrtDescr TEXT PRIMARY KEY, Descr TEXT);
 CREATE TABLE LON_tSecurity (BrID TEXT, AcctID TEXT, SecID TEXT);
 CREATE TABLE CUS_tLinkletter (CusID TEXT, Purpose TEXT, ImgType TEXT, ImgPath TEXT);
 -- issue 7: customer detail screens (income, expenses, preferred investments, other banks, share account).
@@ -18,6 +18,11 @@ CREATE TABLE CUS_tMemPrefInvestments (BrID TEXT, CusID TEXT);
 CREATE TABLE CUS_tOthBnkAcct (BrID TEXT, CusID TEXT);
 CREATE TABLE CUS_tShrAcctMst (BrID TEXT, CusID TEXT);
 -- The preferred investments, asset types and account types that the grids and fields may name.
-CREATE TABLE CUS_tPrefInvestments (InvShrtDescr TEXT PRIMARY KEY);
+CREATE TABLE CUS_tPrefInvestments (InvShrtDescr TEXT PRIMARY KEY, InvDescr TEXT);
 CREATE TABLE CUS_tAssetTypes (AssetType TEXT PRIMARY KEY);
 CREATE TABLE CUS_tAcTypes (AcType TEXT PRIMARY KEY);
+-- issue 5: the customer reference masters (src/CUS) and the director's customer links.
+CREATE TABLE CUS_tImg (ImgType TEXT PRIMARY KEY, Descr TEXT);
+CREATE TABLE CUS_tVehicleMst (ShrtDescr TEXT PRIMARY KEY, Descr TEXT);
+CREATE TABLE CUS_tRelnType (RelnType TEXT PRIMARY KEY, Descr TEXT);
+CREATE TABLE SAM_tCustDirectorAcctLink (BrID TEXT, CusID TEXT);
