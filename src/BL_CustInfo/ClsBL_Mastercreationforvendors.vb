@@ -1,6 +1,5 @@
 Imports System.Xml.XPath
 Imports System.Data.OleDb
-Imports System.String
 Imports WELNONOFRW.FRW.TTErrorHandler
 Imports WELNONOFRW.FRW.TTXMLMessage
 Imports WELNONOFRW.FRW.TTDeveloper
