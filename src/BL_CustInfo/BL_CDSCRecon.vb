@@ -305,8 +305,6 @@ Public Class BL_CDSCRecon
 
                         If strRetValKey(0) = "0" Then
                             strRetValKeyValidation(0) = "0"
-                        Else
-                            strRetValKeyValidation(0) = "-1"
                         End If
 
                     End If
@@ -437,9 +435,9 @@ Public Class BL_CDSCRecon
             End If
 
 
-            ' The status comes from strRetValKey(0), the result of the last check that set it.
-            ' Messages from every check stay in strerrmsg.
-            If strRetValKey(0) = "0" Then
+            ' Every failed check set strRetValKeyValidation(0) to "0". Messages from every check
+            ' stay in strerrmsg.
+            If strRetValKeyValidation(0) = "0" Then
                 strRetValKeyValidation(0) = "0"
             Else
                 strRetValKeyValidation(0) = "-1"

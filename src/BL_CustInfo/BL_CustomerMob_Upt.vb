@@ -269,8 +269,6 @@ Public Class BL_CustomerMob_Upt
                         End If
                         If strKeyValues(0) = "0" Then
                             strvaldtn(0) = "0"
-                        Else
-                            strvaldtn(0) = "-1"
                         End If
                     End If
 

@@ -249,8 +249,6 @@ Public Class ClsBL_Mastercreationforvendors
                         End If
                         If strret(0) = "0" Then
                             strctrlval(0) = "0"
-                        Else
-                            strctrlval(0) = "-1"
                         End If
                     End If
                     strtable = ""

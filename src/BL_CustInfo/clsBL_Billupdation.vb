@@ -249,8 +249,6 @@ Public Class clsBL_Billupdation
 
                         If strArr(0) = "0" Then
                             strArrNo(0) = "0"
-                        Else
-                            strArrNo(0) = "-1"
                         End If
                     End If
                     strerrtable = ""

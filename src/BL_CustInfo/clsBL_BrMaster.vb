@@ -229,8 +229,6 @@ Public Class clsBL_BrMaster
                         End If
                         If strmsg(0) = "0" Then
                             strResult(0) = "0"
-                        Else
-                            strResult(0) = "-1"
                         End If
                     End If
                     strtablename = ""

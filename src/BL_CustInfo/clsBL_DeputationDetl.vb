@@ -291,8 +291,6 @@ Public Class clsBL_DeputationDetl
 
                         If (Result(0) = "0") Then
                             strValue(0) = "0"
-                        Else
-                            strValue(0) = "-1"
                         End If
                     End If
 

@@ -244,8 +244,6 @@ Public Class clsBL_HouseLoan
                         End If
                         If ErrArray(0) = "0" Then
                             ErrArr(0) = "0"
-                        Else
-                            ErrArr(0) = "-1"
                         End If
                     End If
 

@@ -250,8 +250,6 @@ Public Class clsBL_LoanMaster
                         End If
                         If arrRetString(0) = "0" Then
                             strRetVal(0) = "0"
-                        Else
-                            strRetVal(0) = "-1"
                         End If
                     End If
                     strKeyTable = ""

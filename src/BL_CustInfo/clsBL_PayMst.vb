@@ -279,8 +279,6 @@ Namespace BL_CustInfo
                             End If
                             If ErrorCode(0) = "0" Then
                                 arrOutput(0) = "0"
-                            Else
-                                arrOutput(0) = "-1"
                             End If
                         End If
 

@@ -258,8 +258,6 @@ Namespace BL_CustInfo
                             End If
                             If ArrValidate(0) = "0" Then
                                 Arr(0) = "0"
-                            Else
-                                Arr(0) = "-1"
                             End If
                         End If
                         TbName1 = ""

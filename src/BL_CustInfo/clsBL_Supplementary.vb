@@ -249,8 +249,6 @@ Public Class clsBL_Supplementary
                         End If
                         If arrError(0) = "0" Then
                             arrstrOutPut(0) = "0"
-                        Else
-                            arrstrOutPut(0) = "-1"
                         End If
                     End If
 

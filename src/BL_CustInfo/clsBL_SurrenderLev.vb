@@ -221,8 +221,6 @@ Public Class clsBL_SurrenderLev
                         End If
                         If arrError(0) = "0" Then
                             arrKey(0) = "0"
-                        Else
-                            arrKey(0) = "-1"
                         End If
                     End If
                     strTable = ""

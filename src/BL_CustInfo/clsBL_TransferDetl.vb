@@ -333,8 +333,6 @@ Namespace BL_CustInfo
                             End If
                             If errormessage(0) = "0" Then
                                 returnarray(0) = "0"
-                            Else
-                                returnarray(0) = "-1"
                             End If
 
                         End If
