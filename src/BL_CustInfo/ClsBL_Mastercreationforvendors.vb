@@ -1,6 +1,5 @@
 Imports System.Xml.XPath
 Imports System.Data.OleDb
-Imports System.String
 Imports WELNONOFRW.FRW.TTErrorHandler
 Imports WELNONOFRW.FRW.TTXMLMessage
 Imports WELNONOFRW.FRW.TTDeveloper
@@ -250,8 +249,6 @@ Public Class ClsBL_Mastercreationforvendors
                         End If
                         If strret(0) = "0" Then
                             strctrlval(0) = "0"
-                        Else
-                            strctrlval(0) = "-1"
                         End If
                     End If
                     strtable = ""
