@@ -1,3 +1,5 @@
+Imports WELNONO.BL_CustInfo
+
 ''' <summary>
 ''' The customer master's checks as the screens that repeat them (issue 3) answer them, shared by
 ''' their tests.
@@ -40,3 +42,88 @@ Friend Module CustomerCloneChecks
         Assert.Equal("-1", arrRet(0))
     End Sub
 End Module
+
+''' <summary>
+''' Each screen that repeats the customer master's checks.
+''' </summary>
+Public Class CustomerCloneTests
+    <Fact>
+    Public Sub BL_CDSCReconCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New BL_CDSCRecon)
+    End Sub
+
+    <Fact>
+    Public Sub BL_CustomerMob_UptCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New BL_CustomerMob_Upt)
+    End Sub
+
+    <Fact>
+    Public Sub BillupdationCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_Billupdation)
+    End Sub
+
+    <Fact>
+    Public Sub BrMasterCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_BrMaster)
+    End Sub
+
+    <Fact>
+    Public Sub DeputationDetlCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_DeputationDetl)
+    End Sub
+
+    <Fact>
+    Public Sub FASExecutionCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_FASExecution)
+    End Sub
+
+    <Fact>
+    Public Sub HouseLoanCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_HouseLoan)
+    End Sub
+
+    <Fact>
+    Public Sub LoanMasterCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_LoanMaster)
+    End Sub
+
+    <Fact>
+    Public Sub LoanRecoveryCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_LoanRecovery)
+    End Sub
+
+    <Fact>
+    Public Sub MastercreationforvendorsCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New ClsBL_Mastercreationforvendors)
+    End Sub
+
+    <Fact>
+    Public Sub PayMstCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_PayMst)
+    End Sub
+
+    <Fact>
+    Public Sub PayProcessCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_PayProcess)
+    End Sub
+
+    <Fact>
+    Public Sub SuplBillupdationCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_SuplBillupdation)
+    End Sub
+
+    <Fact>
+    Public Sub SupplementaryCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_Supplementary)
+    End Sub
+
+    <Fact>
+    Public Sub SurrenderLevCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_SurrenderLev)
+    End Sub
+
+    <Fact>
+    Public Sub TransferDetlCustomerChecksPassAndFail()
+        FnAssertCustomerChecks(New clsBL_TransferDetl)
+    End Sub
+End Class

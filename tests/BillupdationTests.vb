@@ -1,8 +1,0 @@
-Imports WELNONO.BL_CustInfo
-
-Public Class BillupdationTests
-    <Fact>
-    Public Sub CustomerChecksPassAndFail()
-        FnAssertCustomerChecks(New clsBL_Billupdation)
-    End Sub
-End Class

@@ -1,8 +1,0 @@
-Imports WELNONO.BL_CustInfo
-
-Public Class LoanMasterTests
-    <Fact>
-    Public Sub CustomerChecksPassAndFail()
-        FnAssertCustomerChecks(New clsBL_LoanMaster)
-    End Sub
-End Class
