@@ -107,7 +107,7 @@ Public Class BL_IBUserCreationPWD
                 Dim objSAMCommon As New DAL_SAMCommon
                 ' Branch check against the log-in branch and menu. On failure it flags the result
                 ' and appends V012 at once.
-                Dim bResult As Boolean = objSAMCommon.FnIsValidBrId(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0).Item("BrID")), strOprBrID, strMnuID)
+                Dim bResult As Boolean = objSAMCommon.FnIsValidBrId(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti).Item("BrID")), strOprBrID, strMnuID)
                 If bResult = True Then
                 Else
                     IntResult = 0
@@ -118,7 +118,7 @@ Public Class BL_IBUserCreationPWD
                 End If
 
                 '***Checking  Product ID , if it is not valid set error message
-                If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0).Item("PrdID"))) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti).Item("PrdID"))) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -126,7 +126,7 @@ Public Class BL_IBUserCreationPWD
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
                 'Check whether Account Exist or Not
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0).Item("BrID")), CStr(dsHdrDet.Tables(0).Rows(0).Item("PrdID")), CStr(dsHdrDet.Tables(0).Rows(0).Item("AcctID"))) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti).Item("BrID")), CStr(dsHdrDet.Tables(0).Rows(inti).Item("PrdID")), CStr(dsHdrDet.Tables(0).Rows(inti).Item("AcctID"))) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then

@@ -54,11 +54,11 @@ Public Class BL_CusInstLdgr
             ' The TBLCONTROL table must have a first row with a BOXML column.
             strBsnsXML = dsDep.Tables("TBLCONTROL").Rows(0).Item("BOXML")
             '--- Build the header information
-            dsHdrDet = New DataSet
+            dsHdrDet = objTDll.FnXMLToDS(New clsBusnsOprtnComp().FnGenHdrDetails(strUniqueID, strBsnsXML, "BrID,PrdID,AcctID", strOprBrID))
 
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 'check bracnh configured or not
-                If objBLVldn.Fn_sSelBrName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID")) = "" Then
+                If objBLVldn.Fn_sSelBrName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -67,7 +67,7 @@ Public Class BL_CusInstLdgr
                 End If
 
                 ' An empty product name counts as a failed product check and leads to V009.
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -76,7 +76,7 @@ Public Class BL_CusInstLdgr
                 End If
 
                 ' An empty result for the branch, product and account combination leads to V015.
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then

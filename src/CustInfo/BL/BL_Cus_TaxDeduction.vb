@@ -64,7 +64,7 @@ Public Class BL_Cus_TaxDeduction
             For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 '   ''--- Check if the Header Branch ID field is a valid Borrower maintenance
                 Dim objSAMCommon As New DAL_SAMCommon
-                Dim blnValResult As Boolean = objSAMCommon.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), strOprBrID, strMnuID)
+                Dim blnValResult As Boolean = objSAMCommon.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), strOprBrID, strMnuID)
                 If blnValResult = True Then
                 Else
                     IntResult = 0
@@ -72,7 +72,7 @@ Public Class BL_Cus_TaxDeduction
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
                 ' An empty product name counts as a failed product check and leads to V009.
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -81,7 +81,7 @@ Public Class BL_Cus_TaxDeduction
                 End If
                 ' An empty result for the branch, product and account combination counts as a
                 ' failed account check and leads to V015.
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then

@@ -89,7 +89,7 @@ Public Class BL_PritaLix
                 '***Now perform business validation
                 '***Check whether the branch exists and that is not logically deleted
                 Dim objSAMCommon As New DAL_SAMCommon
-                Dim bResult As Boolean = objSAMCommon.FnIsValidBrId(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0).Item("BrID")), strOprBrID, strMnuID)
+                Dim bResult As Boolean = objSAMCommon.FnIsValidBrId(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti).Item("BrID")), strOprBrID, strMnuID)
                 If bResult = True Then
                 Else
                     IntResult = 0
@@ -100,7 +100,7 @@ Public Class BL_PritaLix
                 End If
 
                 '***Checking  Product ID , if it is not valid set error message
-                If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0).Item("PrdID"))) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti).Item("PrdID"))) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -108,7 +108,7 @@ Public Class BL_PritaLix
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
                 'Check whether Account Exist or Not
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0).Item("BrID")), CStr(dsHdrDet.Tables(0).Rows(0).Item("PrdID")), CStr(dsHdrDet.Tables(0).Rows(0).Item("AcctID"))) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti).Item("BrID")), CStr(dsHdrDet.Tables(0).Rows(inti).Item("PrdID")), CStr(dsHdrDet.Tables(0).Rows(inti).Item("AcctID"))) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then

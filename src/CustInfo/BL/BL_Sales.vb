@@ -94,10 +94,10 @@ Public Class BL_Sales
         Dim objSAMComm As DAL_SAMCommon
         Dim strBrAuthFlag As Boolean
 
-        For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+        For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
             objSAMComm = New DAL_SAMCommon
             strBrAuthFlag = objSAMComm.FnIsValidBrId(strUniqueID, _
-            dsHdrDet.Tables(0).Rows(0).Item("BrID"), strOprBrID, strMnuID)
+            dsHdrDet.Tables(0).Rows(inti).Item("BrID"), strOprBrID, strMnuID)
             If strBrAuthFlag = True Then
             Else
                 'If the User is Not Authorised to access those Branch 
@@ -110,7 +110,7 @@ Public Class BL_Sales
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"))
             End If
             ' An empty product name is treated as an unknown product code.
-            If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "" Then
+            If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                 StrLclRet(0) = "0"
             End If
             If StrLclRet(0) <> "-1" Then
@@ -119,7 +119,7 @@ Public Class BL_Sales
             End If
             ' An empty result means the branch, product and account combination was not found,
             ' which gives V015.
-            If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), dsHdrDet.Tables(0).Rows(0).Item("PrdID"), dsHdrDet.Tables(0).Rows(0).Item("AcctID")) = "" Then
+            If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then
                 StrLclRet(0) = "0"
             End If
             If StrLclRet(0) <> "-1" Then

@@ -146,7 +146,7 @@ Public Class ClsBL_DivCalc
                     ' The DAL's own message text starts the buffer, so its messages come before
                     ' V023 in the returned XML.
                     strerrmsg = strOPyp(1)
-                    StrRet(1) = objxml.FuncAppendMessage(strerrmsg, "V023", "Process", objTDll.FNReadResource("V023", "en-US", "MSG"), "")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "Process", objTDll.FNReadResource("V023", "en-US", "MSG"), "")
                     StrRet(1) = objxml.FuncSetXMLString(ColnEntVar, dsxmlval, strerrmsg)
                     ' Returns immediately with status "0", and V023 is read in en-US.
                     Return StrRet
