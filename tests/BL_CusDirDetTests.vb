@@ -41,7 +41,7 @@ Public Class BL_CusDirDetTests
         Assert.Contains("Branch is not valid.", arrRet(1))
         arrRet = FnScreen().FnRecoValdtn("U1", FnLinkXML("001", "C1"))
         Assert.Equal("1", arrRet(0))
-        Assert.Equal({"V017"}, FnMsgNos(arrRet(1)))
+        Assert.Contains("<CusID>C1</CusID>", arrRet(1))
         Assert.Equal("-1", FnScreen().FnRecoValdtn("U1", FnLinkXML("001", "C2"))(0))
     End Sub
 End Class

@@ -1,4 +1,3 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONOFRW.FRW.TTDeveloper
 
 Namespace DAL_CustInfo
@@ -6,16 +5,6 @@ Namespace DAL_CustInfo
     ''' What the customer detail screens' DAL classes share.
     ''' </summary>
     Friend Module modCusDetailDAL
-        ''' <summary>
-        ''' "1" and the XML of the rows that the query finds (the customer's saved record), "-1"
-        ''' when it finds none.
-        ''' </summary>
-        Friend Function FnSavedRows(ByVal strSQL As String, ByVal ParamArray arrValues() As Object) As String()
-            Dim dsSaved As DataSet = New DataAccess().FnGetDataSet(strSQL, arrValues)
-            If dsSaved.Tables(0).Rows.Count = 0 Then Return FnStatus(True)
-            Return New String() {"1", New StrManip().FnDSToXML(dsSaved), ""}
-        End Function
-
         ''' <summary>
         ''' Checks the grid rows on the column strCtrl: V023 for a value that an earlier row already
         ''' has, V002 for one that strSQL (the value as @p0) does not find. Returns "1" and XML rows of

@@ -1,6 +1,3 @@
-Imports TTDataAccess.FRW.TTDataAccess
-Imports WELNONOFRW.FRW.TTDeveloper
-
 Namespace CUS.DAL
     ''' <summary>
     ''' Lookups for a director's link to a customer of a branch (SAM_tCustDirectorAcctLink).
@@ -10,14 +7,14 @@ Namespace CUS.DAL
         ''' The branch's name, "" when there is no such branch.
         ''' </summary>
         Public Function Fn_sSelBrName(ByVal strUniqueID As String, ByVal strBrID As String) As String
-            Return FnFirstValue("SELECT BrName FROM SAM_tBrMst WHERE BrID = @p0", strBrID)
+            Return FnSelValue("SELECT BrName FROM SAM_tBrMst WHERE BrID = @p0", strBrID)
         End Function
 
         ''' <summary>
         ''' The customer's name, "" when there is no such customer.
         ''' </summary>
         Public Function Fn_sSelCustName(ByVal strUniqueID As String, ByVal strCusID As String) As String
-            Return FnFirstValue("SELECT CusName FROM CUS_tCusMst WHERE CusID = @p0", strCusID)
+            Return FnSelValue("SELECT CusName FROM CUS_tCusMst WHERE CusID = @p0", strCusID)
         End Function
 
         ''' <summary>
@@ -35,12 +32,11 @@ Namespace CUS.DAL
         End Function
 
         ''' <summary>
-        ''' Flags a customer of the branch that a director is already linked to: "1" and the
-        ''' ERRMSG with V017 in element 1; "-1" and "" when there is no link yet.
+        ''' "1" and the XML of the branch's customer link to a director when there is one, "-1"
+        ''' when there is no link yet.
         ''' </summary>
         Public Function FncheckFlds(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strCusID As String) As String()
-            If Not FnHasRows("SELECT CusID FROM SAM_tCustDirectorAcctLink WHERE BrID = @p0 AND CusID = @p1", strBrID, strCusID) Then Return FnStatus(True)
-            Return New String() {"1", New clsXMLMessage().FuncAppendMessage("", "V017", "VALIDATION", New StrManip().FNReadResource("V017", "en-US", "MSG")), ""}
+            Return FnSavedRows("SELECT BrID, CusID FROM SAM_tCustDirectorAcctLink WHERE BrID = @p0 AND CusID = @p1", strBrID, strCusID)
         End Function
 
         ''' <summary>
@@ -48,11 +44,6 @@ Namespace CUS.DAL
         ''' </summary>
         Public Function FnchkFlds(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strCusID As String) As String()
             Return FncheckFlds(strUniqueID, strBrID, strCusID)
-        End Function
-
-        Private Function FnFirstValue(ByVal strSQL As String, ByVal strValue As String) As String
-            Dim dtValue As DataTable = New DataAccess().FnGetDataSet(strSQL, strValue).Tables(0)
-            Return If(dtValue.Rows.Count = 0, "", dtValue.Rows(0)(0).ToString())
         End Function
     End Class
 End Namespace

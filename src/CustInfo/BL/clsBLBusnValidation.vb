@@ -1,5 +1,3 @@
-Imports TTDataAccess.FRW.TTDataAccess
-
 Namespace CustInfo.BL
     ''' <summary>
     ''' The lookups that the screens' key-field checks share. Each returns "" when the key is not
@@ -25,13 +23,6 @@ Namespace CustInfo.BL
         ''' </summary>
         Public Function Fn_SAM_sSelChkACNo(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String
             Return FnSelValue("SELECT AcctID FROM SAM_tAcctMst WHERE BrID = @p0 AND PrdID = @p1 AND AcctID = @p2", strBrID, strPrdID, strAcctID)
-        End Function
-
-        ' The first column of the first row, "" when there is none.
-        Private Function FnSelValue(ByVal strSQL As String, ByVal ParamArray arrValues() As Object) As String
-            Dim dtValue As DataTable = New DataAccess().FnGetDataSet(strSQL, arrValues).Tables(0)
-            If dtValue.Rows.Count = 0 OrElse IsDBNull(dtValue.Rows(0)(0)) Then Return ""
-            Return CStr(dtValue.Rows(0)(0))
         End Function
     End Class
 End Namespace
