@@ -1,3 +1,5 @@
+Imports WELNONO.CustInfo.BL
+
 ''' <summary>
 ''' The screen XML of the account-opening screens, whose TBLCONTROL.BOXML business XML holds the
 ''' headers of branch, product and account that they check, and the rows they are checked against.
@@ -30,3 +32,81 @@ Friend Module AcctHdrXML
                </SCREEN>.ToString()
     End Function
 End Module
+
+''' <summary>
+''' Each screen that checks the headers of its business XML: a header whose branch, product and
+''' account exist passes; an unknown account or product fails with V015 or V009; a branch that the
+''' operator may not act on fails with V012; a past maturity date fails the record.
+''' </summary>
+Public Class AcctHdrScreenTests
+    Private Sub FnAssertHeaders(ByVal objScreen As Object)
+        FnSeedAcctHdr()
+        Dim arrRet() As String = objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "001|P1|A1"), "001")
+        Assert.Equal("-1", arrRet(0))
+        Assert.Empty(FnMsgNos(arrRet(1)))
+        arrRet = objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "001|P1|A1", "001|P1|A9"), "001")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal({"V015"}, FnMsgNos(arrRet(1)))
+        arrRet = objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "001|P9|A1"), "001")
+        Assert.Equal({"V009", "V015"}, FnMsgNos(arrRet(1)))
+        ' Branch 002 exists but is not granted to operator 001; the failure also flags the later checks.
+        arrRet = objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "002|P1|A2"), "001")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal({"V012", "V009", "V015"}, FnMsgNos(arrRet(1)))
+        arrRet = objScreen.FnRecordValdtion(FnAcctXML("", "2000-01-01"))
+        Assert.Equal("0", arrRet(0))
+        arrRet = objScreen.FnRecordValdtion(FnAcctXML("", "2999-12-31"))
+        Assert.Equal("-1", arrRet(0))
+    End Sub
+
+    <Fact>
+    Public Sub SalesChecksEveryHeaderAndTheMaturityDate()
+        FnAssertHeaders(New BL_Sales)
+    End Sub
+
+    <Fact>
+    Public Sub CCRPritaLixChecksEveryHeaderAndTheMaturityDate()
+        FnAssertHeaders(New BL_CCRPritaLix)
+    End Sub
+
+    <Fact>
+    Public Sub Cus_TaxDeductionChecksEveryHeaderAndTheMaturityDate()
+        FnAssertHeaders(New BL_Cus_TaxDeduction)
+    End Sub
+
+    <Fact>
+    Public Sub MultiInstrumentIssuanceChecksEveryHeaderAndTheMaturityDate()
+        FnAssertHeaders(New BL_MultiInstrumentIssuance)
+    End Sub
+
+    <Fact>
+    Public Sub MutualFundOpeningChecksEveryHeaderAndTheMaturityDate()
+        FnAssertHeaders(New BL_MutualFundOpening)
+    End Sub
+
+    <Fact>
+    Public Sub PritaLixChecksEveryHeaderAndTheMaturityDate()
+        FnAssertHeaders(New BL_PritaLix)
+    End Sub
+
+    <Fact>
+    Public Sub IBUserCreationChecksEveryHeaderAndTheMaturityDate()
+        Dim objScreen As New WELNONO.BL_CustInfo.BL_IBUserCreation
+        FnAssertHeaders(objScreen)
+        Assert.Equal("-1", objScreen.FnKeyvaldtn("U1", FnAcctXML("IB01", ""))(0))
+        Assert.Equal("-1", objScreen.FnChkExists("U1", FnAcctXML("IB01", ""))(0))
+    End Sub
+
+    <Fact>
+    Public Sub IBUserCreationPWDChecksEveryHeaderAndTheMaturityDate()
+        Dim objScreen As New WELNONO.BL_CustInfo.BL_IBUserCreationPWD
+        FnAssertHeaders(objScreen)
+        Assert.Equal("-1", objScreen.FnKeyvaldtn("U1", FnAcctXML("IB01", ""))(0))
+        Assert.Equal("-1", objScreen.FnChkExists("U1", FnAcctXML("IB01", ""))(0))
+    End Sub
+
+    <Fact>
+    Public Sub DivCalcChecksEveryHeaderAndTheMaturityDate()
+        FnAssertHeaders(New WELNONO.INTACCTS.BL.ClsBL_DivCalc)
+    End Sub
+End Class
