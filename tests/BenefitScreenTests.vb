@@ -8,7 +8,8 @@ Friend Module BenefitXML
     Friend Const BENEFIT_CAPTIONS As String = "<CAPTIONS><CUS_tOthBnkAcct><BrId>Branch</BrId><CusId>Customer</CusId></CUS_tOthBnkAcct></CAPTIONS>"
 
     ''' <summary>
-    ''' Operating branch 001; branch 002 granted to it for menu HR01, branch 003 only for another menu.
+    ''' Operating branch 001; branch 002 granted to it for menu HR01, branch 003 only for another menu;
+    ''' customer C1 and asset types SB and CA.
     ''' </summary>
     Friend Sub FnSeedBranches()
         FnNewDB()
@@ -17,102 +18,110 @@ Friend Module BenefitXML
         Next
         FnAddRow("SAM_tBrAccess", "OprBrID", "001", "BrID", "002", "MnuID", "HR01")
         FnAddRow("SAM_tBrAccess", "OprBrID", "001", "BrID", "003", "MnuID", "HR02")
+        FnAddRow("CUS_tCusMst", "CusID", "C1", "BrID", "001")
+        FnAddRow("CUS_tAssetTypes", "AssetType", "SB")
+        FnAddRow("CUS_tAssetTypes", "AssetType", "CA")
     End Sub
 
     ''' <summary>
-    ''' A record of the given branch, posted from menu HR01 at branch 001, with one address row.
+    ''' A record of the given branch and customer, posted from menu HR01 at branch 001.
     ''' </summary>
-    Friend Function FnBenefitXML(ByVal strBrID As String) As String
+    Friend Function FnBenefitXML(ByVal strBrID As String, ByVal strCusID As String) As String
         Return <SCREEN>
                    <EVENT><evMnuId>HR01</evMnuId><evUsrId>U1</evUsrId><evUsrBrwLang>en-US</evUsrBrwLang></EVENT>
                    <TBLCONTROL><OprBrID>001</OprBrID></TBLCONTROL>
                    <CUS_tCusMst><BrID><%= strBrID %></BrID></CUS_tCusMst>
-                   <CUS_tOthBnkAcct><CusId></CusId></CUS_tOthBnkAcct>
-                   <SAM_tAddDetl><Address_GrdXml>&lt;ROWS&gt;&lt;ROW&gt;&lt;Address&gt;1 Main Road&lt;/Address&gt;&lt;/ROW&gt;&lt;/ROWS&gt;</Address_GrdXml></SAM_tAddDetl>
+                   <CUS_tOthBnkAcct><CusId><%= strCusID %></CusId></CUS_tOthBnkAcct>
                </SCREEN>.ToString()
     End Function
 End Module
 
 ''' <summary>
-''' Each payroll and HR benefit screen: a record on a branch that the operator may act on for the
-''' menu gets no V025; one on a branch that it may not gets "0" and V025.
+''' Each payroll and HR benefit screen: a known customer on a branch that the operator may act on
+''' for the menu passes; a branch that it may not gets V025, an unknown customer V002; a grid of
+''' known asset types passes and one with an unknown type gets V002.
 ''' </summary>
 Public Class BenefitScreenTests
-    Private Sub FnAssertBranchCheck(ByVal objScreen As Object)
+    Private Sub FnAssertChecks(ByVal fnScreen As Func(Of Object))
         FnSeedBranches()
+        Dim objScreen As Object = fnScreen()
         objScreen.ScrXmlCaption = BENEFIT_CAPTIONS
-        Dim arrRet() As String = objScreen.FnRecValdtn("U1", FnBenefitXML("002"))
-        Assert.Equal("-1", arrRet(0))
-        Assert.DoesNotContain("V025", arrRet(1) & "")
-        arrRet = objScreen.FnRecValdtn("U1", FnBenefitXML("003"))
+        Assert.Equal("-1", CStr(objScreen.FnRecValdtn("U1", FnBenefitXML("002", "C1"))(0)))
+        Dim arrRet() As String = objScreen.FnRecValdtn("U1", FnBenefitXML("003", "C1"))
         Assert.Equal("0", arrRet(0))
         Assert.Equal({"V025"}, FnMsgNos(arrRet(1)))
         Assert.Contains("Branch does not exist", arrRet(1))
-        Assert.Equal("-1", CStr(objScreen.FnRecordValidation("U1", FnBenefitXML("002"))(0)))
+        arrRet = fnScreen().FnRecValdtn("U1", FnBenefitXML("002", "C9"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal({"V002"}, FnMsgNos(arrRet(1)))
+        Assert.Equal("-1", CStr(fnScreen().FnRecordValidation("U1", FnGridXML("SAM_tAddDetl", "AssetType", "SB", "CA"))(0)))
+        arrRet = fnScreen().FnRecordValidation("U1", FnGridXML("SAM_tAddDetl", "AssetType", "SB", "ZZ"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal({"V002"}, FnMsgNos(arrRet(1)))
     End Sub
 
     <Fact>
-    Public Sub ConsolidatePayBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_ConsolidatePAy)
+    Public Sub ConsolidatePayChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_ConsolidatePAy)
     End Sub
 
     <Fact>
-    Public Sub DAdetailsBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_DAdetails)
+    Public Sub DAdetailsChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_DAdetails)
     End Sub
 
     <Fact>
-    Public Sub EmpCareerBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_EmpCareer)
+    Public Sub EmpCareerChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_EmpCareer)
     End Sub
 
     <Fact>
-    Public Sub EmpExitBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_EmpExit)
+    Public Sub EmpExitChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_EmpExit)
     End Sub
 
     <Fact>
-    Public Sub EmpLeaveBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_EmpLeave)
+    Public Sub EmpLeaveChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_EmpLeave)
     End Sub
 
     <Fact>
-    Public Sub IncomeTaxBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_IncomeTax)
+    Public Sub IncomeTaxChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_IncomeTax)
     End Sub
 
     <Fact>
-    Public Sub LICBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_LIC)
+    Public Sub LICChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_LIC)
     End Sub
 
     <Fact>
-    Public Sub MDDAdetaiBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl__MDDAdetai)
+    Public Sub MDDAdetaiChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl__MDDAdetai)
     End Sub
 
     <Fact>
-    Public Sub MedBenefitBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_MedBenefit)
+    Public Sub MedBenefitChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_MedBenefit)
     End Sub
 
     <Fact>
-    Public Sub MonBenefitBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_MonBenefit)
+    Public Sub MonBenefitChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_MonBenefit)
     End Sub
 
     <Fact>
-    Public Sub PerBenefitBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_PerBenefit)
+    Public Sub PerBenefitChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_PerBenefit)
     End Sub
 
     <Fact>
-    Public Sub ProfessionalTaxBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_ProfessionalTax)
+    Public Sub ProfessionalTaxChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_ProfessionalTax)
     End Sub
 
     <Fact>
-    Public Sub SSLIntBranchNotGrantedFailsWithV025()
-        FnAssertBranchCheck(New clsBl_SSLInt)
+    Public Sub SSLIntChecksBranchCustomerAndGrid()
+        FnAssertChecks(Function() New clsBl_SSLInt)
     End Sub
 End Class

@@ -88,6 +88,7 @@ Public Class clsBl_IncomeTax
 
 
             If dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId") <> "" Then
+                retval = objdb.FnCusIdchk(strunqid, CusId)
                 If retval <> "-1" Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     ' The V002 text is always read in en-US, not in the user's language.
@@ -159,6 +160,7 @@ Public Class clsBl_IncomeTax
             AddressMsg = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(DsSAMAddDetl), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
             ' When element 0 is "1", element 1 is parsed into rows. Each row yields one message:
             ' the text for its error number and control caption, a space, and the offending value.
+            staRet1 = objdb.FnChkAsset(strunqid, AddressMsg)
             If staRet1(0) = "1" Then
                 DsAddDetlValdtn = objthedll.FnXMLToDS(staRet1(1), "")
                 For i = 0 To DsAddDetlValdtn.Tables(0).Rows.Count - 1

@@ -79,8 +79,7 @@ Public Class clsBl_ConsolidatePAy
                 strerrmsg1 = ""
             End If
             If dsOM.Tables("CUS_tOthBnkAcct").Rows(0).Item("CusId") <> "" Then
-                ' retval is never assigned, so this test always passes. Any non-empty CusId queues
-                ' V002, read in en-US, and marks failure.
+                retval = objdb.FnCusIdchk(strunqid, CusId)
                 If Not retval = "-1" Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(Me.ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     strerrmsg1 = objthedll.FNReadResource("V002", "en-US", "MSG")
@@ -137,6 +136,7 @@ Public Class clsBl_ConsolidatePAy
             Dim strgvad As String = dsxml.Tables("SAM_tAddDetl").Rows(0).Item("Address_GrdXml")
             dssava = objthedll.FnXMLToDS(strgvad, "")
             Dim strgva As String = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dssava), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+            StrLclRet = objdb.FnChkAsset(strunqid, strgva)
             If StrLclRet(0) = "1" Then
                 dsreturn = objthedll.FnXMLToDS(StrLclRet(1), "")
                 For intgava = 0 To dsreturn.Tables(0).Rows.Count - 1

@@ -99,6 +99,7 @@ Public Class clsBl_DAdetails
             End If
 
             If dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId") <> "" Then
+                retval = objdb.FnCusIdchk(strunqid, CusId)
                 If retval <> "-1" Then
                     StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me.ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     ' V002 is always read in en-US, not in the user's language.
@@ -157,6 +158,7 @@ Public Class clsBl_DAdetails
             ' quote, and "&amp;gt;&amp;#xD;&amp;#xA;" collapses to a single ">", which drops the
             ' CR LF.
             strNewImage = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dsAddGrdImage), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+            aryXMLStr = objdb.FnChkAsset(strunqid, strNewImage)
             If aryXMLStr(0) = "1" Then
                 dsAddhist = objthedll.FnXMLToDS(aryXMLStr(1), "")
 

@@ -103,6 +103,7 @@ Public Class clsBl_EmpCareer
             End If
 
             If dsOM.Tables("CUS_tOthBnkAcct").Rows(0).Item("CusId") <> "" Then
+                retval = objdb.FnCusIdchk(strunqid, CusId)
                 If retval <> "-1" Then
                     StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     ' This message is read in en-US, while V025 above uses the user's browser
@@ -198,6 +199,7 @@ Public Class clsBl_EmpCareer
             ' For example, "&amp;quot;" becomes a double quote, and an escaped ">" followed by an
             ' escaped CR LF collapses to ">".
             Grd_Address = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(ds_Address_Grd), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">") 'convert ds to xml with starting and ending tags
+            StrLclRet = objdb.FnChkAsset(strunqid, Grd_Address)
             If StrLclRet(0) = "1" Then
                 ds_Address_Grd1 = objthedll.FnXMLToDS(StrLclRet(1), "")
                 For i As Integer = 0 To ds_Address_Grd1.Tables(0).Rows.Count - 1

@@ -91,8 +91,7 @@ Public Class clsBl_EmpLeave
             End If
 
             If dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId") <> "" Then
-                ' While retval holds Nothing, which compares equal to an empty string, this test
-                ' is true, so a non-empty CusId adds V002.
+                retval = objdb.FnCusIdchk(strunqid, CusId)
                 If retval <> "-1" Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     ' This message is read in en-US, not the browser language used for V025.
@@ -151,6 +150,7 @@ Public Class clsBl_EmpLeave
             dsAddDetl = objthedll.FnXMLToDS(grddata)
             Dim xmlData As String = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dsAddDetl), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
+            strRetval1 = objdb.FnChkAsset(strunqid, xmlData)
             If strRetval1(0) = "1" Then
                 dsGridData = objthedll.FnXMLToDS(strRetval1(1))
                 Dim ictr As Integer

@@ -74,6 +74,7 @@ Public Class clsBl_LIC
                 strerrmsg1 = ""
             End If
             If dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId") <> "" Then
+                retval = objdb.FnCusIdchk(strunqid, CusId)
                 If retval <> "-1" Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(Me.ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     strerrmsg1 = objthedll.FNReadResource("V002", "en-US", "MSG")
@@ -131,6 +132,7 @@ Public Class clsBl_LIC
             ' "&amp;quot;" becomes a double quote, and "&amp;gt;&amp;#xD;&amp;#xA;" (an escaped
             ' ">" plus CR LF) becomes ">".
             Dim addDetailsXML As String = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dsaddList), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+            ValidateXML = objdb.FnChkAsset(strunqid, addDetailsXML)
             If ValidateXML(0) = "1" Then
                 dssam = objthedll.FnXMLToDS(ValidateXML(1), "")
                 For row = 0 To dssam.Tables(0).Rows.Count - 1

@@ -69,6 +69,7 @@ Public Class clsBl_MonBenefit
             End If
 
             If dsOM.Tables("CUS_tOthBnkAcct").Rows(0).Item("CusId") <> "" Then
+                retval = objDAL.FnCusIdchk(strunqid, CusId)
                 If retval <> "-1" Then
                     StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     strerrmsg1 = objthedll.FNReadResource("V002", "en-US", "MSG")
@@ -133,6 +134,7 @@ Public Class clsBl_MonBenefit
             ' into markup. A double-escaped ">" followed by carriage return and line feed becomes
             ' a plain ">", so those line breaks are dropped.
             xmlDS = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(ds), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+            oOperation = objDAL.FnChkAsset(strunqid, xmlDS)
             If oOperation(0) = "1" Then
                 OErrors = objthedll.FnXMLToDS(oOperation(1))
                 ' Each error row must carry ERRORNO, CTRL and VALUE. The message is the localized

@@ -85,6 +85,7 @@ Public Class clsBl_PerBenefit
             End If
 
             If dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId") <> "" Then
+                retval = objDAL.FnCusIdchk(strunqid, CusId)
                 If retval <> "-1" Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     ' This message is always read in "en-US", not in the user's browser language.
@@ -154,6 +155,7 @@ Public Class clsBl_PerBenefit
             ' "&lt;Row&gt;" becomes "<Row>", and "&amp;gt;" followed by encoded CR LF collapses to
             ' a single ">".
             addressXML = Replace(Replace(Replace(Replace(Replace(objdeve.FnDSToXML(dsaddr), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+            strrec = objDAL.FnChkAsset(strunqid, addressXML)
             If strrec(0) = "1" Then
                 dsvera = objdeve.FnXMLToDS(strrec(1), "")
                 ' Each error row must carry ERRORNO, CTRL and VALUE. The message text for CTRL is

@@ -85,6 +85,7 @@ Namespace BL_CustInfo
                 End If
 
                 If dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId") <> "" Then
+                    retval = objdb.FnCusIdchk(strunqid, CusId)
                     If retval <> "-1" Then
                         StrMsgParam = clsXMLMessage.FnReadCaption(ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                         ' V002 is always read in "en-US", regardless of the user's language.
@@ -156,6 +157,7 @@ Namespace BL_CustInfo
                 ' For example, "&amp;lt;Row" becomes "<Row", and "&amp;gt;" followed by encoded CR
                 ' LF becomes ">".
                 addressXML = Replace(Replace(Replace(Replace(Replace(objdeve.FnDSToXML(dsaddr), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                strrec = objdb.FnChkAsset(strunqid, addressXML)
                 If strrec(0) = "1" Then
                     dsvera = objdeve.FnXMLToDS(strrec(1), "")
                     ' Every error row must supply ERRORNO, CTRL and VALUE. Each message is the

@@ -76,6 +76,7 @@ Public Class clsBl_SSLInt
             End If
 
             If dsOM.Tables("CUS_tOthBnkAcct").Rows(0).Item("CusId") <> "" Then
+                retval = objdb.FnCusIdchk(strunqid, CusId)
                 If retval <> "-1" Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     ' Unlike V025 above, this text is always read in en-US.
@@ -152,6 +153,7 @@ Public Class clsBl_SSLInt
             strMembDtls = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dsMembDtls), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
 
+            arrRetVal = objdb.FnChkAsset(strunqid, strMembDtls)
             If arrRetVal(0) = "1" Then
                 dsstring = objthedll.FnXMLToDS(arrRetVal(1), "")
                 Dim strLclMsg As String

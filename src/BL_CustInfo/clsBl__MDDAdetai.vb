@@ -96,6 +96,7 @@ Public Class clsBl__MDDAdetai
 
             ''CusId Validation
             If dsOM.Tables("CUS_tOthBnkAcct").Rows(0).Item("CusId") <> "" Then
+                retval = objdb.FnCusIdchk(strunqid, CusId)
                 If retval <> "-1" Then
                     StrMsgParam = objXMLMsg.FnReadCaption(ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     strerrmsg1 = objthedll.FNReadResource("V002", "en-US", "MSG")
@@ -177,6 +178,7 @@ Public Class clsBl__MDDAdetai
             ' for a later one.
             str = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dsGrdXml), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
+            StrReturnstring = objdb.FnChkAsset(strunqid, str)
             If StrReturnstring(0) = "1" Then
                 dsres = objthedll.FnXMLToDS(StrReturnstring(1), "")
                 For i = 0 To dsres.Tables(0).Rows.Count - 1
