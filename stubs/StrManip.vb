@@ -16,12 +16,13 @@ Namespace WELNONOFRW.FRW.TTDeveloper
         End Function
 
         ''' <summary>
-        ''' Reads XML into a DataSet, with the given XML schema when there is one.
+        ''' Reads XML into a DataSet, with the given XML schema when there is one; empty XML (a grid
+        ''' with nothing entered) gives an empty DataSet.
         ''' </summary>
         Public Function FnXMLToDS(ByVal strXML As String, Optional ByVal strXMLSchema As String = "") As DataSet
             Dim dsXML As New DataSet
             If strXMLSchema <> "" Then dsXML.ReadXmlSchema(New StringReader(strXMLSchema))
-            dsXML.ReadXml(New StringReader(strXML))
+            If strXML <> "" Then dsXML.ReadXml(New StringReader(strXML))
             Return dsXML
         End Function
 

@@ -2,7 +2,7 @@ Imports WELNONO.CUS.BL
 
 Public Class BL_ImagesTests
     <Fact>
-    Public Sub ExistingImageTypeIsRefused()
+    Public Sub ExistingImageTypeIsRefusedOnAddAndNeededOnModify()
         FnNewDB()
         FnAddRow("CUS_tImg", "ImgType", "PHOTO", "Descr", "Photograph")
         Dim objScreen As New clsBL_Images With {.ScrXmlCaption = MASTER_CAPTIONS}
@@ -12,8 +12,10 @@ Public Class BL_ImagesTests
         Assert.Equal({"V023"}, FnMsgNos(arrRet(1)))
         Assert.Contains("Image type already exists.", arrRet(1))
         Assert.Equal("-1", objScreen.FnChkInsImgType(FnMasterXML("CUS_tImg", "ImgType", "SIGN"), "U1")(0))
-        Assert.Equal({"V025"}, FnMsgNos(objScreen.FnChkModImgType(FnMasterXML("CUS_tImg", "ImgType", "PHOTO"), "U1")(1)))
-        Assert.Equal("-1", objScreen.FnChkModImgType(FnMasterXML("CUS_tImg", "ImgType", "SIGN"), "U1")(0))
+        Assert.Equal("-1", objScreen.FnChkModImgType(FnMasterXML("CUS_tImg", "ImgType", "PHOTO"), "U1")(0))
+        arrRet = objScreen.FnChkModImgType(FnMasterXML("CUS_tImg", "ImgType", "LOGO"), "U1")
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal({"V025"}, FnMsgNos(arrRet(1)))
         Assert.Equal("<NewDataSet><CUS_tImg><ImgType>PHOTO</ImgType><Descr>Photograph</Descr></CUS_tImg></NewDataSet>",
                      FnFlat(objScreen.FuncSelectDetails("U1", "PHOTO")))
     End Sub

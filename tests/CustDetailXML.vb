@@ -3,7 +3,7 @@
 ''' banks, share account) and their captions.
 ''' </summary>
 Friend Module CustDetailXML
-    Friend Const DETAIL_CAPTIONS As String = "<CAPTIONS><CUS_tCrCardDetl><CusId>Customer</CusId></CUS_tCrCardDetl>" &
+    Friend Const DETAIL_CAPTIONS As String = "<CAPTIONS><CUS_tSrcofIncome><CusId>Customer</CusId></CUS_tSrcofIncome>" &
         "<CUS_tExpenses><CusId>Customer</CusId></CUS_tExpenses><CUS_tOthBnkAcct><CusId>Customer</CusId></CUS_tOthBnkAcct>" &
         "<CUS_tMemPrefInvestments><CusId>Customer</CusId><InvShrtDescr>Investment</InvShrtDescr></CUS_tMemPrefInvestments>" &
         "<SAM_tAddDetl><AssetType>Asset type</AssetType></SAM_tAddDetl>" &

@@ -7,8 +7,11 @@ Public Class CustomerMasterTests
     End Function
 
     <Fact>
-    Public Sub GoodNewCustomerPasses()
+    Public Sub GoodNewCustomerPassesWithOrWithoutIDProof()
         Dim arrRet() As String = FnScreen().FnKeyvaldtn("U1", FnCusXML("NC"))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Empty(FnMsgNos(arrRet(1)))
+        arrRet = New clsBL_CustomerMaster With {.ScrXmlCaption = CAPTIONS}.FnKeyvaldtn("U1", FnCusXML("NC", strIDProof:=""))
         Assert.Equal("-1", arrRet(0))
         Assert.Empty(FnMsgNos(arrRet(1)))
     End Sub

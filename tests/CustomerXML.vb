@@ -24,7 +24,8 @@ Friend Module CustomerXML
 
     ''' <summary>
     ''' A member customer of branch 001, introduced by C1, staff E1, with a PAN ID proof: it
-    ''' passes every check for a new customer (NC) unless a value is changed.
+    ''' passes every check for a new customer (NC) unless a value is changed; an empty ID proof
+    ''' leaves the grid empty.
     ''' </summary>
     Friend Function FnCusXML(ByVal strMode As String, Optional ByVal strBrID As String = "001", Optional ByVal strCusID As String = "C2",
                              Optional ByVal strConstCode As String = "01", Optional ByVal strIDProof As String = "PAN",
@@ -37,7 +38,7 @@ Friend Module CustomerXML
                        <CustomerType>Member</CustomerType><IntroducerID>C1</IntroducerID><IntroBrID>001</IntroBrID><DOB><%= strDOB %></DOB>
                        <WhetherStaff>TS</WhetherStaff><EmpId>E1</EmpId><CheckSum>CS1</CheckSum></CUS_tCusMst>
                    <CUS_tShrAcctMst><Constituent>K1</Constituent><PrdID>P1</PrdID></CUS_tShrAcctMst>
-                   <CUS_tMemTypes><Description_GrdXml><%= "<ROWS><ROW><IdShrtDescr>" & strIDProof & "</IdShrtDescr></ROW></ROWS>" %></Description_GrdXml></CUS_tMemTypes>
+                   <CUS_tMemTypes><Description_GrdXml><%= If(strIDProof = "", "", "<ROWS><ROW><IdShrtDescr>" & strIDProof & "</IdShrtDescr></ROW></ROWS>") %></Description_GrdXml></CUS_tMemTypes>
                </SCREEN>.ToString()
     End Function
 End Module

@@ -77,7 +77,7 @@ Public Class BL_SrcofIncome
                 ' Any result other than "-1" is treated as a failed customer check and adds
                 ' message V002.
                 If retval <> "-1" Then
-                    StrMsgParam = clsXMLMessage.FnReadCaption(ScrXmlCaption, "CUS_tCrCardDetl", "CusId")
+                    StrMsgParam = clsXMLMessage.FnReadCaption(ScrXmlCaption, "CUS_tSrcofIncome", "CusId")
                     strerrmsg1 = objthedll.FNReadResource("V002", "en-US", "MSG")
                     strMSGCd = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMSGCd, "")

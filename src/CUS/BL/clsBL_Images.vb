@@ -2,8 +2,8 @@ Imports WELNONOFRW.FRW
 Imports WELNONO.CUS.DAL
 Namespace CUS.BL
 ''' <summary>
-''' Business rules for image records. On insert an image type already in use gives V023; on modify
-''' it gives V025. The screen XML is returned with the message attached.
+''' Business rules for image records. On insert an image type already in use gives V023; on modify an
+''' unknown one gives V025. The screen XML is returned with the message attached.
 ''' </summary>
 Public Class clsBL_Images
     Private objErr As New TTErrorHandler.ErrorHandler

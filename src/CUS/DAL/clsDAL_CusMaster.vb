@@ -30,6 +30,13 @@ Namespace CUS.DAL
         End Function
 
         ''' <summary>
+        ''' "-1" when a record holds the key value, "0" when none does: on modify the record must exist.
+        ''' </summary>
+        Protected Function FnChkHeld(ByVal strValue As String) As String()
+            Return FnStatus(FnHasRows("SELECT " & strKey & " FROM " & strTable & " WHERE " & strKey & " = @p0", strValue))
+        End Function
+
+        ''' <summary>
         ''' The record of the key value as XML, one element named after the table with the shown
         ''' columns; an empty data set when there is none.
         ''' </summary>

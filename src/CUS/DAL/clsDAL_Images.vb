@@ -16,7 +16,7 @@ Namespace CUS.DAL
         End Function
 
         Public Function Fn_schkModImgType(ByVal strUniqueID As String, ByVal strImgType As String) As String()
-            Return FnChkFree(strImgType)
+            Return FnChkHeld(strImgType)
         End Function
     End Class
 End Namespace

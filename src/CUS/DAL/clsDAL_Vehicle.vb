@@ -16,7 +16,7 @@ Namespace CUS.DAL
         End Function
 
         Public Function Fn_schkModShrtDescr(ByVal strUniqueID As String, ByVal strShrtDescr As String) As String()
-            Return FnChkFree(strShrtDescr)
+            Return FnChkHeld(strShrtDescr)
         End Function
     End Class
 End Namespace
