@@ -15,8 +15,10 @@ Friend Module CustomerCloneChecks
     End Function
 
     ''' <summary>
-    ''' Runs a screen's three public methods on a fresh database: a good new customer passes and a
-    ''' bad product stays failed past the good ID proof after it; FnChkExists fails an existing
+    ''' Runs a screen's three public methods on a fresh database: a good new customer passes; a
+    ''' bad product stays failed past the good ID proof after it; an unknown constitution,
+    ''' constituent or introducer is looked up and reported once, and a customer 18 years
+    ''' old by year number but still 17 fails the age check; FnChkExists fails an existing
     ''' customer and FnChkSum a checksum that another customer has, and both pass otherwise.
     ''' </summary>
     Friend Sub FnAssertCustomerChecks(ByVal objScreen As Object)
@@ -27,7 +29,12 @@ Friend Module CustomerCloneChecks
         Assert.Empty(FnMsgNos(arrRet(1)))
         arrRet = objScreen.FnKeyvaldtn("U1", FnCusXMLSet("NC", "PrdID", "P9"))
         Assert.Equal("0", arrRet(0))
-        Assert.Equal("V002", FnMsgNos(arrRet(1))(0))
+        Assert.Equal({"V002"}, FnMsgNos(arrRet(1)))
+        For Each arrCase() As String In {({"ConstCode", "99", "V002"}), ({"Constituent", "K9", "V002"}), ({"IntroducerID", "C9", "V002 V048"}), ({"DOB", "2008-12-20", "V261"})}
+            arrRet = objScreen.FnKeyvaldtn("U1", FnCusXMLSet("NC", arrCase(0), arrCase(1)))
+            Assert.Equal("0", arrRet(0))
+            Assert.Equal(arrCase(2).Split(" "c), FnMsgNos(arrRet(1)))
+        Next
 
         arrRet = objScreen.FnChkExists("U1", FnCusXML("N", strCusID:="C1"))
         Assert.Equal("0", arrRet(0))

@@ -52,6 +52,9 @@ Public Class CustomerMasterTests
         Dim arrRet() As String = FnScreen().FnKeyvaldtn("U1", FnCusXML("NC", strDOB:="2010-01-01"))
         Assert.Equal("0", arrRet(0))
         Assert.Equal({"V261"}, FnMsgNos(arrRet(1)))
+        ' Born late in the year: 18 by year number on the business date, but 17 in completed years.
+        arrRet = FnScreen().FnKeyvaldtn("U1", FnCusXML("NC", strDOB:="2008-12-20"))
+        Assert.Equal({"V261"}, FnMsgNos(arrRet(1)))
     End Sub
 
     <Fact>

@@ -359,10 +359,8 @@ Public Class BL_CDSCRecon
                         ' constitution type; only "Individual" gets the age check.
                         ArrRetConst = objDAL.FuncConstTypeValidation(struniqueid, StrConstCode)
                         If ArrRetConst(1) = "Individual" Then
-                            ' DateDiff by year counts year boundaries only. A December birth and a
-                            ' January business date a year later give 1. The result can therefore
-                            ' be one more than the completed age.
-                            If DateDiff(DateInterval.Year, DOb1, BDte1) >= 125 Or DateDiff(DateInterval.Year, DOb1, BDte1) < 18 Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If DOb1.AddYears(125) <= BDte1 Or DOb1.AddYears(18) > BDte1 Then
                                 strTable = "CUS_tCusMst"
                                 strField = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "") 'msg gen

@@ -325,11 +325,8 @@ Public Class BL_CustomerMob_Upt
                         ' Element 1 of the DAL result holds the constitution type label. Only
                         ' "Individual" gets the age range check.
                         If strMsgConstCodeType(1) = "Individual" Then
-                            ' DateDiff by year counts calendar-year boundaries. Example: a birth
-                            ' in December and a business date in January 18 years later counts as
-                            ' 18 even though the customer is 17 and one month. The same counting
-                            ' applies to the upper limit of 125.
-                            If DateDiff(DateInterval.Year, strDOB, CurrDate) >= 125 Or DateDiff(DateInterval.Year, strDOB, CurrDate) < 18 Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If strDOB.AddYears(125) <= CurrDate Or strDOB.AddYears(18) > CurrDate Then
                                 strTblnm = "CUS_tCusMst"
                                 strcolnm = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")

@@ -311,10 +311,8 @@ Public Class ClsBL_Mastercreationforvendors
                         strintrucertype = dsxml.Tables("CUS_tCusMst").Rows(0)("ConstCode")
                         strIntruducer = objDAL.FuncConstTypeValidation(struniqueid, strintrucertype)
                         If strIntruducer(1) = "Individual" Then
-                            ' DateDiff by year counts calendar-year boundaries, so a December DOB
-                            ' against a January business date of the next year gives 1. The 18 and
-                            ' 125 limits are therefore boundary counts, not exact ages.
-                            If DateDiff(DateInterval.Year, introducerdob, todaysdate) >= 125 Or DateDiff(DateInterval.Year, introducerdob, todaysdate) < 18 Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If introducerdob.AddYears(125) <= todaysdate Or introducerdob.AddYears(18) > todaysdate Then
                                 strtable = "CUS_tCusMst"
                                 strcol = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")

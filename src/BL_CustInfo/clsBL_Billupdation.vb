@@ -12,6 +12,7 @@ Namespace BL_CustInfo
 Public Class clsBL_Billupdation
     Dim objErr As New FRW.TTErrorHandler.ErrorHandler
     Dim objDAL As New DAL_CustInfo.clsDAL_CustomerMaster
+    Dim objdalcom As New CUS.DAL.clsDAL_CusComFunctions
     Private P_CnStr As String
     Private _ScrXmlSchema As String
     Private P_strType As String
@@ -139,6 +140,7 @@ Public Class clsBL_Billupdation
                 strerrtable = "CUS_tCusMst"
                 strerrorfield = "ConstCode"
                 If strAccval <> "" Then
+                    strArr = objdalcom.FuncIsValidConstitution(struniqueid, strAccval)
                     If strArr(0) = "0" Then
                         strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -160,6 +162,7 @@ Public Class clsBL_Billupdation
                     strerrtable = "CUS_tShrAcctMst"
                     strerrorfield = "Constituent"
                     If strAccval <> "" Then
+                        strArr = objdalcom.FuncIsValidConstituent(struniqueid, strAccval)
                         If strArr(0) = "0" Then
                             strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -200,6 +203,7 @@ Public Class clsBL_Billupdation
                 strerrtable = "CUS_tCusMst"
                 strerrorfield = "IntroducerID"
                 If strAccval <> "" Then
+                    strArr = objdalcom.FuncIsValidCusID(struniqueid, strAccval)
                     If strArr(0) = "0" Then
                         strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -303,11 +307,8 @@ Public Class clsBL_Billupdation
                         ' gets the age limits below, and other categories get no age check.
                         ctypevalid = objDAL.FuncConstTypeValidation(struniqueid, Chcktype)
                         If ctypevalid(1) = "Individual" Then
-                            ' DateDiff in years counts only year boundaries, so the age is the
-                            ' difference of calendar years. Born in December, a business date in
-                            ' January of the next year already counts as one. The accepted range
-                            ' is 18 to 124.
-                            If DateDiff(DateInterval.Year, dob, busnsdt) >= 125 Or DateDiff(DateInterval.Year, dob, busnsdt) < 18 Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If dob.AddYears(125) <= busnsdt Or dob.AddYears(18) > busnsdt Then
                                 strerrtable = "CUS_tCusMst"
                                 strerrorfield = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"))

@@ -21,6 +21,7 @@ Public Class clsBL_BrMaster
 
     Private objErr As New ErrorHandler
     Private objDAL As New clsDAL_CustomerMaster
+    Private objdalcom As New CUS.DAL.clsDAL_CusComFunctions
     Private P_CnStr As String
     Public Property ScrXmlSchema() As String
     Private P_strType As String
@@ -129,6 +130,7 @@ Public Class clsBL_BrMaster
                 strcol = "ConstCode"
                 If Not strval = "" Then
 
+                    strmsg = objdalcom.FuncIsValidConstitution(struniqueid, strval)
                     If strmsg(0) = "0" Then
                         strCaption = clsXMLMessage.FnReadCaption(Me.ScrXmlCaption, strtablename, strcol)
                         strMsgtxt = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -151,6 +153,7 @@ Public Class clsBL_BrMaster
                     strtablename = "CUS_tShrAcctMst"
                     strcol = "Constituent"
                     If Not strval = "" Then
+                        strmsg = objdalcom.FuncIsValidConstituent(struniqueid, strval)
                         If strmsg(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(Me.ScrXmlCaption, strtablename, strcol)
                             strMsgtxt = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -187,6 +190,7 @@ Public Class clsBL_BrMaster
                 strtablename = "CUS_tCusMst"
                 strcol = "IntroducerID"
                 If Not strval = "" Then
+                    strmsg = objdalcom.FuncIsValidCusID(struniqueid, strval)
                     If strmsg(0) = "0" Then
                         strCaption = clsXMLMessage.FnReadCaption(Me.ScrXmlCaption, strtablename, strcol)
                         strMsgtxt = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -280,11 +284,8 @@ Public Class clsBL_BrMaster
                         ' and element 1 holds the type name.
                         strConstType = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
                         If strConstType(1) = "Individual" Then
-                            ' For "Individual", DateDiff by year counts calendar-year boundaries
-                            ' only, so the birthday inside the year is ignored. Year differences
-                            ' from 18 to 124 pass. Someone born late in a year is treated as 18
-                            ' from the start of the year they turn 18.
-                            If DateDiff(DateInterval.Year, dtDOB, dtBusinessDt) >= 125 Or DateDiff(DateInterval.Year, dtDOB, dtBusinessDt) < 18 Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If dtDOB.AddYears(125) <= dtBusinessDt Or dtDOB.AddYears(18) > dtBusinessDt Then
                                 strtablename = "CUS_tCusMst"
                                 strcol = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"))

@@ -339,11 +339,8 @@ Namespace BL_CustInfo
                             strConstcode_value = objDAL.FuncConstTypeValidation(struniqueid, strConstcode)
 
                             If strConstcode_value(1) = "Individual" Then
-                                ' DateDiff by year compares only the year numbers. Someone born in
-                                ' December who is checked in January eighteen calendar years later
-                                ' scores 18 while aged 17 years and one month, and passes.
-                                ' Accepted scores run from 18 to 124.
-                                If DateDiff(DateInterval.Year, Indiv_DOB, BusDate) >= 125 Or DateDiff(DateInterval.Year, Indiv_DOB, BusDate) < 18 Then
+                                ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                                If Indiv_DOB.AddYears(125) <= BusDate Or Indiv_DOB.AddYears(18) > BusDate Then
                                     strTable = "CUS_tCusMst"
                                     strControl = "DOB"
                                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")

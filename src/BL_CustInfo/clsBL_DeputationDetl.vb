@@ -18,6 +18,7 @@ Public Class clsBL_DeputationDetl
 
     Private objErr As New TTErrorHandler.ErrorHandler
     Private objDAL As New clsDAL_TransferDetl
+    Private objdalcom As New CUS.DAL.clsDAL_CusComFunctions
     Dim P_CnStr As String
     Private _ScrXmlSchema As String
     Dim P_strType As String
@@ -160,6 +161,7 @@ Public Class clsBL_DeputationDetl
                 strTableName = "CUS_tCusMst"
                 strKeyFieldName = "ConstCode"
                 If (strkeyvalue1 <> "") Then
+                    Result = objdalcom.FuncIsValidConstitution(struniqueid, strkeyvalue1)
                     If (Result(0) = "0") Then
                         StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -184,6 +186,7 @@ Public Class clsBL_DeputationDetl
                     strTableName = "CUS_tShrAcctMst"
                     strKeyFieldName = "Constituent"
                     If (strkeyvalue1 <> "") Then
+                        Result = objdalcom.FuncIsValidConstituent(struniqueid, strkeyvalue1)
                         If (Result(0) = "0") Then
                             StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -230,6 +233,7 @@ Public Class clsBL_DeputationDetl
                 strTableName = "CUS_tCusMst"
                 strKeyFieldName = "IntroducerID"
                 If (strkeyvalue1 <> "") Then
+                    Result = objdalcom.FuncIsValidCusID(struniqueid, strkeyvalue1)
                     If (Result(0) = "0") Then
                         StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -352,10 +356,8 @@ Public Class clsBL_DeputationDetl
                         AssoCode = objDAL.FuncConstTypeValidation(struniqueid, CustomerType)
 
                         If AssoCode(1) = "Individual" Then
-                            ' DateDiff by year counts calendar-year boundaries, so someone born on
-                            ' 31 December is one year old on 1 January. The rule fails below 18 or
-                            ' at 125 and above.
-                            If DateDiff(DateInterval.Year, DOB, ProcDate) >= 125 Or DateDiff(DateInterval.Year, DOB, ProcDate) < 18 Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If DOB.AddYears(125) <= ProcDate Or DOB.AddYears(18) > ProcDate Then
 
                                 strTableName = "CUS_tCusMst"
                                 strKeyFieldName = "DOB"

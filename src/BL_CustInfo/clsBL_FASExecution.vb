@@ -14,6 +14,7 @@ Namespace BL_CustInfo
 Public Class clsBL_FASExecution
     Dim objErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
     Dim objDAL As New clsDAL_CustomerMaster
+    Dim objdalcom As New CUS.DAL.clsDAL_CusComFunctions
     Dim P_CnStr As String
     Dim _ScrXmlSchema As String
     Private P_strType As String
@@ -111,9 +112,8 @@ Public Class clsBL_FASExecution
                 strValue = dstxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                 strTbNam = "CUS_tCusMst"
                 strColNam = "ConstCode"
-                ' No lookup is made for ConstCode here. V002 is raised only if strMessage(0) is
-                ' already "0" from earlier steps.
                 If strValue <> "" Then
+                    strMessage = objdalcom.FuncIsValidConstitution(struniqueid, strValue)
                     If strMessage(0) = "0" Then
                         Dim paramarra As String
                         strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
@@ -137,6 +137,7 @@ Public Class clsBL_FASExecution
                     strTbNam = "CUS_tShrAcctMst"
                     strColNam = "Constituent"
                     If strValue <> "" Then
+                        strMessage = objdalcom.FuncIsValidConstituent(struniqueid, strValue)
                         If strMessage(0) = "0" Then
                             Dim paramarra As String
                             strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
@@ -180,6 +181,7 @@ Public Class clsBL_FASExecution
                 strTbNam = "CUS_tCusMst"
                 strColNam = "IntroducerID"
                 If strValue <> "" Then
+                    strMessage = objdalcom.FuncIsValidCusID(struniqueid, strValue)
                     If strMessage(0) = "0" Then
                         Dim paramarra As String
                         strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
@@ -274,10 +276,8 @@ Public Class clsBL_FASExecution
                         constcode = dstxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                         constype = objDAL.FuncConstTypeValidation(struniqueid, constcode)
                         If constype(1) = "Individual" Then
-                            ' DateDiff by year compares only the year parts. A DOB in year Y
-                            ' against a business date in Y+18 gives 18 whatever the month. Valid
-                            ' ages are therefore 18 to 124 by year count.
-                            If (DateDiff(DateInterval.Year, SysDate, BusiDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) >= 125) Or (DateDiff(DateInterval.Year, SysDate, BusiDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) < 18) Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If (SysDate.AddYears(125) <= BusiDate) Or (SysDate.AddYears(18) > BusiDate) Then
                                 strTbNam = "CUS_tCusMst"
                                 strColNam = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")

@@ -14,6 +14,7 @@ Namespace BL_CustInfo
 Public Class clsBL_HouseLoan
     Dim objErr As New ErrorHandler
     Dim objDAL As New clsDAL_CustomerMaster
+    Dim objdalcom As New CUS.DAL.clsDAL_CusComFunctions
     Dim P_CnStr As String
     Dim _ScrXmlSchema As String
     Dim P_strType As String
@@ -147,6 +148,7 @@ Public Class clsBL_HouseLoan
                 tblName = "CUS_tCusMst"
                 colName = "ConstCode"
                 If strCusID <> "" Then
+                    ErrArray = objdalcom.FuncIsValidConstitution(struniqueid, strCusID)
                     If ErrArray(0) = "0" Then
                         strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                         strErrorString = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -165,6 +167,7 @@ Public Class clsBL_HouseLoan
                     tblName = "CUS_tShrAcctMst"
                     colName = "Constituent"
                     If strCusID <> "" Then
+                        ErrArray = objdalcom.FuncIsValidConstituent(struniqueid, strCusID)
                         If ErrArray(0) = "0" Then
                             strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                             strErrorString = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -182,8 +185,6 @@ Public Class clsBL_HouseLoan
                     tblName = "CUS_tShrAcctMst"
                     colName = "PrdID"
                     If strCusID <> "" Then
-                        ' ErrArray is replaced by the DAL result here, so later checks that test
-                        ' ErrArray(0) see this product result.
                         ErrArray = objDAL.FuncIsValidProduct(struniqueid, strCusID)
                         If ErrArray(0) = "0" Then
                             strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
@@ -202,6 +203,7 @@ Public Class clsBL_HouseLoan
                 tblName = "CUS_tCusMst"
                 colName = "IntroducerID"
                 If strCusID <> "" Then
+                    ErrArray = objdalcom.FuncIsValidCusID(struniqueid, strCusID)
                     If ErrArray(0) = "0" Then
                         strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                         strErrorString = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -294,10 +296,8 @@ Public Class clsBL_HouseLoan
                         ' types get the 18 to 124 age range.
                         strErrmsgArr = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
                         If strErrmsgArr(1) = "Individual" Then
-                            ' DateDiff by year counts calendar-year boundaries only. A DOB in
-                            ' December against a business date in January 18 calendar years later
-                            ' gives 18.
-                            If DateDiff(DateInterval.Year, dtIntroDt, dtBusDt) >= 125 Or DateDiff(DateInterval.Year, dtIntroDt, dtBusDt) < 18 Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If dtIntroDt.AddYears(125) <= dtBusDt Or dtIntroDt.AddYears(18) > dtBusDt Then
                                 tblName = "CUS_tCusMst"
                                 colName = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")

@@ -13,6 +13,7 @@ Public Class clsBL_LoanMaster
 
     Dim objErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
     Dim objDAL As New clsDAL_CustomerMaster
+    Dim objdalcom As New CUS.DAL.clsDAL_CusComFunctions
 
     Dim P_CnStr As String
     Dim _ScrXmlSchema As String
@@ -133,8 +134,7 @@ Public Class clsBL_LoanMaster
                 strKeyTable = "CUS_tCusMst"
                 strCtrlName = "ConstCode"
                 If strKeyValue <> "" Then
-                    ' No DAL call on this path has filled arrRetString(0) yet. The test reads
-                    ' whatever the array holds at this point.
+                    arrRetString = objdalcom.FuncIsValidConstitution(struniqueid, strKeyValue)
                     If arrRetString(0) = "0" Then
                         strCtrlCaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strKeyTable, strCtrlName)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -160,6 +160,7 @@ Public Class clsBL_LoanMaster
                     strCtrlName = "Constituent"
 
                     If strKeyValue <> "" Then
+                        arrRetString = objdalcom.FuncIsValidConstituent(struniqueid, strKeyValue)
                         If arrRetString(0) = "0" Then
                             strCtrlCaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strKeyTable, strCtrlName)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -179,8 +180,6 @@ Public Class clsBL_LoanMaster
                     strKeyTable = "CUS_tShrAcctMst"
                     strCtrlName = "PrdID"
                     If strKeyValue <> "" Then
-                        ' arrRetString is reused, so later tests of arrRetString(0) read the
-                        ' status this call leaves behind.
                         arrRetString = objDAL.FuncIsValidProduct(struniqueid, strKeyValue)
                         If arrRetString(0) = "0" Then
                             strCtrlCaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strKeyTable, strCtrlName)
@@ -205,6 +204,7 @@ Public Class clsBL_LoanMaster
                 strKeyTable = "CUS_tCusMst"
                 strCtrlName = "IntroducerID"
                 If strKeyValue <> "" Then
+                    arrRetString = objdalcom.FuncIsValidCusID(struniqueid, strKeyValue)
                     If arrRetString(0) = "0" Then
                         strCtrlCaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strKeyTable, strCtrlName)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -301,10 +301,8 @@ Public Class clsBL_LoanMaster
                         ' The age range is enforced only when the constitution code resolves to
                         ' "Individual".
                         If (arrConstTypeValidation(1) = "Individual") Then
-                            ' DateDiff by year counts calendar-year boundaries only. Someone born
-                            ' on the last day of a year counts as 1 on the next day, so the 18 to
-                            ' 124 range is by year number, not exact age.
-                            If (DateDiff(DateInterval.Year, dtBirth, dtLoginDt) >= 125) Or (DateDiff(DateInterval.Year, dtBirth, dtLoginDt) < 18) Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If (dtBirth.AddYears(125) <= dtLoginDt) Or (dtBirth.AddYears(18) > dtLoginDt) Then
                                 strKeyTable = "CUS_tCusMst"
                                 strCtrlName = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"))

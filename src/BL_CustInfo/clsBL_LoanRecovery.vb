@@ -14,6 +14,7 @@ Public Class clsBL_LoanRecovery
     '''This Object Intialisation
     Dim objErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
     Dim objDAL As New DAL_CustInfo.clsDAL_CustomerMaster
+    Dim objdalcom As New CUS.DAL.clsDAL_CusComFunctions
     '***************************************
     '****** Description:Declaration of ConnectionString and Gentable
     Dim P_CnStr As String
@@ -139,6 +140,7 @@ Public Class clsBL_LoanRecovery
                 strkeycol = "ConstCode"
 
                 If strkeyvalue <> "" Then
+                    strMsg = objdalcom.FuncIsValidConstitution(struniqueid, strkeyvalue)
                     If strMsg(0) = "0" Then
                         strfldcapt = objxml.FnReadCaption(_ScrXmlCaption, strkeyfield, strkeycol)
                         strerror = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -162,6 +164,7 @@ Public Class clsBL_LoanRecovery
                     strkeycol = "Constituent"
 
                     If strkeyvalue <> "" Then
+                        strMsg = objdalcom.FuncIsValidConstituent(struniqueid, strkeyvalue)
                         If strMsg(0) = "0" Then
                             strfldcapt = objxml.FnReadCaption(_ScrXmlCaption, strkeyfield, strkeycol)
                             strerror = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -182,8 +185,6 @@ Public Class clsBL_LoanRecovery
                     strkeycol = "PrdID"
 
                     If strkeyvalue <> "" Then
-                        ' strMsg is replaced again here, so the product lookup result carries into
-                        ' the introducer test below.
                         strMsg = objDAL.FuncIsValidProduct(struniqueid, strkeyvalue)
                         If strMsg(0) = "0" Then
                             strfldcapt = objxml.FnReadCaption(_ScrXmlCaption, strkeyfield, strkeycol)
@@ -206,6 +207,7 @@ Public Class clsBL_LoanRecovery
                 strkeycol = "IntroducerID"
 
                 If strkeyvalue <> "" Then
+                    strMsg = objdalcom.FuncIsValidCusID(struniqueid, strkeyvalue)
                     If strMsg(0) = "0" Then
                         strfldcapt = objxml.FnReadCaption(_ScrXmlCaption, strkeyfield, strkeycol)
                         strerror = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -300,10 +302,8 @@ Public Class clsBL_LoanRecovery
                         StrConstId = ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                         ArrtIdTypeid = objDAL.FuncConstTypeValidation(struniqueid, StrConstId)
                         If ArrtIdTypeid(1) = "Individual" Then
-                            ' DateDiff by year counts year boundaries only. Someone whose 18th
-                            ' birthday falls later in the business year already gives 18. The
-                            ' accepted range is a year difference of 18 through 124.
-                            If (DateDiff(DateInterval.Year, DOB, BusinessDate) >= 125) Or (DateDiff(DateInterval.Year, DOB, BusinessDate) < 18) Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If (DOB.AddYears(125) <= BusinessDate) Or (DOB.AddYears(18) > BusinessDate) Then
                                 strkeyfield = "CUS_tCusMst"
                                 strkeycol = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")

@@ -20,6 +20,7 @@ Namespace BL_CustInfo
 #Region "Data members Declaration for Error handling"
         Dim objErr As New ErrorHandler
         Dim objDAL As New DAL_CustInfo.clsDAL_PayMst
+        Dim objdalcom As New CUS.DAL.clsDAL_CusComFunctions
         Dim P_CnStr As String
         Dim _ScrXmlSchema As String
 #End Region
@@ -157,8 +158,7 @@ Namespace BL_CustInfo
                     tbl = "CUS_tCusMst"
                     ctrl = "ConstCode"
                     If BaseBrID <> "" Then
-                        ' ErrorCode(0) holds whatever the last DAL call left. No lookup is made
-                        ' for this field in this method.
+                        ErrorCode = objdalcom.FuncIsValidConstitution(struniqueid, BaseBrID)
                         If ErrorCode(0) = "0" Then
 
                             values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
@@ -181,6 +181,7 @@ Namespace BL_CustInfo
                         tbl = "CUS_tShrAcctMst"
                         ctrl = "Constituent"
                         If BaseBrID <> "" Then
+                            ErrorCode = objdalcom.FuncIsValidConstituent(struniqueid, BaseBrID)
                             If ErrorCode(0) = "0" Then
                                 values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
                                 ret = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -230,6 +231,7 @@ Namespace BL_CustInfo
                     tbl = "CUS_tCusMst"
                     ctrl = "IntroducerID"
                     If BaseBrID <> "" Then
+                        ErrorCode = objdalcom.FuncIsValidCusID(struniqueid, BaseBrID)
                         If ErrorCode(0) = "0" Then
 
                             values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
@@ -335,11 +337,8 @@ Namespace BL_CustInfo
                             ' compared as the exact text "Individual".
                             retconst = objDAL.FuncConstTypeValidation(struniqueid, ConstType)
                             If retconst(1) = "Individual" Then
-                                ' DateDiff by year counts calendar-year boundaries only. With the
-                                ' DOB on 31 December, the business date on 1 January eighteen year
-                                ' changes later already gives 18. Ages below 18 or from 125 up
-                                ' raise V261.
-                                If DateDiff(DateInterval.Year, CustDOB, BusDate) >= 125 Or DateDiff(DateInterval.Year, CustDOB, BusDate) < 18 Then
+                                ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                                If CustDOB.AddYears(125) <= BusDate Or CustDOB.AddYears(18) > BusDate Then
                                     tbl = "CUS_tCusMst"
                                     ctrl = "DOB"
                                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")

@@ -15,6 +15,7 @@ Namespace BL_CustInfo
     Public Class clsBL_PayProcess
         Private objErr As New THEMEPROCBSFRW.FRW.TTErrorHandler.ErrorHandler
         Private objDAL As New WELNONO.DAL_CustInfo.clsDAL_CustomerMaster
+        Private objdalcom As New CUS.DAL.clsDAL_CusComFunctions
         Private P_CnStr As String
         Private _ScrXmlSchema As String
         Private P_strType As String
@@ -157,6 +158,7 @@ Namespace BL_CustInfo
                     strkeyfldname = "CUS_tCusMst"
                     stroper = "ConstCode"
                     If strregstrvalue <> "" Then
+                        strresult = objdalcom.FuncIsValidConstitution(struniqueid, strregstrvalue)
                         If strresult(0) = "0" Then
                             strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
                             strregendvalue = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -182,6 +184,7 @@ Namespace BL_CustInfo
                         strkeyfldname = "CUS_tShrAcctMst"
                         stroper = "Constituent"
                         If strregstrvalue <> "" Then
+                            strresult = objdalcom.FuncIsValidConstituent(struniqueid, strregstrvalue)
                             If strresult(0) = "0" Then
                                 strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
                                 strregendvalue = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -232,6 +235,7 @@ Namespace BL_CustInfo
                     strkeyfldname = "CUS_tCusMst"
                     stroper = "IntroducerID"
                     If strregstrvalue <> "" Then
+                        strresult = objdalcom.FuncIsValidCusID(struniqueid, strregstrvalue)
                         If strresult(0) = "0" Then
                             strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
                             strregendvalue = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -367,12 +371,8 @@ Namespace BL_CustInfo
 
                             If strtypearray(1) = "Individual" Then
 
-                                ' Individuals pass only when the year difference is from 18 to
-                                ' 124. DateDiff by year counts calendar year boundaries only. For
-                                ' example, a December birth checked in January eighteen years
-                                ' later gives 18, although the customer is 17 years and one month
-                                ' old.
-                                If DateDiff(DateInterval.Year, ObjValueFile, ObjValueCurDate) >= 125 Or DateDiff(DateInterval.Year, ObjValueFile, ObjValueCurDate) < 18 Then
+                                ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                                If ObjValueFile.AddYears(125) <= ObjValueCurDate Or ObjValueFile.AddYears(18) > ObjValueCurDate Then
                                     strkeyfldname = "CUS_tCusMst"
                                     stroper = "DOB"
                                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")

@@ -18,6 +18,7 @@ Namespace BL_CustInfo
     Public Class clsBL_SuplBillupdation
         Dim objErr As New THEMEPROCBSFRW.FRW.TTErrorHandler.ErrorHandler
         Dim objDAL As New clsDAL_CustomerMaster
+        Dim objdalcom As New CUS.DAL.clsDAL_CusComFunctions
         Dim P_CnStr As String
         Private _ScrXmlSchema As String
         Dim P_strType As String
@@ -140,6 +141,7 @@ Namespace BL_CustInfo
                     ColName1 = "ConstCode"
 
                     If BRId1 <> "" Then
+                        ArrValidate = objdalcom.FuncIsValidConstitution(struniqueid, BRId1)
                         If ArrValidate(0) = "0" Then
                             MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
                             errNo1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -165,6 +167,7 @@ Namespace BL_CustInfo
                         ColName1 = "Constituent"
 
                         If BRId1 <> "" Then
+                            ArrValidate = objdalcom.FuncIsValidConstituent(struniqueid, BRId1)
                             If ArrValidate(0) = "0" Then
                                 MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
                                 errNo1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -184,8 +187,6 @@ Namespace BL_CustInfo
                         ColName1 = "PrdID"
 
                         If BRId1 <> "" Then
-                            ' ArrValidate is replaced here by the product lookup result, so later
-                            ' checks that read ArrValidate(0) see this outcome.
                             ArrValidate = objDAL.FuncIsValidProduct(struniqueid, BRId1)
                             If ArrValidate(0) = "0" Then
                                 MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
@@ -210,6 +211,7 @@ Namespace BL_CustInfo
 
                     If BRId1 <> "" Then
 
+                        ArrValidate = objdalcom.FuncIsValidCusID(struniqueid, BRId1)
                         If ArrValidate(0) = "0" Then
                             MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
                             errNo1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -306,12 +308,9 @@ Namespace BL_CustInfo
                             Dim ConstCode As String
                             ConstCode = ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                             ArrConst = objDAL.FuncConstTypeValidation(struniqueid, ConstCode)
-                            ' For "Individual" constitutions, V261 is raised when the year
-                            ' difference is under 18 or is 125 or more. DateDiff by year counts
-                            ' only year boundaries, so someone born in December and checked in
-                            ' January eighteen years later counts as 18.
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
                             If ArrConst(1) = "Individual" Then
-                                If DateDiff(DateInterval.Year, DOB, BusinessDate) >= 125 Or DateDiff(DateInterval.Year, DOB, BusinessDate) < 18 Then
+                                If DOB.AddYears(125) <= BusinessDate Or DOB.AddYears(18) > BusinessDate Then
                                     TbName1 = "CUS_tCusMst"
                                     ColName1 = "DOB"
                                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"))

@@ -14,6 +14,7 @@ Namespace BL_CustInfo
 Public Class clsBL_Supplementary
     Dim objErr As New ErrorHandler
     Dim objDAL As New clsDAL_CustomerMaster
+    Dim objdalcom As New CUS.DAL.clsDAL_CusComFunctions
     Dim P_CnStr As String
     Private _ScrXmlCaption As String
     Dim _ScrXmlSchema As String
@@ -140,6 +141,7 @@ Public Class clsBL_Supplementary
                 lstrTable = "CUS_tCusMst"
                 lstrColumn = "ConstCode"
                 If lstrConstituent <> "" Then
+                    arrError = objdalcom.FuncIsValidConstitution(struniqueid, lstrConstituent)
                     If arrError(0) = "0" Then
                         lstrCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, lstrTable, lstrColumn)
                         lstrMessage = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -163,6 +165,7 @@ Public Class clsBL_Supplementary
                     lstrTable = "CUS_tShrAcctMst"
                     lstrColumn = "Constituent"
                     If lstrConstituent <> "" Then
+                        arrError = objdalcom.FuncIsValidConstituent(struniqueid, lstrConstituent)
                         If arrError(0) = "0" Then
                             lstrCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, lstrTable, lstrColumn)
                             lstrMessage = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -204,6 +207,7 @@ Public Class clsBL_Supplementary
                 lstrTable = "CUS_tCusMst"
                 lstrColumn = "IntroducerID"
                 If lstrConstituent <> "" Then
+                    arrError = objdalcom.FuncIsValidCusID(struniqueid, lstrConstituent)
                     If arrError(0) = "0" Then
                         lstrCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, lstrTable, lstrColumn)
                         lstrMessage = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -304,10 +308,8 @@ Public Class clsBL_Supplementary
                         ' Element 1 of the result names the constitution type; only "Individual"
                         ' gets the 18 to 124 year range check.
                         If strError(1) = "Individual" Then
-                            ' DateDiff by year counts calendar-year boundaries, not birthdays.
-                            ' Someone born in December and checked in January eighteen years later
-                            ' gives 18 and passes. Any value from 18 to 124 is accepted.
-                            If DateDiff(DateInterval.Year, lstrDOB, lstrBusnsDate) >= 125 Or DateDiff(DateInterval.Year, lstrDOB, lstrBusnsDate) < 18 Then
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If lstrDOB.AddYears(125) <= lstrBusnsDate Or lstrDOB.AddYears(18) > lstrBusnsDate Then
                                 lstrTable = "CUS_tCusMst"
                                 lstrColumn = "DOB"
                                 lstrMessage = ObjTTdll.FNReadResource("V261", strlang, "MSG")

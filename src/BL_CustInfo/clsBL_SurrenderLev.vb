@@ -9,6 +9,7 @@ Namespace BL_CustInfo
 Public Class clsBL_SurrenderLev
     Dim objErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
     Dim objDAL As New WELNONO.DAL_CustInfo.clsDAL_CustomerMaster
+    Dim objdalcom As New CUS.DAL.clsDAL_CusComFunctions
     Dim P_CnStr As String
     Dim _ScrXmlSchema As String
     Dim P_strType As String
@@ -115,6 +116,7 @@ Public Class clsBL_SurrenderLev
                 strTable = "CUS_tCusMst"
                 strField = "ConstCode"
                 If strBrID <> "" Then
+                    arrError = objdalcom.FuncIsValidConstitution(struniqueid, strBrID)
                     If arrError(0) = "0" Then
                         strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                         strVal = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -136,6 +138,7 @@ Public Class clsBL_SurrenderLev
                     strTable = "CUS_tShrAcctMst"
                     strField = "Constituent"
                     If strBrID <> "" Then
+                        arrError = objdalcom.FuncIsValidConstituent(struniqueid, strBrID)
                         If arrError(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             strVal = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -155,8 +158,6 @@ Public Class clsBL_SurrenderLev
                     strTable = "CUS_tShrAcctMst"
                     strField = "PrdID"
                     If strBrID <> "" Then
-                        ' Replaces arrError with the product lookup result. Later checks of
-                        ' arrError(0) in this method read this result.
                         arrError = objDAL.FuncIsValidProduct(struniqueid, strBrID)
                         If arrError(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
@@ -177,6 +178,7 @@ Public Class clsBL_SurrenderLev
                 strTable = "CUS_tCusMst"
                 strField = "IntroducerID"
                 If strBrID <> "" Then
+                    arrError = objdalcom.FuncIsValidCusID(struniqueid, strBrID)
                     If arrError(0) = "0" Then
                         strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                         strVal = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -269,10 +271,8 @@ Public Class clsBL_SurrenderLev
                         ' applies only when it is "Individual".
                         arrConst = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
                         If arrConst(1) = "Individual" Then
-                            ' DateDiff by year counts calendar-year boundaries only. Someone born
-                            ' late in a year therefore counts one year older before their
-                            ' birthday.
-                            If DateDiff(DateInterval.Year, DOB, BusnsDate) >= 125 Or DateDiff(DateInterval.Year, DOB, BusnsDate) < 18 Then  ' Date of Birth (age should not be < 18 or >= 125)
+                            ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                            If DOB.AddYears(125) <= BusnsDate Or DOB.AddYears(18) > BusnsDate Then  ' Date of Birth (age should not be < 18 or >= 125)
                                 strTable = "CUS_tCusMst"
                                 strField = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")

@@ -18,6 +18,7 @@ Namespace BL_CustInfo
 
         ' Data-Access Object, to interact with the Data Layer
         Dim objDAL As New clsDAL_TransferDetl()
+        Dim objdalcom As New CUS.DAL.clsDAL_CusComFunctions
 
         ' Variables that hold the connection
         Dim P_CnStr As String
@@ -205,6 +206,7 @@ Namespace BL_CustInfo
                     '******check constitution existence *****
                     If strBrId <> "" Then
 
+                        errormessage = objdalcom.FuncIsValidConstitution(struniqueid, strBrId)
                         If errormessage(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
 
@@ -231,6 +233,7 @@ Namespace BL_CustInfo
                         TblNm_Error = "CUS_tShrAcctMst"
                         ColNm = "Constituent"
                         If strBrId <> "" Then
+                            errormessage = objdalcom.FuncIsValidConstituent(struniqueid, strBrId)
                             If errormessage(0) = "0" Then
                                 strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
                                 strmsg_ = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -276,6 +279,7 @@ Namespace BL_CustInfo
                     ColNm = "IntroducerID"
 
                     If strBrId <> "" Then
+                        errormessage = objdalcom.FuncIsValidCusID(struniqueid, strBrId)
                         If errormessage(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
                             strmsg_ = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -395,10 +399,8 @@ Namespace BL_CustInfo
                             strConstDetails = objDAL.FuncConstTypeValidation(struniqueid, strconstitution)
 
                             If strConstDetails(1) = "Individual" Then
-                                ' DateDiff by year counts calendar-year boundaries, so a DOB late
-                                ' in a year and a business date early in a later year count as a
-                                ' full year. The accepted range is 18 to 124 counted years.
-                                If DateDiff(DateInterval.Year, dtMemDOB, dtAppnDate) >= 125 Or DateDiff(DateInterval.Year, dtMemDOB, dtAppnDate) < 18 Then
+                                ' Age in completed years at the business date: under 18, or 125 and over, fails.
+                                If dtMemDOB.AddYears(125) <= dtAppnDate Or dtMemDOB.AddYears(18) > dtAppnDate Then
                                     TblNm_Error = "CUS_tCusMst"
                                     ColNm = "DOB"
                                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
