@@ -42,6 +42,7 @@ Public Class BL_ScheduleArrive
     ByVal LowerAmt As Double, ByVal HigherAmt As Double) As String()
         Try
             dsOM = New DataSet
+            StrLclRet(0) = "-1"
 
             ' Parsed without a schema. The XML only supplies ColnEntVar and dsOM for rebuilding
             ' the response, while the dates and amounts come from the parameters.
@@ -74,7 +75,7 @@ Public Class BL_ScheduleArrive
                 End If
             End If
 
-            ' Any status other than "0" becomes "-1", so callers only ever see these two values.
+            ' The status starts at "-1" on each call and any failed check sets "0".
             If StrLclRet(0) = "0" Then
                 StrLclRet(0) = "0"
             Else
