@@ -58,4 +58,10 @@ Public Class StatusOnlyScreenTests
     Public Sub BL_RefinanceMst_ClaimExcessParsedMessagePasses()
         Assert.Equal("-1", New BL_RefinanceMst_ClaimExcess().FnRecValdtn("U1", FnScreenXML("<TBLCONTROL><BrID>001</BrID><AcctID>L1</AcctID></TBLCONTROL>"))(0))
     End Sub
+
+    <Fact>
+    Public Sub RefinanceScreensThrowOnAMalformedMessage()
+        Assert.ThrowsAny(Of Exception)(Function() New BL_RefinanceMst().FnRecValdtn("U1", "<SCREEN>"))
+        Assert.ThrowsAny(Of Exception)(Function() New BL_RefinanceMst_ClaimExcess().FnRecValdtn("U1", "<SCREEN>"))
+    End Sub
 End Class

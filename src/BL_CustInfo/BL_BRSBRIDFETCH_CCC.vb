@@ -85,6 +85,7 @@ Namespace BL_Custinfo
                 FnRecValdtn = StrRet
             Catch ex As Exception
                 strErrDesc = Err.Description
+                Throw
             End Try
         End Function
 #End Region

@@ -79,6 +79,7 @@ Public Class BL_Cersai_Bulk
 
         Catch ex As Exception
             Dim strerr As String = Err.Description
+            Throw
         End Try
     End Function
     Public Property ScrXmlSchema() As String

@@ -66,6 +66,7 @@ Public Class BL_Collection
         Catch ex As Exception
             Dim strerrmsg As String
             strerrmsg = Err.Description
+            Throw
         End Try
     End Function
     ''' <summary>
