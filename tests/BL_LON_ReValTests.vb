@@ -26,4 +26,13 @@ Public Class BL_LON_ReValTests
         Assert.Equal("-1", objScreen.FnRecValdtn("U1", FnXML("L2"))(0))
         Assert.Equal("1", objScreen.FnRecValdtn_view("U1", FnXML("L2"))(0))
     End Sub
+
+    <Fact>
+    Public Sub EachCheckThrowsWithoutTheERTTable()
+        Dim strXML As String = FnScreenXML("<TBLCONTROL><BrID>001</BrID></TBLCONTROL>")
+        Dim objScreen As New BL_LON_ReVal
+        Assert.ThrowsAny(Of Exception)(Function() objScreen.FnRecValdtn("U1", strXML))
+        Assert.ThrowsAny(Of Exception)(Function() objScreen.FnRecValdtn_view("U1", strXML))
+        Assert.ThrowsAny(Of Exception)(Function() objScreen.FnRecValdtn1("U1", strXML))
+    End Sub
 End Class

@@ -30,6 +30,13 @@ Public Class BL_LinkletterTests
     End Sub
 
     <Fact>
+    Public Sub KnownBranchAndCustomerPassAfterAFailedCall()
+        Dim objScreen As BL_Linkletter = FnScreen()
+        Assert.Equal("0", objScreen.FnKeyvaldtn("U1", FnXML("009", "C9", "SIGN"))(0))
+        Assert.Equal("-1", objScreen.FnKeyvaldtn("U1", FnXML("001", "C1", "SIGN"))(0))
+    End Sub
+
+    <Fact>
     Public Sub StoredImageReturnsItsPathWithV025()
         Dim arrRet() As String = FnScreen().FnImgExists("U1", FnXML("001", "C1", "SIGN"))
         Assert.Equal("-1", arrRet(0))

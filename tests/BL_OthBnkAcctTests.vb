@@ -13,9 +13,14 @@ Public Class BL_OthBnkAcctTests
         Dim arrRet() As String = objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tOthBnkAcct", "C9"))
         Assert.Equal("0", arrRet(0))
         Assert.Contains("Customer is not valid.", arrRet(1))
-        Assert.Equal("-1", New BL_OthBnkAcct().FnRecValdtn("U1", FnDetailXML("CUS_tOthBnkAcct", "C1"))(0))
+        Assert.Equal("-1", objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tOthBnkAcct", "C1"))(0))
         FnAddRow("CUS_tOthBnkAcct", "BrID", "001", "CusID", "C1")
         Assert.Equal("1", New BL_OthBnkAcct().FnRecValdtn("U1", FnDetailXML("CUS_tOthBnkAcct", "C1"))(0))
+    End Sub
+
+    <Fact>
+    Public Sub MissingRecordTableThrows()
+        Assert.ThrowsAny(Of Exception)(Function() FnScreen().FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", "C1")))
     End Sub
 
     <Fact>

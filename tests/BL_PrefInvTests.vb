@@ -14,9 +14,14 @@ Public Class BL_PrefInvTests
         Dim arrRet() As String = objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tMemPrefInvestments", "C9"))
         Assert.Equal("0", arrRet(0))
         Assert.Contains("Customer is not valid.", arrRet(1))
-        Assert.Equal("-1", New BL_PrefInv().FnRecValdtn("U1", FnDetailXML("CUS_tMemPrefInvestments", "C1"))(0))
+        Assert.Equal("-1", objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tMemPrefInvestments", "C1"))(0))
         FnAddRow("CUS_tMemPrefInvestments", "BrID", "001", "CusID", "C1")
         Assert.Equal("1", New BL_PrefInv().FnRecValdtn("U1", FnDetailXML("CUS_tMemPrefInvestments", "C1"))(0))
+    End Sub
+
+    <Fact>
+    Public Sub MissingRecordTableThrows()
+        Assert.ThrowsAny(Of Exception)(Function() FnScreen().FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", "C1")))
     End Sub
 
     ' An unknown investment gets V002 and a repeated one V023, each followed by its value.

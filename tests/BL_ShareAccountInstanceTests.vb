@@ -12,11 +12,20 @@ Public Class BL_ShareAccountInstanceTests
     End Function
 
     <Fact>
-    Public Sub UnknownBranchAndCustomerFail()
-        Dim arrRet() As String = FnScreen().FnRecValdtn("U1", FnShareXML("009", "C9"))
+    Public Sub UnknownBranchAndCustomerFailThenGoodOnePasses()
+        Dim objScreen As BL_ShareAccountInstance = FnScreen()
+        Dim arrRet() As String = objScreen.FnRecValdtn("U1", FnShareXML("009", "C9"))
         Assert.Equal("0", arrRet(0))
         Assert.Contains("Branch is not valid.", arrRet(1))
         Assert.Contains("Customer is not valid.", arrRet(1))
+        arrRet = objScreen.FnRecValdtn("U1", FnShareXML("001", "C1"))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Null(arrRet(1))
+    End Sub
+
+    <Fact>
+    Public Sub MissingShareTableThrows()
+        Assert.ThrowsAny(Of Exception)(Function() FnScreen().FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", "C1")))
     End Sub
 
     <Fact>

@@ -15,6 +15,21 @@ Public Class BL_SrcofExpensesTests
     End Sub
 
     <Fact>
+    Public Sub GoodCustomerPassesAfterAFailedOne()
+        FnSeedCustomer()
+        Dim objScreen As New BL_SrcofExpenses
+        Assert.Equal("0", objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", "C9"))(0))
+        Dim arrRet() As String = objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", "C1"))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Null(arrRet(1))
+    End Sub
+
+    <Fact>
+    Public Sub MissingRecordTableThrows()
+        Assert.ThrowsAny(Of Exception)(Function() New BL_SrcofExpenses().FnRecValdtn("U1", FnDetailXML("CUS_tSrcofIncome", "C1")))
+    End Sub
+
+    <Fact>
     Public Sub GoodCustomerPassesAndSavedRecordGives1()
         FnSeedCustomer()
         Assert.Equal("-1", FnValidate("C1")(0))

@@ -14,6 +14,21 @@ Public Class BL_SrcofIncomeTests
         Assert.Contains("Customer is not valid.", arrRet(1))
     End Sub
 
+    <Fact>
+    Public Sub GoodCustomerPassesAfterAFailedOne()
+        FnSeedCustomer()
+        Dim objScreen As New BL_SrcofIncome
+        Assert.Equal("0", objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tSrcofIncome", "C9"))(0))
+        Dim arrRet() As String = objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tSrcofIncome", "C1"))
+        Assert.Equal("-1", arrRet(0))
+        Assert.Null(arrRet(1))
+    End Sub
+
+    <Fact>
+    Public Sub MissingRecordTableThrows()
+        Assert.ThrowsAny(Of Exception)(Function() New BL_SrcofIncome().FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", "C1")))
+    End Sub
+
     ' A customer with no saved record passes with "-1"; one with a saved record gives "1" and its row.
     <Fact>
     Public Sub GoodCustomerPassesAndSavedRecordGives1()

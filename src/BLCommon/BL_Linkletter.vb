@@ -34,6 +34,7 @@ Public Class BL_Linkletter
     Public Function FnKeyvaldtn(ByVal struniqueid As String, ByVal strxml As String) As String()
 
         Try
+            StrRet = New String(2) {}
             objxml.FuncGetXMLString(strxml, colnEntVar, ds, strerrmsg, _ScrXmlSchema)
             strlang = (objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang"))
             ' IDs come from the first row of Lon_tinstent, and Acctid is used as the customer ID.

@@ -57,6 +57,8 @@ Namespace BL_CustInfo
         Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
 
             Try
+                strretval = "-1"
+                StrRet = New String(2) {}
                 dsOM = New DataSet
                 objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
 
@@ -108,6 +110,7 @@ Namespace BL_CustInfo
                 Return StrRet
             Catch ex As Exception
                 Dim strerrmsg As String = Err.Description
+                Throw
             End Try
         End Function
 

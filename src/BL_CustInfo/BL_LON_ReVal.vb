@@ -46,7 +46,7 @@ Public Class BL_LON_ReVal
         Catch ex As Exception
             Dim strError As String
             strError = Err.Description
-
+            Throw
         End Try
     End Function
     Public Function FnRecValdtn_view(ByVal strunqid As String, ByVal XMLmsg As String) As String()
@@ -63,7 +63,7 @@ Public Class BL_LON_ReVal
         Catch ex As Exception
             Dim strError As String
             strError = Err.Description
-
+            Throw
         End Try
     End Function
     Public Function FnRecValdtn1(ByVal strunqid As String, ByVal XMLmsg As String) As String()
@@ -85,6 +85,7 @@ Public Class BL_LON_ReVal
         Catch ex As Exception
             Dim strError As String
             strError = Err.Description
+            Throw
         End Try
     End Function
 

@@ -43,6 +43,8 @@ Public Class BL_OthBnkAcct
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
 
         Try
+            strretval = "-1"
+            StrRet = New String(2) {}
             dsOM = New DataSet
             Dim objSAMCommon As New DAL_SAMCommon
             Dim boolret As Boolean
@@ -131,6 +133,7 @@ Public Class BL_OthBnkAcct
         Catch ex As Exception
             Dim expStr As String
             expStr = Err.Description
+            Throw
         End Try
     End Function
 #End Region

@@ -8,8 +8,8 @@ Imports THEMEPROCBS.DAL_THEMEPROCBS
 
 Namespace BL_CustInfo
 ''' <summary>
-''' Validates share-account submissions. StrRet, StrLclRet, strretval and intretval are fields, so
-''' their values persist between calls on one instance.
+''' Validates share-account submissions. FnRecValdtn starts each call with a new StrRet and
+''' strretval "-1", so one call's failure does not carry into the next.
 ''' </summary>
 Public Class BL_ShareAccountInstance
     Private IntResult As Integer
@@ -27,8 +27,7 @@ Public Class BL_ShareAccountInstance
     Dim Brid As String
     Dim retval As String
     ''' <summary>
-    ''' This is set to "-1" only when the object is created. A failed ID check sets it to "0", and
-    ''' nothing in this class sets it back.
+    ''' Set to "-1" at the start of each FnRecValdtn call; a failed ID check sets it to "0".
     ''' </summary>
     Private strretval As String = "-1"
     Private intretval As Integer
@@ -44,6 +43,8 @@ Public Class BL_ShareAccountInstance
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
+            strretval = "-1"
+            StrRet = New String(2) {}
             dsOM = New DataSet()
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
 
@@ -107,6 +108,7 @@ Public Class BL_ShareAccountInstance
 
         Catch objException As Exception
             str = Err.Description
+            Throw
         End Try
 
     End Function

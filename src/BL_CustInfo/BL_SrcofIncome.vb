@@ -35,6 +35,8 @@ Public Class BL_SrcofIncome
             Dim objgen As New DAL_SAMCommon
             Dim strBrId, strBrIDIPNo, BrwLang, MnuId As String
             Dim strMSGCd, strMSGCd1 As String
+            strretval = "-1"
+            StrRet = New String(2) {}
             dsOM = New DataSet
             ' This must run first because it fills ColnEntVar and dsOM, and the lookups below read
             ' row 0 of each table.
@@ -110,6 +112,7 @@ Public Class BL_SrcofIncome
         Catch ex As Exception
             Dim objerr As String
             objerr = Err.Description
+            Throw
         End Try
     End Function
     Public Property ScrXmlSchema() As String
