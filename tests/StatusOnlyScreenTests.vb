@@ -63,5 +63,7 @@ Public Class StatusOnlyScreenTests
     Public Sub RefinanceScreensThrowOnAMalformedMessage()
         Assert.ThrowsAny(Of Exception)(Function() New BL_RefinanceMst().FnRecValdtn("U1", "<SCREEN>"))
         Assert.ThrowsAny(Of Exception)(Function() New BL_RefinanceMst_ClaimExcess().FnRecValdtn("U1", "<SCREEN>"))
+        Assert.ThrowsAny(Of Exception)(Function() New BL_RefinanceAcCrtn().FnRecValdtn("U1", "<SCREEN>"))
+        Assert.ThrowsAny(Of Exception)(Function() New BL_RefinanceClosure().FnRecValdtn("U1", "<SCREEN>"))
     End Sub
 End Class

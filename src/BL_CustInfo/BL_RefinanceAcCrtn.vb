@@ -53,7 +53,7 @@ Public Class BL_RefinanceAcCrtn
             ' be set before this is called.
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
 
-            ' Nothing in this method sets "0", so every message is reported as passing.
+            ' Nothing in this method sets "0", so every message that parses is reported as passing.
             StrRet(0) = "-1"
 
             Return StrRet
@@ -61,10 +61,8 @@ Public Class BL_RefinanceAcCrtn
 
             '__________________________________________________________________________________________________                  
         Catch ex As Exception
-            ' Exit Function here returns Nothing instead of the array, and the error text is kept
-            ' only in retval. Callers must handle a Nothing result.
             retval = Err.Description
-            Exit Function
+            Throw
         End Try
 
     End Function
