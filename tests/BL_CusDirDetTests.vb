@@ -31,9 +31,13 @@ Public Class BL_CusDirDetTests
         Assert.Equal("0", arrRet(0))
         Assert.Equal({"V012", "V002"}, FnMsgNos(arrRet(1)))
         Assert.Contains("Customer is not valid.", arrRet(1))
+        ' A failed call leaves no status behind for the next call on the same object.
+        Dim objScreen As clsBL_CusDirDet = FnScreen()
+        objScreen.FnRecValdtn("U1", FnLinkXML("009", "C9"))
+        Assert.Equal("-1", objScreen.FnRecValdtn("U1", FnLinkXML("001", "C2"))(0))
     End Sub
 
-    ' A failure must carry the messages of the failed checks.
+    ' A failure must carry the messages of the failed checks, and the saved link FnchkFlds found.
     <Fact>
     Public Sub RecoValdtnRefusesUnknownBranchWithItsMessage()
         Dim arrRet() As String = FnScreen().FnRecoValdtn("U1", FnLinkXML("009", "C2"))
@@ -42,6 +46,21 @@ Public Class BL_CusDirDetTests
         arrRet = FnScreen().FnRecoValdtn("U1", FnLinkXML("001", "C1"))
         Assert.Equal("1", arrRet(0))
         Assert.Contains("<CusID>C1</CusID>", arrRet(1))
-        Assert.Equal("-1", FnScreen().FnRecoValdtn("U1", FnLinkXML("001", "C2"))(0))
+        Dim objScreen As clsBL_CusDirDet = FnScreen()
+        FnAddRow("SAM_tCustDirectorAcctLink", "BrID", "009", "CusID", "C1")
+        arrRet = objScreen.FnRecoValdtn("U1", FnLinkXML("009", "C1"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Contains("Branch is not valid.", arrRet(1))
+        Assert.Contains("<BrID>009</BrID>", arrRet(1))
+        arrRet = objScreen.FnRecoValdtn("U1", FnLinkXML("001", "C2"))
+        Assert.Equal("-1", arrRet(0))
+        Assert.DoesNotContain("Branch is not valid.", arrRet(1) & "")
+    End Sub
+
+    <Fact>
+    Public Sub MissingLinkTableThrows()
+        Dim strXML As String = FnMasterXML("SAM_tDirectorDetl", "DirectorID", "D1")
+        Assert.ThrowsAny(Of Exception)(Function() FnScreen().FnRecValdtn("U1", strXML))
+        Assert.ThrowsAny(Of Exception)(Function() FnScreen().FnRecoValdtn("U1", strXML))
     End Sub
 End Class

@@ -12,10 +12,12 @@ Public Class BL_CusInstLdgrTests
         Assert.Equal("0", arrRet(0))
         Assert.Equal({"V015"}, FnMsgNos(arrRet(1)))
         Assert.Equal({"V009", "V015"}, FnMsgNos(objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "001|P9|A1"), "001")(1)))
-        ' This screen checks only that the branch is configured, not the operator's access to it.
-        arrRet = objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "009|P1|A1"), "001")
+        ' This screen checks only that the branch is configured, not the operator's access to it;
+        ' an unconfigured branch whose product and account are valid fails with V012 alone.
+        FnAddRow("SAM_tAcctMst", "BrID", "009", "PrdID", "P1", "AcctID", "A1")
+        arrRet = objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "009|P1|A1", "001|P1|A1"), "001")
         Assert.Equal("0", arrRet(0))
-        Assert.Equal({"V012", "V009", "V015"}, FnMsgNos(arrRet(1)))
+        Assert.Equal({"V012"}, FnMsgNos(arrRet(1)))
     End Sub
 
     <Fact>

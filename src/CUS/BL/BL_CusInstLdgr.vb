@@ -58,6 +58,7 @@ Public Class BL_CusInstLdgr
 
             For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 'check bracnh configured or not
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelBrName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -67,6 +68,7 @@ Public Class BL_CusInstLdgr
                 End If
 
                 ' An empty product name counts as a failed product check and leads to V009.
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -76,6 +78,7 @@ Public Class BL_CusInstLdgr
                 End If
 
                 ' An empty result for the branch, product and account combination leads to V015.
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If

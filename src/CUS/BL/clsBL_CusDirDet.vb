@@ -7,8 +7,8 @@ Imports TTDataAccess.frw
 Namespace CUS.BL
     ''' <summary>
     ''' Checks for a director's account link: the branch and the customer must exist before the
-    ''' record is saved. StrRet, strerrmsg, IntResult and strretval live on the instance and keep
-    ''' their values between calls.
+    ''' record is saved. StrRet, strerrmsg, IntResult and strretval live on the instance and are
+    ''' reset at the start of each validation.
     ''' </summary>
     Public Class clsBL_CusDirDet
 
@@ -26,7 +26,7 @@ Namespace CUS.BL
         Dim strerrmsg1 As String
         ''' <summary>
         ''' strretval and IntResult start at -1, meaning passed. The checks below only ever set them
-        ''' to 0, and nothing here sets them back.
+        ''' to 0; each validation sets its own back to -1 first.
         ''' </summary>
         Dim strretval As String = "-1"
         Dim intretval As Integer
@@ -47,6 +47,7 @@ Namespace CUS.BL
                 ' Option Strict is off in this file, so strings such as "-1" are converted to
                 ' Integer here and in the comparisons below.
                 intretval = "-1"
+                IntResult = -1
                 Dim Rstos As New DataSet
 
                 objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
@@ -98,6 +99,7 @@ Namespace CUS.BL
                 Return StrRet
             Catch ex As Exception
                 Dim objException As String = Err.Description
+                Throw
             Finally
 
             End Try
@@ -114,6 +116,8 @@ Namespace CUS.BL
                 Dim outval As Object
                 Dim Rstos As DataSet
                 dsOM = New DataSet
+                strretval = "-1"
+                StrRet = New String(2) {}
                 objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
                 Brid = dsOM.Tables("SAM_tCustDirectorAcctLink").Rows(0).Item("BrID")
                 CusID = dsOM.Tables("SAM_tCustDirectorAcctLink").Rows(0).Item("CusID")
@@ -149,7 +153,7 @@ Namespace CUS.BL
                 End If
                 StrLclRet = objDAL.FnchkFlds(strunqid, Brid, CusID)
                 ' The string is compared with the number 1, so it is converted to a number first;
-                ' a non-numeric value throws and is swallowed below.
+                ' a non-numeric value throws to the caller.
                 If StrLclRet(0) = 1 Then
                     StrRet(1) = StrLclRet(1)
                     intretval = 1
@@ -161,13 +165,14 @@ Namespace CUS.BL
                 ElseIf (intretval = "1" And strretval = "-1") Then
                     StrRet(0) = "1"
                 Else
-                    ' On failure, element 1 is the messages of the failed checks.
-                    StrRet(1) = strerrmsg
+                    ' On failure, element 1 is the messages of the failed checks, then FnchkFlds's own.
+                    StrRet(1) = strerrmsg & StrLclRet(1)
                     StrRet(0) = "0"
                 End If
                 Return StrRet
             Catch ex As Exception
                 Dim objException As String = Err.Description
+                Throw
             Finally
 
             End Try
