@@ -37,7 +37,7 @@ Public Class BL_CusDirDetTests
         Assert.Equal("-1", objScreen.FnRecValdtn("U1", FnLinkXML("001", "C2"))(0))
     End Sub
 
-    ' A failure must carry the messages of the failed checks, and the saved link FnchkFlds found.
+    ' A failure carries the messages of the failed checks, also when FnchkFlds finds a saved link.
     <Fact>
     Public Sub RecoValdtnRefusesUnknownBranchWithItsMessage()
         Dim arrRet() As String = FnScreen().FnRecoValdtn("U1", FnLinkXML("009", "C2"))
@@ -51,7 +51,6 @@ Public Class BL_CusDirDetTests
         arrRet = objScreen.FnRecoValdtn("U1", FnLinkXML("009", "C1"))
         Assert.Equal("0", arrRet(0))
         Assert.Contains("Branch is not valid.", arrRet(1))
-        Assert.Contains("<BrID>009</BrID>", arrRet(1))
         arrRet = objScreen.FnRecoValdtn("U1", FnLinkXML("001", "C2"))
         Assert.Equal("-1", arrRet(0))
         Assert.DoesNotContain("Branch is not valid.", arrRet(1) & "")

@@ -165,8 +165,8 @@ Namespace CUS.BL
                 ElseIf (intretval = "1" And strretval = "-1") Then
                     StrRet(0) = "1"
                 Else
-                    ' On failure, element 1 is the messages of the failed checks, then FnchkFlds's own.
-                    StrRet(1) = strerrmsg & StrLclRet(1)
+                    ' On failure, element 1 is the messages of the failed checks.
+                    StrRet(1) = strerrmsg
                     StrRet(0) = "0"
                 End If
                 Return StrRet
