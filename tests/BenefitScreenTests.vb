@@ -38,8 +38,9 @@ End Module
 
 ''' <summary>
 ''' Each payroll and HR benefit screen: a known customer on a branch that the operator may act on
-''' for the menu passes; a branch that it may not gets V025, an unknown customer V002; a grid of
-''' known asset types passes and one with an unknown type gets V002.
+''' for the menu passes; a branch that it may not gets V025, after which the same object passes the
+''' first record again without the old message; an unknown customer gets V002; a record without its
+''' customer tables throws; a grid of known asset types passes and one with an unknown type gets V002.
 ''' </summary>
 Public Class BenefitScreenTests
     Private Sub FnAssertChecks(ByVal fnScreen As Func(Of Object))
@@ -51,9 +52,12 @@ Public Class BenefitScreenTests
         Assert.Equal("0", arrRet(0))
         Assert.Equal({"V025"}, FnMsgNos(arrRet(1)))
         Assert.Contains("Branch does not exist", arrRet(1))
+        arrRet = objScreen.FnRecValdtn("U1", FnBenefitXML("002", "C1"))
+        Assert.Equal({"-1", Nothing, Nothing}, arrRet)
         arrRet = fnScreen().FnRecValdtn("U1", FnBenefitXML("002", "C9"))
         Assert.Equal("0", arrRet(0))
         Assert.Equal({"V002"}, FnMsgNos(arrRet(1)))
+        Assert.ThrowsAny(Of Exception)(Function() fnScreen().FnRecValdtn("U1", FnGridXML("SAM_tAddDetl", "AssetType", "SB")))
         Assert.Equal("-1", CStr(fnScreen().FnRecordValidation("U1", FnGridXML("SAM_tAddDetl", "AssetType", "SB", "CA"))(0)))
         arrRet = fnScreen().FnRecordValidation("U1", FnGridXML("SAM_tAddDetl", "AssetType", "SB", "ZZ"))
         Assert.Equal("0", arrRet(0))

@@ -11,7 +11,7 @@ Namespace BL_CustInfo
 Public Class clsBl_IncomeTax
     Dim IntResult As Integer
     ''' <summary>
-    ''' These are class fields, so values left by one call stay on the instance for the next call.
+    ''' These are class fields. FnRecValdtn starts each call with a fresh StrRet.
     ''' </summary>
     Dim StrRet(2), StrLclRet(2) As String
     Dim dsOM As DataSet
@@ -49,11 +49,13 @@ Public Class clsBl_IncomeTax
             Dim blnvalid As Boolean
             Dim objSAMCommon As New DAL_SAMCommon
             dsOM = New Data.DataSet
+            strretval = "-1"
+            StrRet = New String(2) {}
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
             strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
-            ' Both tables need at least one row. A missing table, row or column throws, and the
-            ' Catch below swallows it.
+            ' Both tables need at least one row. A missing table, row or column throws to the
+            ' caller.
             Brid = dsOM.Tables("CUS_tCusMst").Rows(0)("BrID")
             CusId = dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId")
 
@@ -123,10 +125,9 @@ Public Class clsBl_IncomeTax
             FnRecValdtn = StrRet
 
         Catch ex As Exception
-            ' The exception is not rethrown. FnRecValdtn is then never assigned, so the caller
-            ' receives Nothing.
+            ' The exception is rethrown to the caller.
             Dim strMsg As String = Err.Description
-
+            Throw
         End Try
 
 

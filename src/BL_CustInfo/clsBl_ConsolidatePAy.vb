@@ -7,8 +7,7 @@ Imports THEMEPROCBSFRW.TTXMLMessage
 Namespace BL_CustInfo
 ''' <summary>
 ''' Record checks for the consolidated pay screen. The result arrays, strretval and the message
-''' buffer are instance fields, so a failure flagged in one call stays in place for later calls on
-''' the same instance.
+''' buffer are instance fields; FnRecValdtn resets StrRet and strretval at the start of each call.
 ''' </summary>
 Public Class clsBl_ConsolidatePAy
     Dim IntResult As Integer
@@ -25,8 +24,8 @@ Public Class clsBl_ConsolidatePAy
     Dim CusId As String
     Dim Brid As String
     ''' <summary>
-    ''' strretval starts at "-1" and is only ever set to "0". Once a check fails, it stays "0" for
-    ''' the life of this instance.
+    ''' strretval is reset to "-1" at the start of each FnRecValdtn call and set to "0" when a
+    ''' check fails.
     ''' </summary>
     Dim retval As String, strretval As String = "-1"
     Dim intretval As Integer
@@ -44,11 +43,13 @@ Public Class clsBl_ConsolidatePAy
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
             dsOM = New DataSet()
+            strretval = "-1"
+            StrRet = New String(2) {}
             Dim ObjSam As New DAL_SAMCommon
             objXMLMsg.FuncGetXMLString((XMLmsg), ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             Dim lang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
-            ' These reads throw if a table is absent or empty. The Catch below then makes the
-            ' function return Nothing.
+            ' These reads throw if a table is absent or empty. The Catch below rethrows the
+            ' error.
             Brid = dsOM.Tables("CUS_tCusMst").Rows(0).Item("BrID")
             CusId = dsOM.Tables("CUS_tOthBnkAcct").Rows(0).Item("CusId")
             If dsOM.Tables("CUS_tCusMst").Rows(0).Item("BrID") <> "" Then
@@ -112,8 +113,9 @@ Public Class clsBl_ConsolidatePAy
             End If
             Return StrRet
         Catch ex As Exception
-            ' There is no Throw and no Return here, so on any error the caller gets Nothing.
+            ' Any error is rethrown to the caller.
             Dim strerrmsg2 As String = Err.Description
+            Throw
         End Try
 
     End Function

@@ -7,8 +7,8 @@ Imports WELNONO.BL_CustInfo
 Namespace BL_CustInfo
 ''' <summary>
 ''' Checks branch and customer entries on other-bank account details, and rebuilds address-history
-''' XML. The message text and result arrays are instance fields, so messages keep accumulating
-''' across calls on the same instance.
+''' XML. The message text and result arrays are instance fields; FnRecValdtn resets its status and
+''' result array at the start of each call.
 ''' </summary>
 Public Class clsBl_DAdetails
 
@@ -46,6 +46,8 @@ Public Class clsBl_DAdetails
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
             dsOM = New DataSet
+            strretval = "-1"
+            StrRet = New String(2) {}
             Dim CmDal As New DAL_SAMCommon
 
             Dim Ret As Boolean
@@ -62,8 +64,7 @@ Public Class clsBl_DAdetails
 
             strLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
-            ' Both tables need at least one row. Otherwise the exception lands in the Catch, and
-            ' the function returns Nothing.
+            ' Both tables need at least one row. Otherwise the exception reaches the caller.
             Brid = dsOM.Tables("CUS_tCusMst").Rows(0)("BrID")
             CusId = dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId")
 
@@ -130,6 +131,7 @@ Public Class clsBl_DAdetails
             Return StrRet
         Catch ex As Exception
             Dim str As String = Err.Description
+            Throw
         End Try
     End Function
 
@@ -187,7 +189,7 @@ Public Class clsBl_DAdetails
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsAddrDtls, strerrmsg)
             Return StrRet
         Catch ex As Exception
-            ' Unlike FnRecValdtn, errors here reach the caller.
+            ' As in FnRecValdtn, errors here reach the caller.
             Throw
         End Try
     End Function

@@ -15,7 +15,7 @@ Imports WELNONOFRW.FRW.TTDeveloper
 Namespace BL_CustInfo
 ''' <summary>
 ''' Validation for the customer other-bank-account screen. Status, message buffer and ids live in
-''' instance fields, so values from one call stay on the instance for the next.
+''' instance fields; FnRecValdtn resets the status and result array at the start of each call.
 ''' </summary>
 Public Class clsBl_EmpCareer
     'tag_Tag_Rec_ADD_Mode_Validation_001
@@ -61,6 +61,8 @@ Public Class clsBl_EmpCareer
         Dim strOprBrId, strTblNme, StrCntrlId, strMnuId, Lang, StrPkValue As String
         Try
             dsOM = New DataSet
+            strretval = "-1"
+            StrRet = New String(2) {}
             ObjCommon = New DAL_SAMCommon
             '@ Function to convert the colmn,entity values of XMLmsg to dataset
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
@@ -72,7 +74,7 @@ Public Class clsBl_EmpCareer
             Brid = dsOM.Tables("CUS_tCusMst").Rows(0).Item("BrID")
 
             ' Both CUS_tCusMst and CUS_tOthBnkAcct must have a first row. A missing table or row
-            ' throws and ends in the Catch below.
+            ' throws to the caller.
             CusId = dsOM.Tables("CUS_tOthBnkAcct").Rows(0).Item("CusId")
 
             ' An empty BrID skips the branch mapping check, so no V025 can be raised for it.
@@ -140,9 +142,8 @@ Public Class clsBl_EmpCareer
         Catch ex As Exception
             Dim StrError As String
             StrError = Err.Description
-            ' Any failure leaves the function here, so the caller gets Nothing instead of a status
-            ' array.
-            Exit Function
+            ' Any failure is rethrown to the caller.
+            Throw
 
         End Try
 
@@ -154,7 +155,7 @@ Public Class clsBl_EmpCareer
     Private Brid As String
     Private retval As String
     ''' <summary>
-    ''' Set to "-1" only here. Within this class it is only ever changed to "0".
+    ''' Reset to "-1" at the start of each FnRecValdtn call and changed to "0" when a check fails.
     ''' </summary>
     Private strretval As String = "-1"
     Private intretval As Integer
@@ -229,7 +230,7 @@ Public Class clsBl_EmpCareer
 
             Return StrCusId
         Catch ex As Exception
-            ' Unlike FnRecValdtn, errors here propagate to the caller.
+            ' As in FnRecValdtn, errors here propagate to the caller.
             Throw
         End Try
 

@@ -12,8 +12,8 @@ Imports WELNONOFRW.FRW.TTDeveloper
 
 Namespace BL_CustInfo
 ''' <summary>
-''' Validates an exit record sent as XML and returns a two-element status and message array. Fields
-''' keep their values between calls, so one instance carries status and messages from earlier calls.
+''' Validates an exit record sent as XML and returns a two-element status and message array.
+''' FnRecValdtn resets its status and result array at the start of each call.
 ''' </summary>
 Public Class clsBl_EmpExit
 #Region "Variables Used"
@@ -48,6 +48,8 @@ Public Class clsBl_EmpExit
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
             dsOM = New DataSet
+            strretval = "-1"
+            StrRet = New String(2) {}
             Dim ObjDALSAMCommon As New DAL_SAMCommon.DAL_SAMCommon
             Dim BrVal As Boolean
             Dim strActBrID As String
@@ -59,7 +61,7 @@ Public Class clsBl_EmpExit
 
 
             ' Rows(0) needs at least one row in CUS_tCusMst and CUS_tOthBnkAcct; otherwise the
-            ' exception is caught below.
+            ' exception reaches the caller.
             Brid = dsOM.Tables("CUS_tCusMst").Rows(0)("BrID")
             CusId = dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId")
             If dsOM.Tables("CUS_tCusMst").Rows(0)("BrID") <> "" Then
@@ -122,8 +124,9 @@ Public Class clsBl_EmpExit
             End If
             Return StrRet
         Catch ex As Exception
-            ' Any exception ends here, and the function then returns Nothing.
+            ' Any exception is rethrown to the caller.
             Dim strerror As String = Err.Description
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -173,7 +176,7 @@ Public Class clsBl_EmpExit
             strRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ObjectData, strerrmsg)
             Return strRet
         Catch ex As Exception
-            ' Unlike FnRecValdtn, errors here reach the caller.
+            ' As in FnRecValdtn, errors here reach the caller.
             Throw
         End Try
     End Function

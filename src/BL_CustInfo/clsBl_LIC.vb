@@ -21,8 +21,7 @@ Public Class clsBl_LIC
 
     Private retval As String
     ''' <summary>
-    ''' These status fields are set only at declaration, so their values carry over to later calls
-    ''' on the same instance.
+    ''' FnRecValdtn resets strretval to "-1" at the start of each call.
     ''' </summary>
     Private strretval As String = "-1"
     Private intretval As Integer
@@ -41,6 +40,8 @@ Public Class clsBl_LIC
         Try
             Dim IsExist As Boolean
             dsOM = New DataSet()
+            strretval = "-1"
+            StrRet = New String(2) {}
             Dim objSAMcom As New DAL_SAMCommon
             ' This fills ColnEntVar, dsOM and strerrmsg, so it must run before any of them is read
             ' below.
@@ -107,7 +108,7 @@ Public Class clsBl_LIC
         Catch ex As Exception
             Dim strerr As String
             strerr = Err.Description
-            Exit Try
+            Throw
         End Try
 
     End Function

@@ -10,8 +10,7 @@ Imports System.text
 Namespace BL_CustInfo
 ''' <summary>
 ''' Validates branch and customer IDs, and an address grid, for medical benefits. Results are kept
-''' in instance fields. strretval starts as "-1" only when the object is created; once a call sets
-''' it to "0", later calls on the same instance keep "0".
+''' in instance fields. FnRecValdtn resets strretval to "-1" and StrRet at the start of each call.
 ''' </summary>
 Public Class clsBl_MedBenefit
     Dim IntResult As Integer
@@ -49,7 +48,7 @@ Public Class clsBl_MedBenefit
     ''' <remarks></remarks>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         ' Row 0 of CUS_tCusMst and row 0 of CUS_tOthBnkAcct must exist and hold string values.
-        ' Otherwise an exception is raised and handled by the Catch below.
+        ' Otherwise an exception is raised and rethrown by the Catch below.
         Try
             Dim StrBrId As String
             Dim strscrid As String
@@ -61,6 +60,8 @@ Public Class clsBl_MedBenefit
             Dim strMsg As String
             Dim strTabName, strfieldname As String
             dsOM = New DataSet
+            strretval = "-1"
+            StrRet = New String(2) {}
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             Brid = dsOM.Tables("CUS_tCusMst").Rows(0).Item("BrID")
@@ -131,10 +132,10 @@ Public Class clsBl_MedBenefit
             End If
             Return StrRet
         Catch ex As Exception
-            ' Any exception is swallowed here. The function then ends without a Return, so the
-            ' caller receives Nothing instead of a status array.
+            ' Any exception is rethrown to the caller.
             Dim strerror As String
             strerror = Err.Description
+            Throw
 
         End Try
     End Function

@@ -8,8 +8,8 @@ Namespace BL_CustInfo
 Public Class clsBl_MonBenefit
     Dim IntResult As Int32
     ''' <summary>
-    ''' These are instance fields, so their values carry over between calls on the same object.
-    ''' strretval starts at "-1" once per instance, and FnRecValdtn only ever sets it to "0".
+    ''' These are instance fields. FnRecValdtn resets StrRet and strretval ("-1") at the start of
+    ''' each call and sets strretval to "0" when a check fails.
     ''' </summary>
     Dim StrRet(2), StrLclRet(2) As String
     Dim dsOM As DataSet
@@ -32,6 +32,8 @@ Public Class clsBl_MonBenefit
 
         Try
             dsOM = New DataSet
+            strretval = "-1"
+            StrRet = New String(2) {}
             Dim objDalCommon As New DAL_SAMCommon
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             Dim evUsrBrwLang As String
@@ -106,6 +108,7 @@ Public Class clsBl_MonBenefit
         Catch ex As Exception
             Dim msg As String
             msg = Err.Description
+            Throw
         End Try
     End Function
 

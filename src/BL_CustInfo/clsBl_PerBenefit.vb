@@ -10,7 +10,8 @@ Imports THEMEPROCBSFRW.FRW.TTXMLMessage
 Namespace BL_CustInfo
 ''' <summary>
 ''' Validates a customer record's branch and customer id from screen XML and collects validation
-''' messages. Status and message fields live on the instance and are not reset between calls.
+''' messages. Status and message fields live on the instance; FnRecValdtn resets the status and
+''' result array at the start of each call.
 ''' </summary>
 Public Class clsBl_PerBenefit
     Dim IntResult As Integer
@@ -42,12 +43,13 @@ Public Class clsBl_PerBenefit
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
             dsOM = New System.Data.DataSet
+            strretval = "-1"
+            StrRet = New String(2) {}
             Dim ObjBrchCom As New DAL_SAMCommon
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
 
             Dim Lang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
-            ' Rows(0) throws if the table is absent or empty. The Catch below then runs, and the
-            ' function returns Nothing.
+            ' Rows(0) throws if the table is absent or empty. The Catch below rethrows it.
             Brid = dsOM.Tables("CUS_tCusMst").Rows(0)("BrID")
             CusId = dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId")
 
@@ -117,8 +119,9 @@ Public Class clsBl_PerBenefit
             End If
             Return StrRet
         Catch ex As Exception
-            ' The error is swallowed here, so callers must handle a Nothing result.
+            ' The error is rethrown to the caller.
             Dim loc As String = Err.Description
+            Throw
 
         End Try
     End Function

@@ -10,8 +10,8 @@ Imports THEMEPROCBSFRW.FRW.TTXMLMessage
 Namespace BL_CustInfo
     ''' <summary>
     ''' Validates the branch and customer id on a professional-tax record and collects validation
-    ''' messages. Status fields are instance fields, and strretval keeps "0" once a check has
-    ''' failed.
+    ''' messages. Status fields are instance fields; FnRecValdtn resets strretval to "-1" and StrRet
+    ''' at the start of each call.
     ''' </summary>
     Public Class clsBl_ProfessionalTax
         Dim IntResult As Integer
@@ -41,13 +41,15 @@ Namespace BL_CustInfo
         Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
             Try
                 dsOM = New System.Data.DataSet
+                strretval = "-1"
+                StrRet = New String(2) {}
                 Dim ObjBrchCom As New DAL_SAMCommon
 
                 objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
 
                 Dim Lang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
                 ' The first rows of CUS_tCusMst and CUS_tOthBnkAcct are required. A missing row
-                ' throws, and the Catch below leaves the result as Nothing.
+                ' throws, and the Catch below rethrows it.
                 Brid = dsOM.Tables("CUS_tCusMst").Rows(0)("BrID")
                 CusId = dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId")
 
@@ -118,9 +120,9 @@ Namespace BL_CustInfo
                 End If
                 Return StrRet
             Catch ex As Exception
-                ' Errors are swallowed, and the function then returns Nothing instead of the
-                ' array.
+                ' Errors are rethrown to the caller.
                 Dim loc As String = Err.Description
+                Throw
 
             End Try
         End Function

@@ -33,6 +33,8 @@ Public Class clsBl_SSLInt
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
             dsOM = New DataSet()
+            strretval = "-1"
+            StrRet = New String(2) {}
             Dim objDAL As New DAL_SAMCommon
             Dim Mnuid As String
 
@@ -40,7 +42,7 @@ Public Class clsBl_SSLInt
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             Dim strlang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             ' The branch comes from CUS_tCusMst but the customer from CUS_tOthBnkAcct. Both tables
-            ' need a first row, or the Catch below makes the function return Nothing.
+            ' need a first row, or the error reaches the caller.
             Brid = dsOM.Tables("CUS_tCusMst").Rows(0).Item("BrID")
             CusId = dsOM.Tables("CUS_tOthBnkAcct").Rows(0).Item("CusId")
             Dim _OprBrId As String
@@ -112,6 +114,7 @@ Public Class clsBl_SSLInt
 
         Catch objException As Exception
             str = Err.Description
+            Throw
         End Try
 
     End Function
@@ -181,7 +184,7 @@ Public Class clsBl_SSLInt
             Return arrRet
 
         Catch
-            ' Unlike FnRecValdtn, errors here are rethrown rather than swallowed.
+            ' As in FnRecValdtn, errors here are rethrown.
             Throw
         End Try
     End Function
