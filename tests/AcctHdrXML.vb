@@ -20,13 +20,13 @@ Friend Module AcctHdrXML
 
     ''' <summary>
     ''' A screen XML of menu strMnuID whose business XML has one record per header "BrID|PrdID|AcctID";
-    ''' its first table carries the maturity date strMatDt.
+    ''' its first table carries the maturity date strMatDt; the business date is back-dated to 2000-01-02.
     ''' </summary>
     Friend Function FnAcctXML(ByVal strMnuID As String, ByVal strMatDt As String, ByVal ParamArray arrHdrs() As String) As String
         Dim xmlBsns As New XElement("BOXML", arrHdrs.Select(Function(strHdr) Split(strHdr, "|")).Select(
             Function(arrKey) <DEP_tAcct><BrID><%= arrKey(0) %></BrID><PrdID><%= arrKey(1) %></PrdID><AcctID><%= arrKey(2) %></AcctID><Amount>100</Amount></DEP_tAcct>))
         Return <SCREEN>
-                   <EVENT><evMnuId><%= strMnuID %></evMnuId><evUsrId>U1</evUsrId><evBusnsDt>2026-12-15</evBusnsDt><evUsrBrwLang>en-US</evUsrBrwLang></EVENT>
+                   <EVENT><evMnuId><%= strMnuID %></evMnuId><evUsrId>U1</evUsrId><evBusnsDt>2000-01-02</evBusnsDt><evUsrBrwLang>en-US</evUsrBrwLang></EVENT>
                    <DEP_tAcct><MatDt><%= strMatDt %></MatDt></DEP_tAcct>
                    <TBLCONTROL><OprBrId>001</OprBrId><HdrCnt><%= arrHdrs.Length %></HdrCnt><BOXML><%= xmlBsns.ToString() %></BOXML></TBLCONTROL>
                </SCREEN>.ToString()
@@ -36,7 +36,7 @@ End Module
 ''' <summary>
 ''' Each screen that checks the headers of its business XML: a header whose branch, product and
 ''' account exist passes; an unknown account or product fails with V015 or V009; a branch that the
-''' operator may not act on fails with V012; a past maturity date fails the record.
+''' operator may not act on fails with V012; a maturity date before the business date fails the record.
 ''' </summary>
 Public Class AcctHdrScreenTests
     Private Sub FnAssertHeaders(ByVal objScreen As Object)
@@ -49,13 +49,20 @@ Public Class AcctHdrScreenTests
         Assert.Equal({"V015"}, FnMsgNos(arrRet(1)))
         arrRet = objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "001|P9|A1"), "001")
         Assert.Equal({"V009", "V015"}, FnMsgNos(arrRet(1)))
-        ' Branch 002 exists but is not granted to operator 001; the failure also flags the later checks.
-        arrRet = objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "002|P1|A2"), "001")
+        ' Account A3 is on file under product P9, which the product master lacks: V009 only.
+        FnAddRow("SAM_tAcctMst", "BrID", "001", "PrdID", "P9", "AcctID", "A3")
+        arrRet = objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "001|P9|A3"), "001")
+        Assert.Equal({"V009"}, FnMsgNos(arrRet(1)))
+        ' Branch 002 is not granted to operator 001: V012 only; the good row after it adds nothing.
+        arrRet = objScreen.FnKeyFieldValdtion("U1", FnAcctXML("DEP01", "", "002|P1|A2", "001|P1|A1"), "001")
         Assert.Equal("0", arrRet(0))
-        Assert.Equal({"V012", "V009", "V015"}, FnMsgNos(arrRet(1)))
+        Assert.Equal({"V012"}, FnMsgNos(arrRet(1)))
         arrRet = objScreen.FnRecordValdtion(FnAcctXML("", "2000-01-01"))
         Assert.Equal("0", arrRet(0))
         arrRet = objScreen.FnRecordValdtion(FnAcctXML("", "2999-12-31"))
+        Assert.Equal("-1", arrRet(0))
+        ' After the back-dated business date, though before the server's date: passes.
+        arrRet = objScreen.FnRecordValdtion(FnAcctXML("", "2000-01-03"))
         Assert.Equal("-1", arrRet(0))
     End Sub
 

@@ -119,6 +119,7 @@ Namespace BL_CustInfo
                     End If
 
                     ' An empty product name means the product was not found.
+                    StrLclRet(0) = "-1"
                     If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                         StrLclRet(0) = "0"
                     End If
@@ -130,6 +131,7 @@ Namespace BL_CustInfo
 
                     ' The account must exist for this branch and product together, not just by its
                     ' number.
+                    StrLclRet(0) = "-1"
                     If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                         StrLclRet(0) = "0"
                     End If
@@ -243,9 +245,9 @@ Namespace BL_CustInfo
 #End Region
 #Region "FnRecordValdtion "
         ''' <summary>
-        ''' When evMnuId is empty, this fails if the first row's maturity date is before today. No
-        ''' message is appended; only the code in slot 0 changes. For DM14 and any other menu ID no
-        ''' check runs.
+        ''' When evMnuId is empty, this fails if the first row's maturity date is before the
+        ''' business date (evBusnsDt). No message is appended; only the code in slot 0 changes. For
+        ''' DM14 and any other menu ID no check runs.
         ''' </summary>
         Public Function FnRecordValdtion(ByVal strxml As String) As String()
             Try
@@ -263,9 +265,9 @@ Namespace BL_CustInfo
 
                     If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
                         ' Convert.ToDateTime parses with the current culture and throws on text it
-                        ' cannot read. DateTime.Today is the server's date, not evBusnsDt. A
-                        ' maturity date equal to today passes, and one of yesterday gives "0".
-                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < (DateTime.Today) Then
+                        ' cannot read. It is compared with the business date evBusnsDt. A
+                        ' maturity date equal to it passes, and one of the day before gives "0".
+                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                             StrLclRet(0) = "0"
                         End If
                     End If

@@ -118,6 +118,7 @@ Public Class BL_IBUserCreationPWD
                 End If
 
                 '***Checking  Product ID , if it is not valid set error message
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti).Item("PrdID"))) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -126,6 +127,7 @@ Public Class BL_IBUserCreationPWD
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
                 'Check whether Account Exist or Not
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti).Item("BrID")), CStr(dsHdrDet.Tables(0).Rows(inti).Item("PrdID")), CStr(dsHdrDet.Tables(0).Rows(inti).Item("AcctID"))) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -243,14 +245,14 @@ Public Class BL_IBUserCreationPWD
             objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsDep, StrErrMsg, Me.XMLSchema)
             strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
-            ' With no menu ID, a maturity date earlier than today fails the record. An empty MatDt
-            ' skips the check. For example, yesterday's date gives "0", while today's date gives
-            ' "-1" because the comparison is strict and Date.Today has no time part.
+            ' With no menu ID, a maturity date earlier than the business date (evBusnsDt) fails the
+            ' record. An empty MatDt skips the check. For example, the day before the business
+            ' date gives "0", while the business date itself gives "-1".
             If strMnuID = "" Then
                 If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
                     ' Convert.ToDateTime parses with the server's current culture, so MatDt must
                     ' be in a format that culture accepts or the call throws.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Date.Today Then
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

@@ -84,6 +84,7 @@ Namespace CustInfo.BL
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                     End If
                     ' Check whether Product is exists in IC00_PRD_MSTR
+                    StrLclRet(0) = "-1"
                     If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                         StrLclRet(0) = "0"
                     End If
@@ -93,6 +94,7 @@ Namespace CustInfo.BL
                     End If
 
                     ' Check whether Account is exists in DEP_ACC
+                    StrLclRet(0) = "-1"
                     If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then
                         StrLclRet(0) = "0"
                     End If
@@ -130,8 +132,8 @@ Namespace CustInfo.BL
                     ' The maturity-date check runs only when the menu id is blank, and is skipped
                     ' when MatDt is empty.
                     If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
-                        ' Maturity Date must not be before today
-                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Date.Today Then
+                        ' Maturity Date must not be before the business date
+                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                             ' A past date marks the record as failed but appends no message.
                             StrLclRet(0) = "0"
                         End If

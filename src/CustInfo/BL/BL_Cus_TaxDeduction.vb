@@ -72,6 +72,7 @@ Public Class BL_Cus_TaxDeduction
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
                 ' An empty product name counts as a failed product check and leads to V009.
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -81,6 +82,7 @@ Public Class BL_Cus_TaxDeduction
                 End If
                 ' An empty result for the branch, product and account combination counts as a
                 ' failed account check and leads to V015.
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -99,8 +101,8 @@ Public Class BL_Cus_TaxDeduction
         End Try
     End Function
     ''' <summary>
-    ''' With no menu ID, a maturity date before today sets the result to "0" without appending a
-    ''' message. Menu DM14 adds no checks.
+    ''' With no menu ID, a maturity date before the business date sets the result to "0" without
+    ''' appending a message. Menu DM14 adds no checks.
     ''' </summary>
     Public Function FnRecordValdtion(ByVal strxml As String) As String()
 
@@ -115,9 +117,9 @@ Public Class BL_Cus_TaxDeduction
             If strMnuID = "" Then
                 ' An empty maturity date skips the date check.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' The date is parsed with the current culture and compared with the server
-                    ' date, not with evBusnsDt. For example, a MatDt of yesterday gives "0".
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < DateTime.Today Then
+                    ' The date is parsed with the current culture and compared with the business
+                    ' date evBusnsDt. For example, a MatDt of the day before it gives "0".
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

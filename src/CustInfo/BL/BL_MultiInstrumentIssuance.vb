@@ -72,6 +72,7 @@ Public Class BL_MultiInstrumentIssuance
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End Select
                 ' An empty product name counts as a failed product check.
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -81,6 +82,7 @@ Public Class BL_MultiInstrumentIssuance
                 End If
 
                 ' An empty result from the account-number check counts as a failure.
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -115,9 +117,9 @@ Public Class BL_MultiInstrumentIssuance
             If strMnuID = "" Then
                 ' An empty MatDt skips the date check.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' The comparison uses the server's Date.Today including today itself. MatDt
-                    ' equal to today passes, and the day before today fails.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today Then
+                    ' The comparison uses the business date evBusnsDt. MatDt equal to it passes,
+                    ' and the day before it fails.
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

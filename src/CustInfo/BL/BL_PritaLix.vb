@@ -100,6 +100,7 @@ Public Class BL_PritaLix
                 End If
 
                 '***Checking  Product ID , if it is not valid set error message
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti).Item("PrdID"))) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -108,6 +109,7 @@ Public Class BL_PritaLix
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
                 'Check whether Account Exist or Not
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti).Item("BrID")), CStr(dsHdrDet.Tables(0).Rows(inti).Item("PrdID")), CStr(dsHdrDet.Tables(0).Rows(inti).Item("AcctID"))) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -141,13 +143,13 @@ Public Class BL_PritaLix
             objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsDep, StrErrMsg, Me.XMLSchema)
             strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
-            ' With no menu ID, a MatDt before today fails. For example, yesterday gives "0" and
-            ' today gives "-1". An empty MatDt skips the check.
+            ' With no menu ID, a MatDt before the business date (evBusnsDt) fails. For example, the
+            ' day before it gives "0" and the business date gives "-1". An empty MatDt skips it.
             If strMnuID = "" Then
                 If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
                     ' The date is parsed with the server's current culture, so an unparsable MatDt
                     ' throws.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Date.Today Then
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

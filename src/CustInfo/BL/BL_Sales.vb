@@ -104,12 +104,13 @@ Public Class BL_Sales
                 'Eventhough the control enters into the function->
                 'IntResult will be 0 ie Error
                 IntResult = 0
-                ' StrLclRet(0) is shared by the checks below and is not reset between them. Once
-                ' it is "0", the V009 and V015 steps also append their messages.
+                ' StrLclRet(0) is reset before each check below, so V009 and V015 report only
+                ' their own checks.
                 StrLclRet(0) = "0"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"))
             End If
             ' An empty product name is treated as an unknown product code.
+            StrLclRet(0) = "-1"
             If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                 StrLclRet(0) = "0"
             End If
@@ -119,6 +120,7 @@ Public Class BL_Sales
             End If
             ' An empty result means the branch, product and account combination was not found,
             ' which gives V015.
+            StrLclRet(0) = "-1"
             If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then
                 StrLclRet(0) = "0"
             End If
@@ -137,8 +139,8 @@ Public Class BL_Sales
 End Function
 
 ''' <summary>
-''' Only when evMnuId is empty is a check made: a maturity date before today fails. For DM14 nothing
-''' is checked, and no message text is appended in either case.
+''' Only when evMnuId is empty is a check made: a maturity date before the business date fails. For
+''' DM14 nothing is checked, and no message text is appended in either case.
 ''' </summary>
 Public Function FnRecordValdtion(ByVal strxml As String) As String()
     Try
@@ -151,10 +153,10 @@ Public Function FnRecordValdtion(ByVal strxml As String) As String()
         strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
 
         If strMnuID = "" Then
-            ' An empty MatDt skips the check. A MatDt equal to today passes, because only an
+            ' An empty MatDt skips the check. A MatDt equal to evBusnsDt passes, because only an
             ' earlier date fails. Convert.ToDateTime parses with the current culture.
             If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
-                If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Date.Today() Then
+                If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                     StrLclRet(0) = "0"
                 End If
             End If

@@ -75,6 +75,7 @@ Public Class ClsBL_DivCalc
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
                 '@Branch Validation 
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -83,6 +84,7 @@ Public Class ClsBL_DivCalc
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
                 '@Account Validation 
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
@@ -226,10 +228,10 @@ Public Class ClsBL_DivCalc
                 '@Date Validation
 
                 If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
-                    ' Compares against the server's local date, not evBusnsDt. A date of today
-                    ' passes and yesterday fails. Convert.ToDateTime uses the current culture, and
+                    ' Compares against the business date evBusnsDt. A date equal to it passes
+                    ' and the day before fails. Convert.ToDateTime uses the current culture, and
                     ' text it cannot parse throws to the caller.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < DateTime.Today Then
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If
