@@ -25,5 +25,7 @@ Public Class BL_CusInstLdgrTests
         Dim objScreen As New BL_CusInstLdgr
         Assert.Equal("0", objScreen.FnRecordValdtion(FnAcctXML("", "2000-01-01"))(0))
         Assert.Equal("-1", objScreen.FnRecordValdtion(FnAcctXML("", "2999-12-31"))(0))
+        ' Compared with the back-dated business date 2000-01-02, not with the server's date.
+        Assert.Equal("-1", objScreen.FnRecordValdtion(FnAcctXML("", "2000-01-03"))(0))
     End Sub
 End Class

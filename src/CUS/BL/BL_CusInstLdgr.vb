@@ -98,7 +98,7 @@ Public Class BL_CusInstLdgr
         End Try
     End Function
     ''' <summary>
-    ''' With no menu ID, a maturity date before today sets the result to "0" without appending a
+    ''' With no menu ID, a maturity date before the business date sets the result to "0" without appending a
     ''' message. Menu DM14 adds no checks.
     ''' </summary>
     Public Function FnRecordValdtion(ByVal strxml As String) As String()
@@ -120,9 +120,9 @@ Public Class BL_CusInstLdgr
 
                 ' An empty maturity date skips the date check.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' The date is parsed with the current culture and compared with the server
-                    ' date, not with evBusnsDt. For example, a MatDt of yesterday gives "0".
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < DateTime.Today Then
+                    ' The date is parsed with the current culture and compared with the business
+                    ' date evBusnsDt. For example, a MatDt of the day before gives "0".
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If
