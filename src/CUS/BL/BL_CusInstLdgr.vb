@@ -98,8 +98,8 @@ Public Class BL_CusInstLdgr
         End Try
     End Function
     ''' <summary>
-    ''' With no menu ID, a maturity date before the business date sets the result to "0" without appending a
-    ''' message. Menu DM14 adds no checks.
+    ''' With no menu ID, a maturity date before the business date sets the result to "0" without
+    ''' appending a message. Menu DM14 adds no checks.
     ''' </summary>
     Public Function FnRecordValdtion(ByVal strxml As String) As String()
 
