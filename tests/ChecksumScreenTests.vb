@@ -20,11 +20,17 @@ Friend Module TblControlXML
 End Module
 
 ''' <summary>
-''' Each screen built on the checksum lookup: the key and exists checks look nothing up and pass;
-''' the checksum check fails when another customer (C1) holds the screen's checksum and passes for
-''' C1 itself.
+''' Each screen built on the checksum lookup: the key and exists checks pass a branch the operator
+''' may act on; the checksum check fails when another customer (C1) holds the screen's checksum and
+''' passes for C1 itself. The purchase screens' key check refuses an unknown branch with V025.
 ''' </summary>
 Public Class ChecksumScreenTests
+    Private Sub FnAssertBranchRefused(ByVal objScreen As Object)
+        Dim arrRet() As String = objScreen.FnKeyvaldtn("U1", FnTblControlXML().Replace("<BrID>001</BrID>", "<BrID>009</BrID>"))
+        Assert.Equal("0", arrRet(0))
+        Assert.Equal({"V025"}, FnMsgNos(arrRet(1)))
+    End Sub
+
     Private Sub FnAssertChecksum(ByVal objScreen As Object)
         FnSeedCustomer()
         Dim arrRet() As String = objScreen.FnKeyvaldtn("U1", FnTblControlXML())
@@ -86,11 +92,13 @@ Public Class ChecksumScreenTests
     <Fact>
     Public Sub ClsBL_PurchaseChkSumOfAnotherCustomerFailsWithV091()
         FnAssertChecksum(New ClsBL_Purchase)
+        FnAssertBranchRefused(New ClsBL_Purchase)
     End Sub
 
     <Fact>
     Public Sub ClsBL_Purchase_1ChkSumOfAnotherCustomerFailsWithV091()
         FnAssertChecksum(New ClsBL_Purchase_1)
+        FnAssertBranchRefused(New ClsBL_Purchase_1)
     End Sub
 
     <Fact>

@@ -57,8 +57,8 @@ Namespace BL_CustInfo
             End Set
         End Property
         ''' <summary>
-        ''' Parses the message, reads the header entries and, for tags N, M and V only, reads the
-        ''' branch fields of TBLCONTROL.
+        ''' Parses the message, reads the header entries and, for tags N, M and V only, checks that
+        ''' the operating branch OprBrId may act on TBLCONTROL's BrID; if not, V025 and "0".
         ''' </summary>
         Public Function FnKeyvaldtn(ByVal struniqueid As String, ByVal strxml As String) As String()
 
@@ -110,6 +110,10 @@ Namespace BL_CustInfo
                     Dim objdl As DAL_SAMCommon
                     objdl = New DAL_SAMCommon
                     Opr_BrId = ds.Tables("TBLCONTROL").Rows(0)("OprBrId")
+                    If objdl.FnIsValidBrId(struniqueid, BrId, Opr_BrId, strScreen) = False Then
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, OprFld, strKeyField), ObjTTdll.FNReadResource("V025", strlang, "MSG")), "")
+                        ErrStatus(0) = "0"
+                    End If
 
                     OprFld = ""
                     strKeyField = ""
