@@ -8,18 +8,13 @@ Public Class BL_SrcofExpensesTests
     <Fact>
     Public Sub UnknownCustomerFailsWithV002()
         FnSeedCustomer()
-        Dim arrRet() As String = FnValidate("C9")
+        Dim objScreen As New BL_SrcofExpenses With {.ScrXmlCaption = DETAIL_CAPTIONS}
+        Dim arrRet() As String = objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", "C9"))
         Assert.Equal("0", arrRet(0))
         Assert.Equal({"V002"}, FnMsgNos(arrRet(1)))
         Assert.Contains("Customer is not valid.", arrRet(1))
-    End Sub
-
-    <Fact>
-    Public Sub GoodCustomerPassesAfterAFailedOne()
-        FnSeedCustomer()
-        Dim objScreen As New BL_SrcofExpenses
-        Assert.Equal("0", objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", "C9"))(0))
-        Dim arrRet() As String = objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", "C1"))
+        ' The failure leaves nothing behind for a good customer on the same object.
+        arrRet = objScreen.FnRecValdtn("U1", FnDetailXML("CUS_tExpenses", "C1"))
         Assert.Equal("-1", arrRet(0))
         Assert.Null(arrRet(1))
     End Sub
