@@ -10,7 +10,6 @@ CREATE TABLE CUS_tConstituent (ConsCode TEXT PRIMARY KEY, Descr TEXT);
 CREATE TABLE CUS_tIdentities (ShrtDescr TEXT PRIMARY KEY, Descr TEXT);
 CREATE TABLE LON_tSecurity (BrID TEXT, AcctID TEXT, SecID TEXT);
 CREATE TABLE CUS_tLinkletter (CusID TEXT, Purpose TEXT, ImgType TEXT, ImgPath TEXT);
--- issue 7: customer detail screens (income, expenses, preferred investments, other banks, share account).
 -- A customer's saved record on each screen, by branch and customer.
 CREATE TABLE CUS_tSrcofIncome (BrID TEXT, CusID TEXT);
 CREATE TABLE CUS_tExpenses (BrID TEXT, CusID TEXT);
@@ -21,11 +20,11 @@ CREATE TABLE CUS_tShrAcctMst (BrID TEXT, CusID TEXT);
 CREATE TABLE CUS_tPrefInvestments (InvShrtDescr TEXT PRIMARY KEY, InvDescr TEXT);
 CREATE TABLE CUS_tAssetTypes (AssetType TEXT PRIMARY KEY);
 CREATE TABLE CUS_tAcTypes (AcType TEXT PRIMARY KEY);
--- issue 5: the customer reference masters (src/CUS) and the director's customer links.
+-- The customer reference masters and the director's customer links.
 CREATE TABLE CUS_tImg (ImgType TEXT PRIMARY KEY, Descr TEXT);
 CREATE TABLE CUS_tVehicleMst (ShrtDescr TEXT PRIMARY KEY, Descr TEXT);
 CREATE TABLE CUS_tRelnType (RelnType TEXT PRIMARY KEY, Descr TEXT);
 CREATE TABLE SAM_tCustDirectorAcctLink (BrID TEXT, CusID TEXT);
--- issue 6: accounts by branch and product; dividend calculations by start year and option type.
+-- Accounts by branch and product; dividend calculations by start year and option type.
 CREATE TABLE SAM_tAcctMst (BrID TEXT, PrdID TEXT, AcctID TEXT, PRIMARY KEY (BrID, PrdID, AcctID));
 CREATE TABLE INT_tDivCalc (FromYear TEXT, OptionType TEXT);

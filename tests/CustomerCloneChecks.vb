@@ -1,8 +1,8 @@
 Imports WELNONO.BL_CustInfo
 
 ''' <summary>
-''' The customer master's checks as the screens that repeat them (issue 3) answer them, shared by
-''' their tests.
+''' The customer master's checks as the screens that repeat them answer them, shared by their
+''' tests.
 ''' </summary>
 Friend Module CustomerCloneChecks
     ''' <summary>

@@ -1,6 +1,7 @@
 ''' <summary>
-''' The screen XML of the issue 9 screens: the usual ev header fields of user U1 at branch 001 on
-''' menu M1, then the screen's own table elements.
+''' The screen XML of the service, loan revaluation, refinance, link-letter and salary-link
+''' screens: the usual ev header fields of user U1 at branch 001 on menu M1, then the screen's own
+''' table elements.
 ''' </summary>
 Friend Module ServiceScreensXML
     Friend Function FnScreenXML(ByVal strTables As String) As String
