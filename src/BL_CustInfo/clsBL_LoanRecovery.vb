@@ -36,7 +36,7 @@ Public Class clsBL_LoanRecovery
     Dim strlang As String
     Dim dsxml As DataSet
     Dim strscreenxml As String
-    Dim intA As Integer
+    Dim intAgeFlag As Integer
     Dim _ScrXmlCaption As String
     Dim strCrtdDtTime As String
 
@@ -55,20 +55,20 @@ Public Class clsBL_LoanRecovery
     ''' </summary>
     Public Function FnKeyvaldtn(ByVal struniqueid As String, ByVal strxml As String) As String()
         Try
-            Dim strFields() As Collection
+            Dim ColnEntVar() As Collection
             Dim ds As DataSet = New DataSet()
             Dim strRes(2) As String
             Dim strMsg(2) As String
-            ' Fills strFields and ds from the request XML using _ScrXmlSchema, so ScrXmlSchema
+            ' Fills ColnEntVar and ds from the request XML using _ScrXmlSchema, so ScrXmlSchema
             ' must be set before calling. ScrXmlCaption must also be set, or the caption lookups
             ' below get nothing.
-            objxml.FuncGetXMLString(strxml, strFields, ds, strerrmsg, _ScrXmlSchema)
-            strScreen = objWELNONOGEN.FnRtnEntColValue(strFields, "evMnuId")
-            strcrtdby = objWELNONOGEN.FnRtnEntColValue(strFields, "evUsrId")
-            strcrtddt = objWELNONOGEN.FnRtnEntColValue(strFields, "evLogDt")
-            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(strFields, "evDateTime")
-            strlang = objWELNONOGEN.FnRtnEntColValue(strFields, "evUsrBrwLang")
-            mode = objWELNONOGEN.FnRtnEntColValue(strFields, "evOprtnTag")
+            objxml.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
+            strScreen = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
+            strcrtdby = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+            strcrtddt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
+            strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
+            mode = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
             Dim strkeyvalue = ""
             Dim strkeyfield = ""
             Dim strkeycol = ""
@@ -240,13 +240,13 @@ Public Class clsBL_LoanRecovery
                         ' converts this to the usual "0" failure.
                         If strMsg(0) = "1" Then
                             dsXML = ObjTTdll.FnXMLToDS(strMsg(1), "")
-                            For x = 0 To dsXML.Tables(0).Rows.Count - 1 Step 1
-                                Dim strKeyVal As String
+                            For x = 0 To dsXML.Tables(0).Rows.Count - 1
+                                Dim strProofMsg As String
                                 ' Each message is built from the row's error number and control
                                 ' caption, and the offending VALUE is appended after a space.
-                                strKeyVal = objxml.FnGetMsg(dsXML.Tables(0).Rows(x).Item("ERRORNO"), strlang, dsXML.Tables(0).Rows(x).Item("CTRL"), strkeyfield, _ScrXmlCaption)
-                                strKeyVal = strKeyVal + " " + dsXML.Tables(0).Rows(x).Item("VALUE")
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsXML.Tables(0).Rows(x).Item("ERRORNO"), "VALIDATION", strKeyVal, "")
+                                strProofMsg = objxml.FnGetMsg(dsXML.Tables(0).Rows(x).Item("ERRORNO"), strlang, dsXML.Tables(0).Rows(x).Item("CTRL"), strkeyfield, _ScrXmlCaption)
+                                strProofMsg = strProofMsg + " " + dsXML.Tables(0).Rows(x).Item("VALUE")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsXML.Tables(0).Rows(x).Item("ERRORNO"), "VALIDATION", strProofMsg, "")
                             Next
                             strMsg(0) = "0"
                             strMsg(1) = strerrmsg
@@ -265,7 +265,7 @@ Public Class clsBL_LoanRecovery
                     DOB = ds.Tables("CUS_tCusMst").Rows(0).Item("DOB")
                     BusinessDate = ds.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
 
-                    ' For ConstCode "17", intA = 0 means the customer counts as 18 or older, and
+                    ' For ConstCode "17", intAgeFlag = 0 means the customer counts as 18 or older, and
                     ' that case is rejected with V261.
                     If ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode") = "17" Then
                         ' DateDiff by month counts calendar-month boundaries crossed and ignores
@@ -274,19 +274,19 @@ Public Class clsBL_LoanRecovery
                         If DateDiff(DateInterval.Month, DOB, BusinessDate) >= 216 Then
                             If DateDiff(DateInterval.Month, DOB, BusinessDate) = 216 Then
                                 If BusinessDate.Day >= DOB.Day Then
-                                    intA = 0
+                                    intAgeFlag = 0
                                 ElseIf BusinessDate.Day = DOB.Day - 1 Then
-                                    intA = 0
+                                    intAgeFlag = 0
                                 Else
-                                    intA = 1
+                                    intAgeFlag = 1
                                 End If
                             Else
-                                intA = 0
+                                intAgeFlag = 0
                             End If
                         Else
-                            intA = 1
+                            intAgeFlag = 1
                         End If
-                        If intA = 0 Then
+                        If intAgeFlag = 0 Then
                             strkeyfield = "CUS_tCusMst"
                             strkeycol = "DOB"
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
@@ -297,11 +297,11 @@ Public Class clsBL_LoanRecovery
                     Else
                         ' For other constitutions, the age limit applies only when the lookup
                         ' reports the constitution type "Individual" in slot 1.
-                        Dim ArrtIdTypeid(2) As String
+                        Dim arrConst(2) As String
                         Dim StrConstId As String
                         StrConstId = ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
-                        ArrtIdTypeid = objDAL.FuncConstTypeValidation(struniqueid, StrConstId)
-                        If ArrtIdTypeid(1) = "Individual" Then
+                        arrConst = objDAL.FuncConstTypeValidation(struniqueid, StrConstId)
+                        If arrConst(1) = "Individual" Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
                             If (DOB.AddYears(125) <= BusinessDate) Or (DOB.AddYears(18) > BusinessDate) Then
                                 strkeyfield = "CUS_tCusMst"
@@ -376,7 +376,7 @@ Public Class clsBL_LoanRecovery
             Else
                 strRes(0) = "-1"
             End If
-            strRes(1) = objxml.FuncSetXMLString(strFields, ds, strerrmsg)
+            strRes(1) = objxml.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
             Return strRes
         Catch ex As Exception
             Throw
@@ -390,16 +390,16 @@ Public Class clsBL_LoanRecovery
     ''' </summary>
     Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String()
         Try
-            Dim strFields() As Collection
+            Dim ColnEntVar() As Collection
             Dim ds As DataSet = New DataSet()
             Dim strRes(2), strMsg(2) As String
-            objxml.FuncGetXMLString(strxml, strFields, ds, strerrmsg, _ScrXmlSchema)
-            strScreen = objWELNONOGEN.FnRtnEntColValue(strFields, "evMnuId")
-            strcrtdby = objWELNONOGEN.FnRtnEntColValue(strFields, "evUsrId")
-            strcrtddt = objWELNONOGEN.FnRtnEntColValue(strFields, "evLogDt")
-            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(strFields, "evDateTime")
-            strlang = objWELNONOGEN.FnRtnEntColValue(strFields, "evUsrBrwLang")
-            mode = objWELNONOGEN.FnRtnEntColValue(strFields, "evOprtnTag")
+            objxml.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
+            strScreen = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
+            strcrtdby = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+            strcrtddt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
+            strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
+            mode = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
             Dim BrID As String
             Dim strKeyValue As String
             BrID = ds.Tables("CUS_tCusMst").Rows(0).Item("BrID")
@@ -413,14 +413,14 @@ Public Class clsBL_LoanRecovery
                 strMsg(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", ObjTTdll.FNReadResource("V017", strlang, "MSG"), "")
                 strMsg(1) = strerrmsg
-                strMsg(1) = objxml.FuncSetXMLString(strFields, ds, strerrmsg)
+                strMsg(1) = objxml.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
             End If
             If strMsg(0) = "0" Then
                 strRes(0) = "0"
             Else
                 strRes(0) = "-1"
             End If
-            strRes(1) = objxml.FuncSetXMLString(strFields, ds, strerrmsg)
+            strRes(1) = objxml.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
             Return strRes
         Catch ex As Exception
             Throw
@@ -433,13 +433,13 @@ Public Class clsBL_LoanRecovery
     ''' </summary>
     Public Function FnChkSum(ByVal strUniqueid As String, ByVal strxml As String, ByVal cusid As String, ByVal AllowOverride As Boolean) As String()
         Try
-            Dim strFields() As Collection
+            Dim ColnEntVar() As Collection
             Dim ds, dsResult As DataSet
             ds = New DataSet()
             dsResult = New DataSet()
             Dim strRes(2), strMsg(2) As String
             Dim StrCheckSum As String
-            objxml.FuncGetXMLString(strxml, strFields, ds, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             StrCheckSum = ds.Tables("CUS_tCusMst").Rows(0).Item("CheckSum")
             ' strMsg(1) from this lookup is result XML. An empty string means no result, which is
             ' reported as "-1".
@@ -456,7 +456,7 @@ Public Class clsBL_LoanRecovery
                             ' This message is always read in "en-US", not in the user's language.
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V091", "BREXCEPTIONS", ObjTTdll.FNReadResource("V091", "en-US", "MSG"), "")
                             strMsg(1) = strerrmsg
-                            strMsg(1) = objxml.FuncSetXMLString(strFields, ds, strerrmsg)
+                            strMsg(1) = objxml.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         Else
                             strMsg(0) = "-1"
                         End If
