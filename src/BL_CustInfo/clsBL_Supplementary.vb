@@ -85,11 +85,11 @@ Public Class clsBL_Supplementary
                 lstrTable = "CUS_tCusMst"
                 lstrColumn = "BrId"
                 Dim objDAL_SAMCommon As New DAL_SAMCommon
-                Dim lblnBranchtype As Boolean
+                Dim lblnValidBrId As Boolean
                 ' The branch is judged against the operating branch in TBLCONTROL.OprBrId and the
                 ' screen ID.
-                lblnBranchtype = objDAL_SAMCommon.FnIsValidBrId(struniqueid, lstrBrId, ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId"), strScreen)
-                If lblnBranchtype = False Then
+                lblnValidBrId = objDAL_SAMCommon.FnIsValidBrId(struniqueid, lstrBrId, ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId"), strScreen)
+                If lblnValidBrId = False Then
                     lstrCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, lstrTable, lstrColumn)
                     lstrMessage = ObjTTdll.FNReadResource("V025", strlang, "MSG")
                     Dim strVal As String = clsXMLMessage.FnAssgnMsgParam(lstrCaption, lstrMessage)
@@ -124,8 +124,8 @@ Public Class clsBL_Supplementary
             lstrBrId = ""
             '### Constituent validation Starts ###
             If mode <> "N" And mode <> "M" And mode <> "V" Then
-                Dim lstrConstituent As String
-                lstrConstituent = ""
+                Dim lstrValue As String
+                lstrValue = ""
                 lstrTable = "TBLCONTROL"
                 lstrColumn = "Address"
                 ' Address is mandatory for these tags: an empty value gives V001.
@@ -137,11 +137,11 @@ Public Class clsBL_Supplementary
                     arrError(1) = strerrmsg
                     arrstrOutPut(0) = "0"
                 End If
-                lstrConstituent = ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                lstrValue = ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                 lstrTable = "CUS_tCusMst"
                 lstrColumn = "ConstCode"
-                If lstrConstituent <> "" Then
-                    arrError = objdalcom.FuncIsValidConstitution(struniqueid, lstrConstituent)
+                If lstrValue <> "" Then
+                    arrError = objdalcom.FuncIsValidConstitution(struniqueid, lstrValue)
                     If arrError(0) = "0" Then
                         lstrCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, lstrTable, lstrColumn)
                         lstrMessage = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -159,13 +159,13 @@ Public Class clsBL_Supplementary
                     lstrColumn = ""
                     lstrCaption = ""
                     lstrMessage = ""
-                    lstrConstituent = ""
+                    lstrValue = ""
 
-                    lstrConstituent = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
+                    lstrValue = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
                     lstrTable = "CUS_tShrAcctMst"
                     lstrColumn = "Constituent"
-                    If lstrConstituent <> "" Then
-                        arrError = objdalcom.FuncIsValidConstituent(struniqueid, lstrConstituent)
+                    If lstrValue <> "" Then
+                        arrError = objdalcom.FuncIsValidConstituent(struniqueid, lstrValue)
                         If arrError(0) = "0" Then
                             lstrCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, lstrTable, lstrColumn)
                             lstrMessage = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -179,12 +179,12 @@ Public Class clsBL_Supplementary
                     lstrColumn = ""
                     lstrCaption = ""
                     lstrMessage = ""
-                    lstrConstituent = ""
-                    lstrConstituent = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+                    lstrValue = ""
+                    lstrValue = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
                     lstrTable = "CUS_tShrAcctMst"
                     lstrColumn = "PrdID"
-                    If lstrConstituent <> "" Then
-                        arrError = objDAL.FuncIsValidProduct(struniqueid, lstrConstituent)
+                    If lstrValue <> "" Then
+                        arrError = objDAL.FuncIsValidProduct(struniqueid, lstrValue)
                         If arrError(0) = "0" Then
                             lstrCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, lstrTable, lstrColumn)
                             lstrMessage = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -201,13 +201,13 @@ Public Class clsBL_Supplementary
                 lstrColumn = ""
                 lstrCaption = ""
                 lstrMessage = ""
-                lstrConstituent = ""
+                lstrValue = ""
 
-                lstrConstituent = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                lstrValue = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                 lstrTable = "CUS_tCusMst"
                 lstrColumn = "IntroducerID"
-                If lstrConstituent <> "" Then
-                    arrError = objdalcom.FuncIsValidCusID(struniqueid, lstrConstituent)
+                If lstrValue <> "" Then
+                    arrError = objdalcom.FuncIsValidCusID(struniqueid, lstrValue)
                     If arrError(0) = "0" Then
                         lstrCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, lstrTable, lstrColumn)
                         lstrMessage = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -223,7 +223,7 @@ Public Class clsBL_Supplementary
                 If mode = "NC" Or mode = "MC" Or mode = "GC" Then
 
                     Dim lobjDataSet As New DataSet
-                    Dim dsMemType As New DataSet
+                    Dim dsIDProofErr As New DataSet
                     lstrTable = "CUS_tMemTypes"
                     lstrColumn = "IdShrtDescr"
                     Dim strcomXml As String
@@ -240,13 +240,13 @@ Public Class clsBL_Supplementary
                         ' and VALUE columns. Each row becomes a message, then arrError(0) is
                         ' forced to "0" so the block below marks the output as failed.
                         If arrError(0) = "1" Then
-                            dsMemType = ObjTTdll.FnXMLToDS(arrError(1), "")
+                            dsIDProofErr = ObjTTdll.FnXMLToDS(arrError(1), "")
                             ' This loop declares its own intA, leaving the class field untouched.
-                            For intA As Integer = 0 To dsMemType.Tables(0).Rows.Count - 1
+                            For intA As Integer = 0 To dsIDProofErr.Tables(0).Rows.Count - 1
 
-                                lstrMessage = objxml.FnGetMsg(dsMemType.Tables(0).Rows(intA).Item("ERRORNO"), strlang, dsMemType.Tables(0).Rows(intA).Item("CTRL"), lstrTable, _ScrXmlCaption)
-                                lstrMessage = lstrMessage + " " + dsMemType.Tables(0).Rows(intA).Item("VALUE")
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsMemType.Tables(0).Rows(intA).Item("ERRORNO"), "VALIDATION", lstrMessage, "")
+                                lstrMessage = objxml.FnGetMsg(dsIDProofErr.Tables(0).Rows(intA).Item("ERRORNO"), strlang, dsIDProofErr.Tables(0).Rows(intA).Item("CTRL"), lstrTable, _ScrXmlCaption)
+                                lstrMessage = lstrMessage + " " + dsIDProofErr.Tables(0).Rows(intA).Item("VALUE")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsIDProofErr.Tables(0).Rows(intA).Item("ERRORNO"), "VALIDATION", lstrMessage, "")
                             Next intA
                             arrError(0) = "0"
                             arrError(1) = strerrmsg
@@ -260,26 +260,26 @@ Public Class clsBL_Supplementary
                     lstrColumn = ""
                     lstrCaption = ""
                     lstrMessage = ""
-                    lstrConstituent = ""
-                    Dim lstrDOB As Date
-                    Dim lstrBusnsDate As Date
+                    lstrValue = ""
+                    Dim dtDOB As Date
+                    Dim dtBusnsDate As Date
 
-                    lstrDOB = ds.Tables("CUS_tCusMst").Rows(0).Item("DOB")
-                    lstrBusnsDate = ds.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
+                    dtDOB = ds.Tables("CUS_tCusMst").Rows(0).Item("DOB")
+                    dtBusnsDate = ds.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
 
                     If ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode") = "17" Then
                         ' DateDiff by month counts month boundaries crossed, not whole months, so
                         ' reaching 216 (18 years) is settled by the day check below. intResult 0
                         ' raises V261, so this flags constitution 17 customers who have reached
                         ' 18.
-                        If DateDiff(DateInterval.Month, lstrDOB, lstrBusnsDate) >= 216 Then
-                            If DateDiff(DateInterval.Month, lstrDOB, lstrBusnsDate) = 216 Then
+                        If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate) >= 216 Then
+                            If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate) = 216 Then
                                 ' In the 216th month, a birth day of 10 is flagged on business day
                                 ' 10 or later and also on day 9, one day early. Day 8 gives
                                 ' intResult 1 and passes.
-                                If lstrBusnsDate.Day >= lstrDOB.Day Then
+                                If dtBusnsDate.Day >= dtDOB.Day Then
                                     intResult = 0
-                                ElseIf lstrBusnsDate.Day = lstrDOB.Day - 1 Then
+                                ElseIf dtBusnsDate.Day = dtDOB.Day - 1 Then
                                     intResult = 0
                                 Else
                                     intResult = 1
@@ -301,15 +301,15 @@ Public Class clsBL_Supplementary
                         End If
                     Else
 
-                        Dim strError(2) As String
+                        Dim arrConst(2) As String
                         Dim strConst As String
                         strConst = ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
-                        strError = objDAL.FuncConstTypeValidation(struniqueid, strConst)
+                        arrConst = objDAL.FuncConstTypeValidation(struniqueid, strConst)
                         ' Element 1 of the result names the constitution type; only "Individual"
                         ' gets the 18 to 124 year range check.
-                        If strError(1) = "Individual" Then
+                        If arrConst(1) = "Individual" Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
-                            If lstrDOB.AddYears(125) <= lstrBusnsDate Or lstrDOB.AddYears(18) > lstrBusnsDate Then
+                            If dtDOB.AddYears(125) <= dtBusnsDate Or dtDOB.AddYears(18) > dtBusnsDate Then
                                 lstrTable = "CUS_tCusMst"
                                 lstrColumn = "DOB"
                                 lstrMessage = ObjTTdll.FNReadResource("V261", strlang, "MSG")
@@ -327,18 +327,18 @@ Public Class clsBL_Supplementary
                     lstrColumn = ""
                     lstrCaption = ""
                     lstrMessage = ""
-                    lstrConstituent = ""
+                    lstrValue = ""
 
                     Dim strData As String
-                    lstrConstituent = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                    lstrValue = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                     Dim lstrIntroBrId As String
                     lstrIntroBrId = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
                     lstrTable = "CUS_tCusMst"
                     lstrColumn = "IntroducerID"
-                    If lstrConstituent <> "" Then
+                    If lstrValue <> "" Then
                         ' The introducer is validated together with its own branch from IntroBrID;
                         ' failure gives V048.
-                        arrError = objDAL.FuncIsValidIntroId(struniqueid, lstrConstituent, lstrIntroBrId)
+                        arrError = objDAL.FuncIsValidIntroId(struniqueid, lstrValue, lstrIntroBrId)
                         If arrError(0) = "0" Then
                             lstrCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, lstrTable, lstrColumn)
                             lstrMessage = ObjTTdll.FNReadResource("V048", strlang, "MSG")
@@ -353,17 +353,17 @@ Public Class clsBL_Supplementary
                 lstrColumn = ""
                 lstrCaption = ""
                 lstrMessage = ""
-                lstrConstituent = ""
+                lstrValue = ""
 
 
                 ' The employee ID is checked only for staff types TS and RS, and an empty ID is
                 ' skipped.
                 If ds.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "TS" Or ds.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "RS" Then
-                    lstrConstituent = ds.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
-                    If lstrConstituent <> "" Then
+                    lstrValue = ds.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
+                    If lstrValue <> "" Then
                         lstrTable = "CUS_tCusMst"
                         lstrColumn = "EmpId"
-                        arrError = objDAL.FuncIsValidEmpId(struniqueid, lstrConstituent)
+                        arrError = objDAL.FuncIsValidEmpId(struniqueid, lstrValue)
                         If arrError(0) = "0" Then
                             lstrCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, lstrTable, lstrColumn)
                             lstrMessage = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -460,23 +460,23 @@ Public Class clsBL_Supplementary
     Public Function FnChkSum(ByVal strUniqueid As String, ByVal strxml As String, ByVal cusid As String, ByVal AllowOverride As Boolean) As String()
         Try
             Dim XmlString As String
-            Dim easycheck As String
+            Dim strCheckSum As String
             Dim lstrCaption As String, lstrMessage As String
             Dim arrstrOutPut(2) As String
             Dim arrError(2) As String
             Dim ds As New DataSet
-            Dim ws As New DataSet
+            Dim dsResult As New DataSet
             Dim arrCollection() As Collection
             objxml.FuncGetXMLString(strxml, arrCollection, ds, strerrmsg, _ScrXmlSchema)
-            easycheck = ds.Tables("CUS_tCusMst").Rows(0).Item("CheckSum")
-            arrError = objDAL.FuncCUS_sSelCheckSum(strUniqueid, easycheck, cusid)
+            strCheckSum = ds.Tables("CUS_tCusMst").Rows(0).Item("CheckSum")
+            arrError = objDAL.FuncCUS_sSelCheckSum(strUniqueid, strCheckSum, cusid)
             ' An empty result string means no matching checksum, so the check passes.
             If arrError(1) <> "" Then
-                ws = ObjTTdll.FnXMLToDS(arrError(1), "")
+                dsResult = ObjTTdll.FnXMLToDS(arrError(1), "")
 
                 If Not AllowOverride Then
-                    If ws.Tables.Count > 0 Then
-                        If ws.Tables(0).Rows.Count > 0 Then
+                    If dsResult.Tables.Count > 0 Then
+                        If dsResult.Tables(0).Rows.Count > 0 Then
                             arrError(0) = "0"
                             ' This function never reads evUsrBrwLang, so the message text is
                             ' always read in en-US.
