@@ -57,16 +57,16 @@ Public Class clsBL_SurrenderLev
             strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(arrxml, "evDateTime")
             strlang = objWELNONOGEN.FnRtnEntColValue(arrxml, "evUsrBrwLang")
             mode = objWELNONOGEN.FnRtnEntColValue(arrxml, "evOprtnTag")
-            Dim strBrID, strTable, strField, strCaption, strVal As String
+            Dim strValue, strTable, strField, strCaption, strVal As String
             If mode = "N" Or mode = "M" Or mode = "V" Then
-                strBrID = CType(dsxml.Tables("CUS_tCusMst").Rows(0).Item("BrID"), String)
+                strValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("BrID")
                 strTable = "CUS_tCusMst"
                 strField = "BrId"
                 Dim objChkValid As New DAL_SAMCommon
                 ' Compares the record's branch with the operator's branch taken from TBLCONTROL,
                 ' together with the screen ID.
-                Dim BrID As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
-                Dim blnValidBrId As Boolean = objChkValid.FnIsValidBrId(struniqueid, strBrID, BrID, strScreen)
+                Dim strOprBrId As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
+                Dim blnValidBrId As Boolean = objChkValid.FnIsValidBrId(struniqueid, strValue, strOprBrId, strScreen)
                 If Not blnValidBrId Then
                     strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                     strVal = ObjTTdll.FNReadResource("V025", strlang, "MSG")
@@ -97,11 +97,11 @@ Public Class clsBL_SurrenderLev
                     arrKey(0) = "0"
                 End If
             End If
-            strBrID = ""
+            strValue = ""
             ' Detail checks for every mode other than N, M and V. Some of them test arrError(0)
             ' without a DAL call of their own, so they act on whatever result arrError last held.
             If mode <> "N" And mode <> "M" And mode <> "V" Then
-                strBrID = ""
+                strValue = ""
 
                 strTable = "TBLCONTROL"
                 strField = "Address"
@@ -112,11 +112,11 @@ Public Class clsBL_SurrenderLev
                     arrError(1) = strerrmsg
                     arrKey(0) = "0"
                 End If
-                strBrID = dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                strValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                 strTable = "CUS_tCusMst"
                 strField = "ConstCode"
-                If strBrID <> "" Then
-                    arrError = objdalcom.FuncIsValidConstitution(struniqueid, strBrID)
+                If strValue <> "" Then
+                    arrError = objdalcom.FuncIsValidConstitution(struniqueid, strValue)
                     If arrError(0) = "0" Then
                         strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                         strVal = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -133,12 +133,12 @@ Public Class clsBL_SurrenderLev
                     strField = ""
                     strCaption = ""
                     strVal = ""
-                    strBrID = ""
-                    strBrID = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
+                    strValue = ""
+                    strValue = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
                     strTable = "CUS_tShrAcctMst"
                     strField = "Constituent"
-                    If strBrID <> "" Then
-                        arrError = objdalcom.FuncIsValidConstituent(struniqueid, strBrID)
+                    If strValue <> "" Then
+                        arrError = objdalcom.FuncIsValidConstituent(struniqueid, strValue)
                         If arrError(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             strVal = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -152,13 +152,13 @@ Public Class clsBL_SurrenderLev
                     strField = ""
                     strCaption = ""
                     strVal = ""
-                    strBrID = ""
-                    strBrID = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+                    strValue = ""
+                    strValue = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
 
                     strTable = "CUS_tShrAcctMst"
                     strField = "PrdID"
-                    If strBrID <> "" Then
-                        arrError = objDAL.FuncIsValidProduct(struniqueid, strBrID)
+                    If strValue <> "" Then
+                        arrError = objDAL.FuncIsValidProduct(struniqueid, strValue)
                         If arrError(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             strVal = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -173,12 +173,12 @@ Public Class clsBL_SurrenderLev
                 strField = ""
                 strCaption = ""
                 strVal = ""
-                strBrID = ""
-                strBrID = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                strValue = ""
+                strValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                 strTable = "CUS_tCusMst"
                 strField = "IntroducerID"
-                If strBrID <> "" Then
-                    arrError = objdalcom.FuncIsValidCusID(struniqueid, strBrID)
+                If strValue <> "" Then
+                    arrError = objdalcom.FuncIsValidCusID(struniqueid, strValue)
                     If arrError(0) = "0" Then
                         strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                         strVal = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -190,8 +190,8 @@ Public Class clsBL_SurrenderLev
                 End If
                 ' ID proofs, age limits and the introducer lookup run only in modes NC, MC and GC.
                 If mode = "NC" Or mode = "MC" Or mode = "GC" Then
-                    Dim dsAll As New DataSet
-                    Dim dsDes As New DataSet
+                    Dim dsIDProof As New DataSet
+                    Dim dsIDProofErr As New DataSet
                     Dim strDescri As String
                     Dim strErrorVal As String
                     strTable = "CUS_tMemTypes"
@@ -199,22 +199,22 @@ Public Class clsBL_SurrenderLev
                     ' The ID-proof grid comes in as XML inside a column. It is loaded into a
                     ' DataSet and written back out so it can be passed on as one document.
                     strDescri = dsxml.Tables("CUS_tMemTypes").Rows(0).Item("Description_GrdXml")
-                    dsAll = ObjTTdll.FnXMLToDS(strDescri, "")
+                    dsIDProof = ObjTTdll.FnXMLToDS(strDescri, "")
                     ' Writing the DataSet out escapes the embedded markup. These replacements turn
                     ' the escaped quotes, angle brackets and line-break entities back into raw
                     ' characters before the DAL parses the text.
-                    strDescri = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsAll), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                    strDescri = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIDProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                     If strDescri <> "" Then
                         arrError = objDAL.FN_FuncIsValidIDProof(struniqueid, strDescri)
                         ' Here "1" means the DAL returned a list of errors. Each row holds
                         ' ERRORNO, CTRL and VALUE. Each row becomes its own message, with VALUE
                         ' added after the localized text.
                         If arrError(0) = "1" Then
-                            dsDes = ObjTTdll.FnXMLToDS(arrError(1), "")
-                            For intA As Integer = 0 To dsDes.Tables(0).Rows.Count - 1
-                                strErrorVal = objxml.FnGetMsg(dsDes.Tables(0).Rows(intA).Item("ERRORNO"), strlang, dsDes.Tables(0).Rows(intA).Item("CTRL"), strTable, _ScrXmlCaption)
-                                strErrorVal = strErrorVal + " " + dsDes.Tables(0).Rows(intA).Item("VALUE")
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, (dsDes.Tables(0).Rows(intA).Item("ERRORNO")), "VALIDATION", (strErrorVal), "")
+                            dsIDProofErr = ObjTTdll.FnXMLToDS(arrError(1), "")
+                            For intA As Integer = 0 To dsIDProofErr.Tables(0).Rows.Count - 1
+                                strErrorVal = objxml.FnGetMsg(dsIDProofErr.Tables(0).Rows(intA).Item("ERRORNO"), strlang, dsIDProofErr.Tables(0).Rows(intA).Item("CTRL"), strTable, _ScrXmlCaption)
+                                strErrorVal = strErrorVal + " " + dsIDProofErr.Tables(0).Rows(intA).Item("VALUE")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsIDProofErr.Tables(0).Rows(intA).Item("ERRORNO"), "VALIDATION", strErrorVal, "")
                             Next
                             ' Flipped to "0" so the rest of the method sees these ID-proof errors
                             ' as a failure.
@@ -229,7 +229,7 @@ Public Class clsBL_SurrenderLev
                     strField = ""
                     strCaption = ""
                     strVal = ""
-                    strBrID = ""
+                    strValue = ""
                     ' Both values are converted straight to Date. An empty or malformed DOB or
                     ' BusnsDate throws here, and the error is rethrown to the caller.
                     Dim DOB As Date = dsxml.Tables("CUS_tCusMst").Rows(0).Item("DOB")
@@ -272,7 +272,7 @@ Public Class clsBL_SurrenderLev
                         arrConst = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
                         If arrConst(1) = "Individual" Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
-                            If DOB.AddYears(125) <= BusnsDate Or DOB.AddYears(18) > BusnsDate Then  ' Date of Birth (age should not be < 18 or >= 125)
+                            If DOB.AddYears(125) <= BusnsDate Or DOB.AddYears(18) > BusnsDate Then
                                 strTable = "CUS_tCusMst"
                                 strField = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
@@ -286,15 +286,15 @@ Public Class clsBL_SurrenderLev
                     strField = ""
                     strCaption = ""
                     strVal = ""
-                    strBrID = ""
-                    strBrID = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                    strValue = ""
+                    strValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                     ' The introducer is looked up together with its own branch, so the same ID
                     ' under another branch does not match.
                     Dim strIntroBranch As String = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
                     strTable = "CUS_tCusMst"
                     strField = "IntroducerID"
-                    If strBrID <> "" Then
-                        arrError = objDAL.FuncIsValidIntroId(struniqueid, strBrID, strIntroBranch)
+                    If strValue <> "" Then
+                        arrError = objDAL.FuncIsValidIntroId(struniqueid, strValue, strIntroBranch)
                         If arrError(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             strVal = ObjTTdll.FNReadResource("V048", strlang, "MSG")
@@ -309,16 +309,16 @@ Public Class clsBL_SurrenderLev
                 strField = ""
                 strCaption = ""
                 strVal = ""
-                strBrID = ""
+                strValue = ""
                 ' Only staff types TS and RS must give an employee ID. An empty EmpId skips the
                 ' lookup.
                 If dsxml.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "TS" Or dsxml.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "RS" Then
-                    strBrID = dsxml.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
-                    If strBrID <> "" Then
+                    strValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
+                    If strValue <> "" Then
 
                         strTable = "CUS_tCusMst"
                         strField = "EmpId"
-                        arrError = objDAL.FuncIsValidEmpId(struniqueid, strBrID)
+                        arrError = objDAL.FuncIsValidEmpId(struniqueid, strValue)
                         If arrError(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             Dim strmsginfo As String
@@ -402,9 +402,9 @@ Public Class clsBL_SurrenderLev
             Dim arrError(2) As String
             Dim arrxml() As Collection = Nothing
             objxml.FuncGetXMLString(strxml, arrxml, dsxml, strerrmsg, _ScrXmlSchema)
-            Dim checksum1 As String
-            checksum1 = dsxml.Tables("CUS_tCusMst").Rows(0).Item("CheckSum")
-            arrError = objDAL.FuncCUS_sSelCheckSum(strUniqueid, checksum1, cusid)
+            Dim strCheckSum As String
+            strCheckSum = dsxml.Tables("CUS_tCusMst").Rows(0).Item("CheckSum")
+            arrError = objDAL.FuncCUS_sSelCheckSum(strUniqueid, strCheckSum, cusid)
             ' An empty element 1 means the DAL returned no matches, which passes as "-1".
             If (arrError(1) <> "") Then
                 dsret = ObjTTdll.FnXMLToDS(arrError(1), "")
