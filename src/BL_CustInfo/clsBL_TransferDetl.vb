@@ -108,14 +108,14 @@ Namespace BL_CustInfo
             ' accumulate in strerrmsg.
             Try
                 Dim objData As DataSet
-                Dim arr() As Collection
+                Dim ColnEntVar() As Collection
                 Dim returnarray() As String
                 Dim errormessage() As String
                 Dim TblNm_Error As String
                 Dim ColNm As String
                 Dim strCaption As String
-                Dim strBrId As String
-                Dim strmsg_ As String
+                Dim strValue As String
+                Dim strMsgText As String
 
                 objData = New DataSet
                 ReDim returnarray(2)
@@ -124,16 +124,16 @@ Namespace BL_CustInfo
                 '
                 'Call Function to Get All Fields from XML
                 '
-                objxml.FuncGetXMLString(strxml, arr, objData, strerrmsg, _ScrXmlSchema)
+                objxml.FuncGetXMLString(strxml, ColnEntVar, objData, strerrmsg, _ScrXmlSchema)
 
                 ' These envelope values are stored in class fields, so an instance keeps the
                 ' values of the most recent call.
-                strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evMnuId")
-                strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evUsrId")
-                strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evLogDt")
-                strCrtdDtTime = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evDateTime")   'Added on 20080731
-                strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evUsrBrwLang")
-                mode = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evOprtnTag")
+                strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
+                strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+                strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+                strCrtdDtTime = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")   'Added on 20080731
+                strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
+                mode = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
 
                 ' ****************************validation of valid branch id***************************
                 If mode = "N" Or mode = "M" Or mode = "V" Then
@@ -141,28 +141,28 @@ Namespace BL_CustInfo
                     ' Assumes the request carries CUS_tCusMst and TBLCONTROL with at least one row
                     ' each. A missing table or an empty one throws here, and the Catch rethrows
                     ' it.
-                    strBrId = objData.Tables("CUS_tCusMst").Rows(0).Item("BrID")
+                    strValue = objData.Tables("CUS_tCusMst").Rows(0).Item("BrID")
                     TblNm_Error = "CUS_tCusMst"
                     ColNm = "BrId"
                     Dim ObjSAMCommon As New DAL_SAMCommon
                     ' The operating branch comes from TBLCONTROL, not from the customer row, and
                     ' FnIsValidBrId checks both.
                     Dim strOprBrId As String = objData.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
-                    Dim Isbrvalid As Boolean = ObjSAMCommon.FnIsValidBrId(struniqueid, strBrId, strOprBrId, strScreen)
+                    Dim Isbrvalid As Boolean = ObjSAMCommon.FnIsValidBrId(struniqueid, strValue, strOprBrId, strScreen)
 
                     If Isbrvalid = False Then
                         strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
-                        strmsg_ = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                        Dim msg_ As String
-                        msg_ = clsXMLMessage.FnAssgnMsgParam(strCaption, strmsg_)
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", msg_, "")
+                        strMsgText = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                        Dim strMsgParam As String
+                        strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsgText)
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsgParam, "")
                         errormessage(1) = strerrmsg
                         returnarray(0) = "0"
                     End If
                     TblNm_Error = ""
                     ColNm = ""
                     strCaption = ""
-                    strmsg_ = ""
+                    strMsgText = ""
                 End If
                 '********************branch validation end here****************************
                 '**validation for existence of member in both discrepency and custdetl
@@ -176,44 +176,44 @@ Namespace BL_CustInfo
                     errormessage = objDAL.FunCusIDChk(struniqueid, strcusid)
                     If errormessage(0) = "0" Then 'member id not exists in the database
                         strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
-                        strmsg_ = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                        Dim msg_ As String
-                        msg_ = clsXMLMessage.FnAssgnMsgParam(strCaption, strmsg_)
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", msg_, "")
+                        strMsgText = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                        Dim strMsgParam As String
+                        strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsgText)
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsgParam, "")
                         errormessage(1) = strerrmsg
                         returnarray(0) = "0"
                     End If
 
                 End If
                 '********************END****************************
-                strBrId = ""
+                strValue = ""
                 'Second Line Validation 
                 '*****check whether mailing address exists*********
                 If mode <> "N" And mode <> "M" And mode <> "V" Then
-                    strBrId = ""
+                    strValue = ""
                     TblNm_Error = "TBLCONTROL"
                     ColNm = "Address"
                     If objData.Tables("TBLCONTROL").Rows(0).Item("Address") = "" Then
                         strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
-                        strmsg_ = ObjTTdll.FNReadResource("V001", strlang, "MSG")
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(strCaption, strmsg_), "")
+                        strMsgText = ObjTTdll.FNReadResource("V001", strlang, "MSG")
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(strCaption, strMsgText), "")
                         errormessage(1) = strerrmsg
                         returnarray(0) = "0"
                     End If
-                    strBrId = objData.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                    strValue = objData.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                     TblNm_Error = "CUS_tCusMst"
                     ColNm = "ConstCode"
                     '******check constitution existence *****
-                    If strBrId <> "" Then
+                    If strValue <> "" Then
 
-                        errormessage = objdalcom.FuncIsValidConstitution(struniqueid, strBrId)
+                        errormessage = objdalcom.FuncIsValidConstitution(struniqueid, strValue)
                         If errormessage(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
 
-                            strmsg_ = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            Dim msg_ As String
-                            msg_ = clsXMLMessage.FnAssgnMsgParam(strCaption, strmsg_)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", msg_, "")
+                            strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            Dim strMsgParam As String
+                            strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsgText)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgParam, "")
                             errormessage(1) = strerrmsg
                             returnarray(0) = "0"
                         End If
@@ -225,21 +225,21 @@ Namespace BL_CustInfo
                         TblNm_Error = ""
                         ColNm = ""
                         strCaption = ""
-                        strmsg_ = ""
-                        strBrId = ""
+                        strMsgText = ""
+                        strValue = ""
                         ' The share-account Constituent and product checks run only when
                         ' CustomerType is exactly "Member".
-                        strBrId = objData.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
+                        strValue = objData.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
                         TblNm_Error = "CUS_tShrAcctMst"
                         ColNm = "Constituent"
-                        If strBrId <> "" Then
-                            errormessage = objdalcom.FuncIsValidConstituent(struniqueid, strBrId)
+                        If strValue <> "" Then
+                            errormessage = objdalcom.FuncIsValidConstituent(struniqueid, strValue)
                             If errormessage(0) = "0" Then
                                 strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
-                                strmsg_ = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                                Dim msg_ As String
-                                msg_ = clsXMLMessage.FnAssgnMsgParam(strCaption, strmsg_)
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", msg_, "")
+                                strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                Dim strMsgParam As String
+                                strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsgText)
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgParam, "")
                                 errormessage(1) = strerrmsg
                                 returnarray(0) = "0"
                             End If
@@ -248,22 +248,22 @@ Namespace BL_CustInfo
                         TblNm_Error = ""
                         ColNm = ""
                         strCaption = ""
-                        strmsg_ = ""
-                        strBrId = ""
-                        strBrId = objData.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+                        strMsgText = ""
+                        strValue = ""
+                        strValue = objData.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
                         TblNm_Error = "CUS_tShrAcctMst"
                         ColNm = "PrdID"
-                        If strBrId <> "" Then
+                        If strValue <> "" Then
                             ' FuncIsValidProduct returns "0" in element (0) for a product that
                             ' fails its check, and that raises V002 against PrdID.
-                            errormessage = objDAL.FuncIsValidProduct(struniqueid, strBrId)
+                            errormessage = objDAL.FuncIsValidProduct(struniqueid, strValue)
                             If errormessage(0) = "0" Then
                                 strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
-                                strmsg_ = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                                Dim msg_ As String
-                                msg_ = clsXMLMessage.FnAssgnMsgParam(strCaption, strmsg_)
+                                strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                Dim strMsgParam As String
+                                strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsgText)
 
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", msg_, "")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgParam, "")
                                 errormessage(1) = strerrmsg
                                 returnarray(0) = "0"
                             End If
@@ -272,20 +272,20 @@ Namespace BL_CustInfo
                     TblNm_Error = ""
                     ColNm = ""
                     strCaption = ""
-                    strmsg_ = ""
-                    strBrId = ""
-                    strBrId = objData.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                    strMsgText = ""
+                    strValue = ""
+                    strValue = objData.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                     TblNm_Error = "CUS_tCusMst"
                     ColNm = "IntroducerID"
 
-                    If strBrId <> "" Then
-                        errormessage = objdalcom.FuncIsValidCusID(struniqueid, strBrId)
+                    If strValue <> "" Then
+                        errormessage = objdalcom.FuncIsValidCusID(struniqueid, strValue)
                         If errormessage(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
-                            strmsg_ = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            Dim msg_ As String
-                            msg_ = clsXMLMessage.FnAssgnMsgParam(strCaption, strmsg_)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", msg_, "")
+                            strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            Dim strMsgParam As String
+                            strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsgText)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgParam, "")
                             errormessage(1) = strerrmsg
                             returnarray(0) = "0"
                         End If
@@ -343,8 +343,8 @@ Namespace BL_CustInfo
                         TblNm_Error = ""
                         ColNm = ""
                         strCaption = ""
-                        strmsg_ = ""
-                        strBrId = ""
+                        strMsgText = ""
+                        strValue = ""
                         '********* check member age ************
                         Dim dtMemDOB As Date
                         Dim dtAppnDate As Date
@@ -412,25 +412,25 @@ Namespace BL_CustInfo
                         TblNm_Error = ""
                         ColNm = ""
                         strCaption = ""
-                        strmsg_ = ""
-                        strBrId = ""
-                        Dim strBrId1 As String
-                        strBrId = objData.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                        strMsgText = ""
+                        strValue = ""
+                        Dim strIntroBrId As String
+                        strValue = objData.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                         ' The introducer is validated together with its own branch, IntroBrID, not
                         ' the customer's branch.
-                        strBrId1 = objData.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
+                        strIntroBrId = objData.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
                         TblNm_Error = "CUS_tCusMst"
                         ColNm = "IntroducerID"
-                        If strBrId <> "" Then
+                        If strValue <> "" Then
                             ' "0" from FuncIsValidIntroId raises V048, which is distinct from the
                             ' V002 used for other lookups.
-                            errormessage = objDAL.FuncIsValidIntroId(struniqueid, strBrId, strBrId1)
+                            errormessage = objDAL.FuncIsValidIntroId(struniqueid, strValue, strIntroBrId)
                             If errormessage(0) = "0" Then
                                 strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
-                                strmsg_ = ObjTTdll.FNReadResource("V048", strlang, "MSG")
-                                Dim msg_ As String
-                                msg_ = clsXMLMessage.FnAssgnMsgParam(strCaption, strmsg_)
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", msg_, "")
+                                strMsgText = ObjTTdll.FNReadResource("V048", strlang, "MSG")
+                                Dim strMsgParam As String
+                                strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsgText)
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", strMsgParam, "")
                                 errormessage(1) = strerrmsg
                                 returnarray(0) = "0"
                             End If
@@ -439,30 +439,30 @@ Namespace BL_CustInfo
                     TblNm_Error = ""
                     ColNm = ""
                     strCaption = ""
-                    strmsg_ = ""
-                    strBrId = ""
+                    strMsgText = ""
+                    strValue = ""
 
                     ' The employee ID is checked only when WhetherStaff is "TS" or "RS" and EmpId
                     ' is not empty.
                     If (objData.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "TS" Or objData.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "RS") Then
-                        strBrId = objData.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
-                        If strBrId <> "" Then
+                        strValue = objData.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
+                        If strValue <> "" Then
                             TblNm_Error = "CUS_tCusMst"
                             ColNm = "EmpId"
-                            errormessage = objDAL.FuncIsValidEmpId(struniqueid, strBrId)
+                            errormessage = objDAL.FuncIsValidEmpId(struniqueid, strValue)
                             If errormessage(0) = "0" Then
                                 strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblNm_Error, ColNm)
-                                strmsg_ = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                                Dim msg_ As String
-                                msg_ = clsXMLMessage.FnAssgnMsgParam(strCaption, strmsg_)
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", msg_, "")
+                                strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                Dim strMsgParam As String
+                                strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsgText)
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgParam, "")
                                 errormessage(1) = strerrmsg
                                 returnarray(0) = "0"
                             End If
                             TblNm_Error = ""
                             ColNm = ""
                             strCaption = ""
-                            strmsg_ = ""
+                            strMsgText = ""
                         End If
                     End If
                 End If
@@ -477,7 +477,7 @@ Namespace BL_CustInfo
 
                 ' Element (1) carries the request XML rebuilt with the accumulated message list.
                 ' Element (2) is never set.
-                returnarray(1) = objxml.FuncSetXMLString(arr, objData, strerrmsg)
+                returnarray(1) = objxml.FuncSetXMLString(ColnEntVar, objData, strerrmsg)
 
                 Return returnarray
             Catch
@@ -492,31 +492,31 @@ Namespace BL_CustInfo
         Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String()
             Try
                 Dim objData As DataSet
-                Dim arr() As Collection
+                Dim ColnEntVar() As Collection
                 Dim returnarray() As String
                 Dim errormessage() As String
                 Dim strBrId As String
-                Dim stracctmst As String
+                Dim strCusId As String
 
                 objData = New DataSet()
                 ReDim returnarray(2)
                 ReDim errormessage(2)
-                objxml.FuncGetXMLString(strxml, arr, objData, strerrmsg, _ScrXmlSchema)
+                objxml.FuncGetXMLString(strxml, ColnEntVar, objData, strerrmsg, _ScrXmlSchema)
 
-                strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evMnuId")
-                strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evUsrId")
-                strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evLogDt")
-                strCrtdDtTime = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evDateTime")    'Added on 20080731
-                strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evUsrBrwLang")
-                mode = objTHEMEPROCBSGEN.FnRtnEntColValue(arr, "evOprtnTag")
+                strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
+                strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+                strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+                strCrtdDtTime = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")    'Added on 20080731
+                strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
+                mode = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
                 '****call exists function*********
                 strBrId = objData.Tables("CUS_tCusMst").Rows(0).Item("BrID")
 
                 ' The table name differs in case from "CUS_tCusMst". DataTableCollection falls
                 ' back to a case-insensitive match when exactly one table matches, so this reaches
                 ' the same table.
-                stracctmst = objData.Tables("Cus_tCusMst").Rows(0).Item("CusId")
-                errormessage = objDAL.Fn_schkExists(strUniqueid, strBrId, stracctmst)
+                strCusId = objData.Tables("Cus_tCusMst").Rows(0).Item("CusId")
+                errormessage = objDAL.Fn_schkExists(strUniqueid, strBrId, strCusId)
 
                 If errormessage(0) = "0" Then
                     errormessage(0) = "0"
@@ -524,7 +524,7 @@ Namespace BL_CustInfo
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", ObjTTdll.FNReadResource("V017", strlang, "MSG"), "")
                     errormessage(1) = strerrmsg
 
-                    errormessage(1) = objxml.FuncSetXMLString(arr, objData, strerrmsg)
+                    errormessage(1) = objxml.FuncSetXMLString(ColnEntVar, objData, strerrmsg)
 
                 End If
                 If errormessage(0) = "0" Then
@@ -534,7 +534,7 @@ Namespace BL_CustInfo
                 End If
                 ' The returned XML is rebuilt here from strerrmsg, so the message is carried in
                 ' returnarray(1).
-                returnarray(1) = objxml.FuncSetXMLString(arr, objData, strerrmsg)
+                returnarray(1) = objxml.FuncSetXMLString(ColnEntVar, objData, strerrmsg)
 
                 Return returnarray
             Catch
@@ -550,19 +550,19 @@ Namespace BL_CustInfo
             Try
                 Dim objData As DataSet
                 Dim ds As DataSet
-                Dim arr() As Collection
+                Dim ColnEntVar() As Collection
                 Dim returnarray() As String
                 Dim errormessage() As String
-                Dim strBrId As String
+                Dim strCheckSum As String
 
                 objData = New DataSet()
                 ds = New DataSet()
                 ReDim returnarray(2)
                 ReDim errormessage(2)
-                objxml.FuncGetXMLString(strxml, arr, objData, strerrmsg, _ScrXmlSchema)
-                strBrId = objData.Tables("CUS_tCusMst").Rows(0).Item("CheckSum")
+                objxml.FuncGetXMLString(strxml, ColnEntVar, objData, strerrmsg, _ScrXmlSchema)
+                strCheckSum = objData.Tables("CUS_tCusMst").Rows(0).Item("CheckSum")
 
-                errormessage = objDAL.FuncCUS_sSelCheckSum(strUniqueid, strBrId, cusid)
+                errormessage = objDAL.FuncCUS_sSelCheckSum(strUniqueid, strCheckSum, cusid)
 
                 ' An empty element (1) from the DAL means no matching checksum record, and the
                 ' request passes with "-1".
@@ -581,7 +581,7 @@ Namespace BL_CustInfo
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V091", "BREXCEPTIONS", ObjTTdll.FNReadResource("V091", "en-US", "MSG"), "")
                                 errormessage(1) = strerrmsg
 
-                                errormessage(1) = objxml.FuncSetXMLString(arr, objData, strerrmsg)
+                                errormessage(1) = objxml.FuncSetXMLString(ColnEntVar, objData, strerrmsg)
                             Else
                                 errormessage(0) = "-1"
                             End If
