@@ -67,17 +67,17 @@ Namespace BL_CustInfo
                 Dim strCountry As String
                 Dim strErrMessage As String
                 Dim ErrMsg() As String
-                Dim intaa As Integer
+                Dim intRow As Integer
                 Dim strBrId As String
                 Dim strpgmtyp As String
                 Dim strXMLSETSuggestions As String
-                Dim b(2) As String
+                Dim strRes(2) As String
                 Dim strxmlSetSuggestionForCity As String
 
                 ' ReDim ErrMsg(2) gives indexes 0 to 2. Only 0 (status) and 1 (reply XML) are
                 ' filled.
                 ReDim ErrMsg(2)
-                ReDim b(2)
+                ReDim strRes(2)
 
                 objxml.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
                 strScreen = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
@@ -89,16 +89,16 @@ Namespace BL_CustInfo
                 struniqueid = strScreen & strcrtdby & strcrtddt
                 mode = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
 
-                ' Branch ids are read only for modes N, M and V. intaa is never assigned, so the
+                ' Branch ids are read only for modes N, M and V. intRow is never assigned, so the
                 ' row read is always the first row, index 0.
                 If mode = "N" Or mode = "M" Or mode = "V" Then
                     ' TBLCONTROL must exist with at least one row holding BrID and OprBrId.
                     ' Otherwise the lookup throws, and the Catch below passes the exception on to
                     ' the caller.
-                    strBrId = ds.Tables("TBLCONTROL").Rows(intaa).Item("BrID")
-                    Dim obju As New DAL_SAMCommon
+                    strBrId = ds.Tables("TBLCONTROL").Rows(intRow).Item("BrID")
+                    Dim objSAMCommon As New DAL_SAMCommon
                     Dim OprBrId As String
-                    OprBrId = ds.Tables("TBLCONTROL").Rows(intaa).Item("OprBrId")
+                    OprBrId = ds.Tables("TBLCONTROL").Rows(intRow).Item("OprBrId")
                     strErrMessage = ""
                     strpgmtyp = ""
                     strXMLSETSuggestions = ""
@@ -132,16 +132,16 @@ Namespace BL_CustInfo
                 Dim strCountry As String
                 Dim strErrMessage As String
                 Dim ErrMsg() As String
-                Dim intaa As Integer
+                Dim intRow As Integer
                 Dim strBrId As String
                 Dim strpgmtyp As String
                 Dim strXMLSETSuggestions As String
-                Dim b(2) As String
+                Dim strRes(2) As String
                 Dim strxmlSetSuggestionForCity As String
 
 
                 ReDim ErrMsg(2)
-                ReDim b(2)
+                ReDim strRes(2)
 
                 objxml.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
                 strScreen = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
@@ -153,9 +153,9 @@ Namespace BL_CustInfo
 
                 ' BrID, PrdID and AccountID are all read from the first TBLCONTROL row. A missing
                 ' column throws.
-                strBrId = ds.Tables("TBLCONTROL").Rows(intaa).Item("BrID")
-                Dim prdcode As String = ds.Tables("TBLCONTROL").Rows(intaa).Item("PrdID")
-                Dim acc As String = ds.Tables("TBLCONTROL").Rows(intaa).Item("AccountID")
+                strBrId = ds.Tables("TBLCONTROL").Rows(intRow).Item("BrID")
+                Dim prdcode As String = ds.Tables("TBLCONTROL").Rows(intRow).Item("PrdID")
+                Dim acc As String = ds.Tables("TBLCONTROL").Rows(intRow).Item("AccountID")
                 If ErrMsg(0) = "0" Then
 
                     ErrMsg(0) = "0"
@@ -164,17 +164,17 @@ Namespace BL_CustInfo
                     ErrMsg(1) = objxml.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 
                 End If
-                ' b(0) follows ErrMsg(0): "0" only when ErrMsg(0) is exactly "0", and "-1" for any
+                ' strRes(0) follows ErrMsg(0): "0" only when ErrMsg(0) is exactly "0", and "-1" for any
                 ' other value, including Nothing.
                 If ErrMsg(0) = "0" Then
-                    b(0) = "0"
+                    strRes(0) = "0"
                 Else
-                    b(0) = "-1"
+                    strRes(0) = "-1"
                 End If
 
-                b(1) = objxml.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                strRes(1) = objxml.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 
-                Return b
+                Return strRes
             Catch
                 Throw
             End Try
@@ -195,16 +195,16 @@ Namespace BL_CustInfo
                 Dim strCountry As String
                 Dim strErrMessage As String
                 Dim ErrMsg() As String
-                Dim intaa As Integer
+                Dim intRow As Integer
                 Dim strBrId As String
                 Dim strpgmtyp As String
                 Dim strXMLSETSuggestions As String
-                Dim b(2) As String
+                Dim strRes(2) As String
                 Dim ChkSumVer As String
                 Dim strxmlSetSuggestionForCity As String
 
                 ReDim ErrMsg(2)
-                ReDim b(2)
+                ReDim strRes(2)
 
                 objxml.FuncGetXMLString(strxml, ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
                 ' The checksum comes from the first TBLCONTROL row, so that table must have at
