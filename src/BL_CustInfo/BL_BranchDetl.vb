@@ -55,7 +55,8 @@ Namespace BL_CustInfo
         End Property
         Dim intA As Integer
         ''' <summary>
-        ''' Template for Module Specific Coding 
+        ''' Reads the request header and, for modes N, M and V, the branch ids. No check is made, so the
+        ''' status is always "-1".
         ''' </summary>
         Public Function FnKeyvaldtn(ByVal struniqueid As String, ByVal strxml As String) As String()
             Try
@@ -120,7 +121,8 @@ Namespace BL_CustInfo
             End Try
         End Function
         ''' <summary>
-        ''' Template for Module Specific Coding
+        ''' Reads BrID, PrdID and AccountID from the request. No lookup is made, so the status is
+        ''' always "-1".
         ''' </summary>
         Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String()
             Try
