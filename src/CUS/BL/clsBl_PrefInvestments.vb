@@ -67,21 +67,21 @@ Public Class clsBl_PrefInvestments
         Try
 
             Dim objds As New System.Data.DataSet
-            Dim ColChkInt() As Collection
+            Dim colParam() As Collection
             Dim strshrtdescr As String
             Dim StrRetval(2) As String
-            Dim str(2) As String
-            objxml.FuncGetXMLString(strxml, ColChkInt, objds, strerrmsg, ScrXmlSchema)
-            strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(ColChkInt, "evUsrBrwLang")
+            Dim strChkRet(2) As String
+            objxml.FuncGetXMLString(strxml, colParam, objds, strerrmsg, ScrXmlSchema)
+            strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colParam, "evUsrBrwLang")
             strshrtdescr = objds.Tables(0).Rows(0)("InvShrtDescr")
-            str = objDAL.Fn_schkInsIShrtDescr(struniqueid, strshrtdescr)
+            strChkRet = objDAL.Fn_schkInsIShrtDescr(struniqueid, strshrtdescr)
             ' Status "0" means the description is rejected; "-1" means it may be saved.
-            If str(0) = "0" Then
+            If strChkRet(0) = "0" Then
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V008", "VALIDATION", objttdev.FNReadResource("V008", strlang, "MSG"), "")
                 StrRetval(1) = strerrmsg
                 StrRetval(0) = "0"
             End If
-            If str(0) = "0" Then
+            If strChkRet(0) = "0" Then
                 StrRetval(0) = "0"
             Else
                 StrRetval(0) = "-1"
@@ -89,7 +89,7 @@ Public Class clsBl_PrefInvestments
 
             ' Element 1 is always the screen XML with any messages, even when no duplicate was
             ' found.
-            StrRetval(1) = objxml.FuncSetXMLString(ColChkInt, objds, strerrmsg)
+            StrRetval(1) = objxml.FuncSetXMLString(colParam, objds, strerrmsg)
             Return StrRetval
 
 
@@ -108,25 +108,25 @@ Public Class clsBl_PrefInvestments
         Try
 
             Dim objds As New System.Data.DataSet
-            Dim ColChkInt() As Collection
+            Dim colParam() As Collection
             Dim strshrtdescr As String
             Dim StrRetval(2) As String
-            Dim str(2) As String
-            objxml.FuncGetXMLString(strxml, ColChkInt, objds, strerrmsg, ScrXmlSchema)
-            strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(ColChkInt, "evUsrBrwLang")
+            Dim strChkRet(2) As String
+            objxml.FuncGetXMLString(strxml, colParam, objds, strerrmsg, ScrXmlSchema)
+            strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colParam, "evUsrBrwLang")
             strshrtdescr = objds.Tables(0).Rows(0)("InvShrtDescr")
-            str = objDAL.Fn_schkModIShrtDescr(struniqueid, strshrtdescr)
-            If str(0) = "0" Then
+            strChkRet = objDAL.Fn_schkModIShrtDescr(struniqueid, strshrtdescr)
+            If strChkRet(0) = "0" Then
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objttdev.FNReadResource("V017", strlang, "MSG"), "")
                 StrRetval(1) = strerrmsg
                 StrRetval(0) = "0"
             End If
-            If str(0) = "0" Then
+            If strChkRet(0) = "0" Then
                 StrRetval(0) = "0"
             Else
                 StrRetval(0) = "-1"
             End If
-            StrRetval(1) = objxml.FuncSetXMLString(ColChkInt, objds, strerrmsg)
+            StrRetval(1) = objxml.FuncSetXMLString(colParam, objds, strerrmsg)
             Return StrRetval
 
         Catch
