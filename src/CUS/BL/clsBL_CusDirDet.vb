@@ -21,7 +21,7 @@ Namespace CUS.BL
         Dim ColnEntVar() As Collection
         Dim _ScrXmlCaption As String
         Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-        Dim strerrmsg, _ScrXmlSchema, str, strret1, acctid, CusID, Brid, retval, stroprtn As String
+        Dim strerrmsg, _ScrXmlSchema, str, strAssgnMsg, acctid, CusID, Brid, retval, stroprtn As String
         Dim StrMsgParam As String
         Dim strerrmsg1 As String
         ''' <summary>
@@ -70,8 +70,8 @@ Namespace CUS.BL
                 If objDAL.Fn_sSelCustName(StrUnqID, CType(dsOM.Tables("SAM_tCustDirectorAcctLink").Rows(0).Item("CusID"), String)) = "" Then
                     IntResult = "0"
                     StrMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tCustDirectorAcctLink", "CusID")
-                    strret1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V002", strLang, "MSG"))
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strret1, "")
+                    strAssgnMsg = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, objTDll.FNReadResource("V002", strLang, "MSG"))
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strAssgnMsg, "")
                     StrRet(1) = strerrmsg
                 End If
                 CusID = dsOM.Tables("SAM_tCustDirectorAcctLink").Rows(0).Item("CusID")
