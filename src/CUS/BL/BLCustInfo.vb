@@ -32,7 +32,6 @@ Namespace CUS.BL
 #Region "InitComp"
         'Purpose: To initialize DAL Class
         Function FuncInitComp()
-            ' A bare Throw rethrows the original exception and keeps its stack trace.
             Try
                 objDAL.FuncInitComp()
             Catch ex As Exception
@@ -81,8 +80,6 @@ Namespace CUS.BL
                 stshrtDescr = CStr(dsxml.Tables(0).Rows(0).Item("ShrtDescr"))
                 stChkRet = objDAL.Fn_schkInsShrtDescr(struniqueid, stshrtDescr)
 
-                ' The code treats "0" from the DAL as a failed check and adds message V008 to
-                ' strerrmsg.
                 If stChkRet(0) = "0" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V008", "VALIDATION", objttdev.FNReadResource("V008", strlang, "MSG"), "")
                     stchk(1) = strerrmsg
