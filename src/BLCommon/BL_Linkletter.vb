@@ -39,7 +39,7 @@ Public Class BL_Linkletter
             strlang = (objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang"))
             ' IDs come from the first row of Lon_tinstent, and Acctid is used as the customer ID.
             ' A DBNull in these columns makes the implicit string conversion throw.
-            Dim strsano As String = ds.Tables("Lon_tinstent").Rows(0).Item("BrId")
+            Dim strbrid As String = ds.Tables("Lon_tinstent").Rows(0).Item("BrId")
             StrCusId = ds.Tables("Lon_tinstent").Rows(0).Item("Acctid")
             StrPurpose = ds.Tables("CUS_tLinkletter").Rows(0).Item("Purpose")
             StrImageType = ds.Tables("CUS_tLinkletter").Rows(0).Item("ImgType")
@@ -49,9 +49,9 @@ Public Class BL_Linkletter
             Dim strmnuid As String = (objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evMnuId"))
             ' The operating branch comes from TBLCONTROL's OprBrID, not from a parameter.
             Dim stropr As String = ds.Tables("TBLCONTROL").Rows(0).Item("OprBrID")
-            Dim strresult As Boolean = objcom.FnIsValidBrId(struniqueid, strsano, stropr, strmnuid)
+            Dim blnresult As Boolean = objcom.FnIsValidBrId(struniqueid, strbrid, stropr, strmnuid)
             Dim strbrmsg, strcusmsg As String
-            If strresult = False Then
+            If blnresult = False Then
                 ' The caption of the failing field fills the V025 message parameter, so branch and
                 ' customer failures share V025 but name different fields.
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
@@ -109,9 +109,9 @@ Public Class BL_Linkletter
         StrLclRet = objDAL.FunImgExist(struniqueid, StrCusId, StrPurpose, StrImageType)
         If StrLclRet(0) = "-1" Then
             Dim strvalue As String
-            Dim LCfetchpath As New DataSet
-            LCfetchpath = ObjTTdll.FnXMLToDS(StrLclRet(1), "")
-            ds.Tables("CUS_tLinkletter").Rows(0).Item("ImgPath") = LCfetchpath.Tables(0).Rows(0).Item("ImgPath")
+            Dim dsfetchpath As New DataSet
+            dsfetchpath = ObjTTdll.FnXMLToDS(StrLclRet(1), "")
+            ds.Tables("CUS_tLinkletter").Rows(0).Item("ImgPath") = dsfetchpath.Tables(0).Rows(0).Item("ImgPath")
 
 
             StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
