@@ -182,10 +182,10 @@ Public Class BL_PrefInv
                 ' space.
                 dtsetchk = objthedll.FnXMLToDS(StrLclRet(1), "")
                 Dim strerr As String
-                For retval As Integer = 0 To dtsetchk.Tables(0).Rows.Count - 1
-                    strerr = objXMLMsg.FnGetMsg(dtsetchk.Tables(0).Rows(retval).Item("ERRORNO"), Evlangid, dtsetchk.Tables(0).Rows(retval).Item("CTRL"), pstrTableName, _ScrXmlCaption)
-                    strerr = strerr + " " + dtsetchk.Tables(0).Rows(retval).Item("VALUE")
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dtsetchk.Tables(0).Rows(retval).Item("ERRORNO"), "VALIDATION", strerr, "")
+                For introw As Integer = 0 To dtsetchk.Tables(0).Rows.Count - 1
+                    strerr = objXMLMsg.FnGetMsg(dtsetchk.Tables(0).Rows(introw).Item("ERRORNO"), Evlangid, dtsetchk.Tables(0).Rows(introw).Item("CTRL"), pstrTableName, _ScrXmlCaption)
+                    strerr = strerr + " " + dtsetchk.Tables(0).Rows(introw).Item("VALUE")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dtsetchk.Tables(0).Rows(introw).Item("ERRORNO"), "VALIDATION", strerr, "")
                 Next
                 ' A status of "0" here marks that duplicates were found.
                 StrLclRet(0) = "0"
