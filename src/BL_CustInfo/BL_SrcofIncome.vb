@@ -32,8 +32,8 @@ Public Class BL_SrcofIncome
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
             Dim blnBrId As Boolean
-            Dim objgen As New DAL_SAMCommon
-            Dim strBrId, strBrIDIPNo, BrwLang, MnuId As String
+            Dim objSAMCommon As New DAL_SAMCommon
+            Dim strOprBrId, strBrIDIPNo, BrwLang, MnuId As String
             Dim strMSGCd, strMSGCd1 As String
             strretval = "-1"
             StrRet = New String(2) {}
@@ -44,7 +44,7 @@ Public Class BL_SrcofIncome
             BrwLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             MnuId = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evMnuId")
 
-            strBrId = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrID")
+            strOprBrId = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrID")
             Brid = dsOM.Tables("CUS_tCusMst").Rows(0)("BrID")
             CusId = dsOM.Tables("CUS_tSrcofIncome").Rows(0)("CusId")
             ' The branch permission check runs only when the record carries a branch.
@@ -53,7 +53,7 @@ Public Class BL_SrcofIncome
                 Dim strTblNam, strCol As String
                 strTblNam = "CUS_tSrcofIncome"
                 strCol = "BrId"
-                blnBrId = objgen.FnIsValidBrId(strunqid, Brid, strBrId, MnuId)
+                blnBrId = objSAMCommon.FnIsValidBrId(strunqid, Brid, strOprBrId, MnuId)
                 If blnBrId = False Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(ScrXmlCaption, strTblNam, strCol)
                     strerrmsg1 = objthedll.FNReadResource("V025", BrwLang, "MSG")
@@ -110,8 +110,8 @@ Public Class BL_SrcofIncome
             Return StrRet
 
         Catch ex As Exception
-            Dim objerr As String
-            objerr = Err.Description
+            Dim strError As String
+            strError = Err.Description
             Throw
         End Try
     End Function
