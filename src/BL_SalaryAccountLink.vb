@@ -34,7 +34,7 @@ Public Class BL_SalaryAccountLink
     Dim lngloop As Long
     Dim strerrmsg As String
     Private _ScrXmlSchema As String
-    Private _XMLSchema As String
+    Private _ScrXmlCaption As String
     Dim strscreen As String
     Dim strcrtdby As String
     Dim strcrtddt As String
@@ -141,10 +141,10 @@ Public Class BL_SalaryAccountLink
     End Property
     Public Property ScrXmlCaption() As String
         Get
-            Return _XMLSchema
+            Return _ScrXmlCaption
         End Get
         Set(ByVal value As String)
-            _XMLSchema = value
+            _ScrXmlCaption = value
         End Set
     End Property
 End Class
