@@ -36,7 +36,7 @@ Public Class BL_Linkletter
         Try
             StrRet = New String(2) {}
             objxml.FuncGetXMLString(strxml, colnEntVar, ds, strerrmsg, _ScrXmlSchema)
-            strlang = (objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang"))
+            strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang")
             ' IDs come from the first row of Lon_tinstent, and Acctid is used as the customer ID.
             ' A DBNull in these columns makes the implicit string conversion throw.
             Dim strbrid As String = ds.Tables("Lon_tinstent").Rows(0).Item("BrId")
@@ -46,7 +46,7 @@ Public Class BL_Linkletter
             StrtblNm = "Lon_tinstent"
             StrFldNm = "BrId"
             Dim objcom As New DAL_SAMCommon
-            Dim strmnuid As String = (objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evMnuId"))
+            Dim strmnuid As String = objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evMnuId")
             ' The operating branch comes from TBLCONTROL's OprBrID, not from a parameter.
             Dim stropr As String = ds.Tables("TBLCONTROL").Rows(0).Item("OprBrID")
             Dim blnresult As Boolean = objcom.FnIsValidBrId(struniqueid, strbrid, stropr, strmnuid)
@@ -97,7 +97,7 @@ Public Class BL_Linkletter
     End Function
     Public Function FnImgExists(ByVal struniqueid As String, ByVal strxml As String) As String()
         objxml.FuncGetXMLString(strxml, colnEntVar, ds, strerrmsg, _ScrXmlSchema)
-        strlang = (objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang"))
+        strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang")
         StrCusId = ds.Tables("Lon_tinstent").Rows(0).Item("Acctid")
         StrPurpose = ds.Tables("CUS_tLinkletter").Rows(0).Item("Purpose")
         StrImageType = ds.Tables("CUS_tLinkletter").Rows(0).Item("ImgType")
@@ -138,7 +138,7 @@ Public Class BL_Linkletter
 
     Public Property ScrXmlCaption() As String
         Get
-            Return (_ScrXmlCaption)
+            Return _ScrXmlCaption
         End Get
         Set(ByVal Value As String)
             _ScrXmlCaption = Value
@@ -147,7 +147,7 @@ Public Class BL_Linkletter
 
     Public Property ScrXmlSchema() As String
         Get
-            Return (_ScrXmlSchema)
+            Return _ScrXmlSchema
         End Get
         Set(ByVal Value As String)
             _ScrXmlSchema = Value
