@@ -41,7 +41,7 @@ Public Class clsBL_FASExecution
         Dim dstxml As New DataSet
         Dim strSubStatus() As String
         Dim strMessage() As String
-        Dim strErCap, strXmlCap As String
+        Dim strErCap, strMsgText As String
         Try
             ' ReDim(2) gives three slots, 0 to 2. strMessage is later replaced by whatever array
             ' the DAL calls return.
@@ -62,35 +62,35 @@ Public Class clsBL_FASExecution
                 Dim strColNam As String = "BrId"
                 Dim objSAMCommon As New DAL_SAMCommon
                 Dim OprBrId As String = dstxml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
-                Dim FnVldBr As Boolean = objSAMCommon.FnIsValidBrId(struniqueid, sBranch, OprBrId, strScreen)
-                If FnVldBr = False Then
-                    Dim paramarra As String
+                Dim blnValidBr As Boolean = objSAMCommon.FnIsValidBrId(struniqueid, sBranch, OprBrId, strScreen)
+                If blnValidBr = False Then
+                    Dim strMsgParam As String
                     strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
-                    strXmlCap = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                    paramarra = clsXMLMessage.FnAssgnMsgParam(strErCap, strXmlCap)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", paramarra, "")
+                    strMsgText = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                    strMsgParam = clsXMLMessage.FnAssgnMsgParam(strErCap, strMsgText)
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsgParam, "")
                     strMessage(1) = strerrmsg
                     strSubStatus(0) = "0"
                 End If
                 strTbNam = ""
                 strColNam = ""
                 strErCap = ""
-                strXmlCap = ""
+                strMsgText = ""
             End If
             ' Only modify and view modes check that the customer ID exists. New records have no ID
             ' to look up yet.
             If mode = "M" Or mode = "V" Then
-                Dim strLmtId As Object = dstxml.Tables("CUS_tCusMst").Rows(0).Item("CusID")
+                Dim objCusID As Object = dstxml.Tables("CUS_tCusMst").Rows(0).Item("CusID")
                 Dim strTbNam As String = "CUS_tCusMst"
                 Dim strColNam As String = "CusID"
                 ' strMessage now holds the DAL result. A "0" in slot 0 marks the ID as invalid.
-                strMessage = objDAL.FunCusIDChk(struniqueid, strLmtId)
+                strMessage = objDAL.FunCusIDChk(struniqueid, objCusID)
                 If strMessage(0) = "0" Then
-                    Dim paramarra As String
+                    Dim strMsgParam As String
                     strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
-                    strXmlCap = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                    paramarra = clsXMLMessage.FnAssgnMsgParam(strErCap, strXmlCap)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", paramarra, "")
+                    strMsgText = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                    strMsgParam = clsXMLMessage.FnAssgnMsgParam(strErCap, strMsgText)
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsgParam, "")
                     strMessage(1) = strerrmsg
                     strSubStatus(0) = "0"
                 End If
@@ -103,8 +103,8 @@ Public Class clsBL_FASExecution
                 Dim strColNam As String = "Address"
                 If dstxml.Tables("TBLCONTROL").Rows(0).Item("Address") = "" Then
                     strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
-                    strXmlCap = ObjTTdll.FNReadResource("V001", strlang, "MSG")
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strErCap, strXmlCap), "")
+                    strMsgText = ObjTTdll.FNReadResource("V001", strlang, "MSG")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strErCap, strMsgText), "")
                     strMessage(1) = strerrmsg
                     strSubStatus(0) = "0"
                 End If
@@ -115,11 +115,11 @@ Public Class clsBL_FASExecution
                 If strValue <> "" Then
                     strMessage = objdalcom.FuncIsValidConstitution(struniqueid, strValue)
                     If strMessage(0) = "0" Then
-                        Dim paramarra As String
+                        Dim strMsgParam As String
                         strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
-                        strXmlCap = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                        paramarra = clsXMLMessage.FnAssgnMsgParam(strErCap, strXmlCap)
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", paramarra, "")
+                        strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                        strMsgParam = clsXMLMessage.FnAssgnMsgParam(strErCap, strMsgText)
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgParam, "")
                         strMessage(1) = strerrmsg
                         strSubStatus(0) = "0"
                     End If
@@ -131,7 +131,7 @@ Public Class clsBL_FASExecution
                     strTbNam = ""
                     strColNam = ""
                     strErCap = ""
-                    strXmlCap = ""
+                    strMsgText = ""
                     strValue = ""
                     strValue = dstxml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
                     strTbNam = "CUS_tShrAcctMst"
@@ -139,11 +139,11 @@ Public Class clsBL_FASExecution
                     If strValue <> "" Then
                         strMessage = objdalcom.FuncIsValidConstituent(struniqueid, strValue)
                         If strMessage(0) = "0" Then
-                            Dim paramarra As String
+                            Dim strMsgParam As String
                             strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
-                            strXmlCap = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            paramarra = clsXMLMessage.FnAssgnMsgParam(strErCap, strXmlCap)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", paramarra, "")
+                            strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            strMsgParam = clsXMLMessage.FnAssgnMsgParam(strErCap, strMsgText)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgParam, "")
                             strMessage(1) = strerrmsg
                             strSubStatus(0) = "0"
                         End If
@@ -151,7 +151,7 @@ Public Class clsBL_FASExecution
                     strTbNam = ""
                     strColNam = ""
                     strErCap = ""
-                    strXmlCap = ""
+                    strMsgText = ""
                     strValue = ""
                     strValue = dstxml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
                     strTbNam = "CUS_tShrAcctMst"
@@ -161,11 +161,11 @@ Public Class clsBL_FASExecution
                         ' invalid.
                         strMessage = objDAL.FuncIsValidProduct(struniqueid, strValue)
                         If strMessage(0) = "0" Then
-                            Dim paramarra As String
+                            Dim strMsgParam As String
                             strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
-                            strXmlCap = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            paramarra = clsXMLMessage.FnAssgnMsgParam(strErCap, strXmlCap)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", paramarra, "")
+                            strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            strMsgParam = clsXMLMessage.FnAssgnMsgParam(strErCap, strMsgText)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgParam, "")
                             strMessage(1) = strerrmsg
                             strSubStatus(0) = "0"
                         End If
@@ -175,7 +175,7 @@ Public Class clsBL_FASExecution
                 strTbNam = ""
                 strColNam = ""
                 strErCap = ""
-                strXmlCap = ""
+                strMsgText = ""
                 strValue = ""
                 strValue = dstxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                 strTbNam = "CUS_tCusMst"
@@ -183,40 +183,40 @@ Public Class clsBL_FASExecution
                 If strValue <> "" Then
                     strMessage = objdalcom.FuncIsValidCusID(struniqueid, strValue)
                     If strMessage(0) = "0" Then
-                        Dim paramarra As String
+                        Dim strMsgParam As String
                         strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
-                        strXmlCap = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                        paramarra = clsXMLMessage.FnAssgnMsgParam(strErCap, strXmlCap)
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", paramarra, "")
+                        strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                        strMsgParam = clsXMLMessage.FnAssgnMsgParam(strErCap, strMsgText)
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgParam, "")
                         strMessage(1) = strerrmsg
                         strSubStatus(0) = "0"
                     End If
                 End If
 
                 If mode = "NC" Or mode = "MC" Or mode = "GC" Then
-                    Dim dstr As String
-                    Dim IDdrdtset1 As New DataSet
-                    Dim IDdrdtset As New DataSet
+                    Dim strIDProofXml As String
+                    Dim dsIDProofGrid As New DataSet
+                    Dim dsIDProofErrors As New DataSet
                     strTbNam = "CUS_tMemTypes"
                     strColNam = "IdShrtDescr"
-                    dstr = dstxml.Tables("CUS_tMemTypes").Rows(0).Item("Description_GrdXml")
-                    IDdrdtset1 = ObjTTdll.FnXMLToDS(dstr, "")
+                    strIDProofXml = dstxml.Tables("CUS_tMemTypes").Rows(0).Item("Description_GrdXml")
+                    dsIDProofGrid = ObjTTdll.FnXMLToDS(strIDProofXml, "")
                     ' Turns entity-escaped grid markup back into raw tags and quotes, at both
                     ' single and double escaping. It also drops an escaped CR LF that follows ">".
                     ' This lets the DAL receive the grid as plain XML.
-                    dstr = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(IDdrdtset1), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
-                    If dstr <> "" Then
-                        strMessage = objDAL.FN_FuncIsValidIDProof(struniqueid, dstr)
+                    strIDProofXml = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIDProofGrid), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                    If strIDProofXml <> "" Then
+                        strMessage = objDAL.FN_FuncIsValidIDProof(struniqueid, strIDProofXml)
                         ' This call reverses the usual convention. "1" means errors were found,
                         ' and slot 1 then holds XML rows with ERRORNO, CTRL and VALUE.
                         If strMessage(0) = "1" Then
-                            IDdrdtset = ObjTTdll.FnXMLToDS(strMessage(1), "")
-                            For intA As Integer = 0 To IDdrdtset.Tables(0).Rows.Count - 1
+                            dsIDProofErrors = ObjTTdll.FnXMLToDS(strMessage(1), "")
+                            For intA As Integer = 0 To dsIDProofErrors.Tables(0).Rows.Count - 1
                                 ' Each row becomes its own message: the caption-based text for
                                 ' ERRORNO, followed by the offending VALUE.
-                                Dim strMsgStr As String = objxml.FnGetMsg(IDdrdtset.Tables(0).Rows(intA).Item("ERRORNO"), strlang, IDdrdtset.Tables(0).Rows(intA).Item("CTRL"), strTbNam, _ScrXmlCaption)
-                                strMsgStr = strMsgStr + " " + IDdrdtset.Tables(0).Rows(intA).Item("VALUE")
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, IDdrdtset.Tables(0).Rows(intA).Item("ERRORNO"), "VALIDATION", strMsgStr, "") 'Populating message into Global error collection
+                                Dim strMsgStr As String = objxml.FnGetMsg(dsIDProofErrors.Tables(0).Rows(intA).Item("ERRORNO"), strlang, dsIDProofErrors.Tables(0).Rows(intA).Item("CTRL"), strTbNam, _ScrXmlCaption)
+                                strMsgStr = strMsgStr + " " + dsIDProofErrors.Tables(0).Rows(intA).Item("VALUE")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsIDProofErrors.Tables(0).Rows(intA).Item("ERRORNO"), "VALIDATION", strMsgStr, "") 'Populating message into Global error collection
                             Next
 
                             ' Flips the status to "0" so the failure check below treats ID proof
@@ -232,38 +232,37 @@ Public Class clsBL_FASExecution
                     strTbNam = ""
                     strColNam = ""
                     strErCap = ""
-                    strXmlCap = ""
+                    strMsgText = ""
                     strValue = ""
 
-                    ' SysDate holds the customer's DOB. BusiDate is the business date the age is
-                    ' measured to.
-                    Dim SysDate As Date = dstxml.Tables("CUS_tCusMst").Rows(0).Item("DOB")
-                    Dim BusiDate As Date = dstxml.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
+                    ' The age is measured from the customer's DOB to the business date.
+                    Dim dtDOB As Date = dstxml.Tables("CUS_tCusMst").Rows(0).Item("DOB")
+                    Dim dtBusnsDate As Date = dstxml.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
                     ' For ConstCode 17, V261 is raised once the age reaches 18. For other codes,
                     ' the age rule applies only when the constitution type is Individual.
                     If dstxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode") = "17" Then
-                        Dim NewDate As Integer
+                        Dim intUnderAge As Integer
                         ' 216 months is 18 years. DateDiff by month counts month boundaries and
                         ' ignores the day, so the exact-216 case compares days. Example: DOB on
-                        ' day 15 and business date on day 14 of the 216th month gives NewDate 0,
-                        ' which raises V261. Day 13 gives NewDate 1, which passes.
-                        If DateDiff(DateInterval.Month, SysDate, BusiDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) >= 216 Then
-                            If DateDiff(DateInterval.Month, SysDate, BusiDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) = 216 Then
-                                If BusiDate.Day >= SysDate.Day Then
-                                    NewDate = 0
-                                ElseIf BusiDate.Day = (SysDate.Day - 1) Then
-                                    NewDate = 0
+                        ' day 15 and business date on day 14 of the 216th month gives intUnderAge 0,
+                        ' which raises V261. Day 13 gives intUnderAge 1, which passes.
+                        If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) >= 216 Then
+                            If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) = 216 Then
+                                If dtBusnsDate.Day >= dtDOB.Day Then
+                                    intUnderAge = 0
+                                ElseIf dtBusnsDate.Day = (dtDOB.Day - 1) Then
+                                    intUnderAge = 0
                                 Else
-                                    NewDate = 1
+                                    intUnderAge = 1
                                 End If
                             Else
-                                NewDate = 0
+                                intUnderAge = 0
                             End If
                         Else
-                            NewDate = 1
+                            intUnderAge = 1
                         End If
-                        ' NewDate 0 means the age limit was reached, so V261 is raised.
-                        If (NewDate = 0) Then
+                        ' intUnderAge 0 means the age limit was reached, so V261 is raised.
+                        If (intUnderAge = 0) Then
                             strTbNam = "CUS_tCusMst"
                             strColNam = "DOB"
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
@@ -277,7 +276,7 @@ Public Class clsBL_FASExecution
                         constype = objDAL.FuncConstTypeValidation(struniqueid, constcode)
                         If constype(1) = "Individual" Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
-                            If (SysDate.AddYears(125) <= BusiDate) Or (SysDate.AddYears(18) > BusiDate) Then
+                            If (dtDOB.AddYears(125) <= dtBusnsDate) Or (dtDOB.AddYears(18) > dtBusnsDate) Then
                                 strTbNam = "CUS_tCusMst"
                                 strColNam = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
@@ -289,22 +288,22 @@ Public Class clsBL_FASExecution
                     strTbNam = ""
                     strColNam = ""
                     strErCap = ""
-                    strXmlCap = ""
+                    strMsgText = ""
                     strValue = ""
                     strValue = dstxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
-                    Dim introbransh As String = dstxml.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
+                    Dim strIntroBrID As String = dstxml.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
                     strTbNam = "CUS_tCusMst"
                     strColNam = "IntroducerID"
                     If strValue <> "" Then
                         ' The introducer is validated together with its branch from IntroBrID. A
                         ' "0" result raises V048.
-                        strMessage = objDAL.FuncIsValidIntroId(struniqueid, strValue, introbransh)
+                        strMessage = objDAL.FuncIsValidIntroId(struniqueid, strValue, strIntroBrID)
                         If strMessage(0) = "0" Then
-                            Dim paramarra As String
+                            Dim strMsgParam As String
                             strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
-                            strXmlCap = ObjTTdll.FNReadResource("V048", strlang, "MSG")
-                            paramarra = clsXMLMessage.FnAssgnMsgParam(strErCap, strXmlCap)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", paramarra, "")
+                            strMsgText = ObjTTdll.FNReadResource("V048", strlang, "MSG")
+                            strMsgParam = clsXMLMessage.FnAssgnMsgParam(strErCap, strMsgText)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", strMsgParam, "")
                             strMessage(1) = strerrmsg
                             strSubStatus(0) = "0"
                         End If
@@ -314,7 +313,7 @@ Public Class clsBL_FASExecution
                 strTbNam = ""
                 strColNam = ""
                 strErCap = ""
-                strXmlCap = ""
+                strMsgText = ""
                 strValue = ""
                 ''Validate Staff Id 
                 If dstxml.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "TS" Or dstxml.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "RS" Then
@@ -324,18 +323,18 @@ Public Class clsBL_FASExecution
                         strColNam = "EmpId"
                         strMessage = objDAL.FuncIsValidEmpId(struniqueid, strValue)
                         If strMessage(0) = "0" Then
-                            Dim paramarra As String
+                            Dim strMsgParam As String
                             strErCap = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTbNam, strColNam)
-                            strXmlCap = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            paramarra = clsXMLMessage.FnAssgnMsgParam(strErCap, strXmlCap)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", paramarra, "")
+                            strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            strMsgParam = clsXMLMessage.FnAssgnMsgParam(strErCap, strMsgText)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgParam, "")
                             strMessage(1) = strerrmsg
                             strSubStatus(0) = "0"
                         End If
                         strTbNam = ""
                         strColNam = ""
                         strErCap = ""
-                        strXmlCap = ""
+                        strMsgText = ""
                     End If
                 End If
 
@@ -368,8 +367,8 @@ Public Class clsBL_FASExecution
         Try
             ReDim strAppStatus(2)
             ReDim strSubStatus(2)
-            Dim SacType As String
-            Dim cusLmtId As String
+            Dim strBrID As String
+            Dim strCusID As String
             Call objxml.FuncGetXMLString(strxml, colNVs, dstxml, strerrmsg, _ScrXmlSchema)
             strScreen = objWELNONOGEN.FnRtnEntColValue(colNVs, "evMnuId")
             strcrtdby = objWELNONOGEN.FnRtnEntColValue(colNVs, "evUsrId")
@@ -377,11 +376,11 @@ Public Class clsBL_FASExecution
             strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(colNVs, "evDateTime")
             strlang = objWELNONOGEN.FnRtnEntColValue(colNVs, "evUsrBrwLang")
             mode = objWELNONOGEN.FnRtnEntColValue(colNVs, "evOprtnTag")
-            SacType = dstxml.Tables("CUS_tCusMst").Rows(0).Item("BrID")
+            strBrID = dstxml.Tables("CUS_tCusMst").Rows(0).Item("BrID")
             ' The table name differs in case from CUS_tCusMst. DataSet table lookup falls back to
             ' a case-insensitive match when there is only one candidate.
-            cusLmtId = dstxml.Tables("Cus_tCusMst").Rows(0).Item("CusId")
-            strSubStatus = objDAL.Fn_schkExists(strUniqueid, SacType, cusLmtId)
+            strCusID = dstxml.Tables("Cus_tCusMst").Rows(0).Item("CusId")
+            strSubStatus = objDAL.Fn_schkExists(strUniqueid, strBrID, strCusID)
             If strSubStatus(0) = "0" Then
                 strSubStatus(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", ObjTTdll.FNReadResource("V017", strlang, "MSG"), "")
