@@ -77,11 +77,11 @@ Public Class ClsBL_BrokerCode
             ' kept. Because the parameter is ByVal, the caller never sees it.
             struniqueid = strScreen + strcrtdby + strcrtddt
             mode = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
-            Dim Log As String
+            Dim strTblName As String
             If mode = "N" Or mode = "M" Or mode = "V" Then
-                Log = "TBLCONTROL"
+                strTblName = "TBLCONTROL"
                 Dim objdal As New DAL_SAMCommon
-                Log = ""
+                strTblName = ""
                 Dim Dttm As String = ""
                 Dim CtrlId As String = ""
                 Dim VwName As String = ""

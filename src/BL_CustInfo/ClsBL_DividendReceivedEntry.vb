@@ -110,12 +110,12 @@ Public Class ClsBL_DividendReceivedEntry
 
         Dim dsXML As New DataSet
         Dim ColnEntVar() As Collection
-        Dim strretarr(2), strOPyp() As String
+        Dim strretarr(2), strOutParam() As String
         Dim dsOM As DataSet
         Try
 
             dsXML = New DataSet
-            strOPyp = New String(2) {}
+            strOutParam = New String(2) {}
             strretarr = New String(2) {}
 
             objxml.FuncGetXMLString(strxml, ColnEntVar, dsXML, strerrmsg, ScrXmlSchema)
@@ -135,12 +135,12 @@ Public Class ClsBL_DividendReceivedEntry
             End If
 
             If strretarr(0) = "0" Then
-                strOPyp(0) = "0"
+                strOutParam(0) = "0"
             Else
-                strOPyp(0) = "-1"
+                strOutParam(0) = "-1"
             End If
-            strOPyp(1) = objxml.FuncSetXMLString(ColnEntVar, dsXML, strerrmsg) 'xml from ds.. needs to be given back to the xml
-            Return strOPyp 'returned to ajax.. consolidated error message will be returned. Errorno in the first pos..
+            strOutParam(1) = objxml.FuncSetXMLString(ColnEntVar, dsXML, strerrmsg) 'xml from ds.. needs to be given back to the xml
+            Return strOutParam 'returned to ajax.. consolidated error message will be returned. Errorno in the first pos..
 
         Catch ex As Exception
             Throw
@@ -155,48 +155,48 @@ Public Class ClsBL_DividendReceivedEntry
     ''' lookup result, or a missing table yields "-1".
     ''' </summary>
     Public Function FnChkSum(ByVal strUniqueid As String, ByVal strxml As String, ByVal cusid As String, ByVal AllowOverride As Boolean) As String()
-        Dim dsXML, dsreq As New DataSet
+        Dim dsXML, dsChkSum As New DataSet
         Dim ColnEntVar() As Collection
-        Dim strretarr(2), strOPyp() As String
+        Dim strretarr(2), strOutParam() As String
         Dim dsOM As DataSet
         Dim checksumval As String
         Try
             dsXML = New DataSet
-            dsreq = New DataSet
-            strOPyp = New String(2) {}
+            dsChkSum = New DataSet
+            strOutParam = New String(2) {}
             strretarr = New String(2) {}
             objxml.FuncGetXMLString(strxml, ColnEntVar, dsXML, strerrmsg, ScrXmlSchema)
             ' TBLCONTROL must have a first row with a CheckSum column, or the read throws.
             checksumval = dsXML.Tables("TBLCONTROL").Rows(0).Item("CheckSum")
-            strOPyp = objDAL.FuncCUS_sSelCheckSum(strUniqueid, checksumval, cusid)
-            If strOPyp(1) <> "" Then
-                dsreq = ObjTTdll.FnXMLToDS(strOPyp(1), "")
+            strOutParam = objDAL.FuncCUS_sSelCheckSum(strUniqueid, checksumval, cusid)
+            If strOutParam(1) <> "" Then
+                dsChkSum = ObjTTdll.FnXMLToDS(strOutParam(1), "")
                 'tag_Add_Mode_valchksumexcp
                 If AllowOverride = False Then
-                    If dsreq.Tables.Count > 0 Then
-                        If dsreq.Tables(0).Rows.Count > 0 Then
-                            strOPyp(0) = "0"
+                    If dsChkSum.Tables.Count > 0 Then
+                        If dsChkSum.Tables(0).Rows.Count > 0 Then
+                            strOutParam(0) = "0"
                             ' V091 is always read in en-US.
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V091", "BREXCEPTIONS", ObjTTdll.FNReadResource("V091", "en-US", "MSG"), "")
-                            strOPyp(1) = strerrmsg
-                            strOPyp(1) = objxml.FuncSetXMLString(ColnEntVar, dsXML, strerrmsg)
+                            strOutParam(1) = strerrmsg
+                            strOutParam(1) = objxml.FuncSetXMLString(ColnEntVar, dsXML, strerrmsg)
                         Else
-                            strOPyp(0) = "-1"
+                            strOutParam(0) = "-1"
                         End If
                     Else
-                        strOPyp(0) = "-1"
+                        strOutParam(0) = "-1"
                     End If
                 ElseIf AllowOverride = True Then
                     ' Returns the lookup result untouched, so element 0 is whatever
                     ' FuncCUS_sSelCheckSum put there.
-                    Return strOPyp
+                    Return strOutParam
                 Else
-                    strOPyp(0) = "-1"
+                    strOutParam(0) = "-1"
                 End If
             Else
-                strOPyp(0) = "-1"
+                strOutParam(0) = "-1"
             End If
-            Return strOPyp 'returned to ajax.. consolidated error message will be returned. Errorno in the first pos..
+            Return strOutParam 'returned to ajax.. consolidated error message will be returned. Errorno in the first pos..
         Catch ex As Exception
             Throw
         End Try

@@ -151,9 +151,9 @@ Public Class ClsBL_LedgerEntry
                              ByVal strxml As String, ByVal cusid As String, ByVal AllowOverride As Boolean) As String()
         Dim colParam() As Collection
         Dim dsxml As DataSet
-        Dim dsxml1 As DataSet
+        Dim dsChkSum As DataSet
         dsxml = New DataSet
-        dsxml1 = New DataSet
+        dsChkSum = New DataSet
         Dim strCusID As String
         Dim strRet(2) As String
         Dim StrLclRet(2) As String
@@ -173,14 +173,14 @@ Public Class ClsBL_LedgerEntry
             strRet = objDAL.FuncCUS_sSelCheckSum(strUniqueid, chksum, cusid)
             ' An empty DAL payload means no matching record, so the result is "-1".
             If strRet(1) <> "" Then
-                dsxml1 = ObjTTdll.FnXMLToDS(strRet(1), "")
+                dsChkSum = ObjTTdll.FnXMLToDS(strRet(1), "")
                 ' With AllowOverride, the DAL pair is passed back unchanged: its own code in
                 ' element 0 and its raw XML in element 1, not the rebuilt screen XML.
                 If Not AllowOverride Then
                     ' A match needs both a table and at least one row. An empty result set yields
                     ' "-1".
-                    If dsxml1.Tables.Count > 0 Then
-                        If dsxml1.Tables(0).Rows.Count > 0 Then
+                    If dsChkSum.Tables.Count > 0 Then
+                        If dsChkSum.Tables(0).Rows.Count > 0 Then
                             strRet(0) = "0"
                             ' The V091 text is always read in en-US, because this method does not
                             ' read the user's language.

@@ -110,7 +110,7 @@ Public Class ClsBL_MarkToMarketOfMutualFund
             Dim dsxml As New DataSet
             Dim strbenefit As String
             Dim SAccount As String
-            Dim strStr As String
+            Dim strFundCode As String
             Dim strerror As Integer
             Dim lngserialno As String
             Dim strretval As String
@@ -130,7 +130,7 @@ Public Class ClsBL_MarkToMarketOfMutualFund
             ' Needs TBLCONTROL with at least one row and a FundCode column. A missing table or
             ' row, or a DBNull value that CStr cannot convert, raises an exception that the Catch
             ' rethrows.
-            strStr = CStr(dsxml.Tables("TBLCONTROL").Rows(0).Item("FundCode"))
+            strFundCode = CStr(dsxml.Tables("TBLCONTROL").Rows(0).Item("FundCode"))
 
             If strRetArray(0) = "0" Then
                 strRetArray(0) = "0"
@@ -163,43 +163,43 @@ Public Class ClsBL_MarkToMarketOfMutualFund
         Dim ColnEntVar() As Collection
         Dim DsMfundDetails As New DataSet
         Dim dsresult As New DataSet
-        Dim fundCode As String
-        Dim tmpString(2) As String
+        Dim strChkSum As String
+        Dim strChkSumRet(2) As String
         Dim strArray(2) As String
         Try
             objxml.FuncGetXMLString(strxml, ColnEntVar, DsMfundDetails, strerrmsg, _ScrXmlSchema)
 
-            fundCode = CStr(DsMfundDetails.Tables("TBLCONTROL").Rows(0).Item("CheckSum"))
+            strChkSum = CStr(DsMfundDetails.Tables("TBLCONTROL").Rows(0).Item("CheckSum"))
 
-            tmpString = objDAL.FuncCUS_sSelCheckSum(strUniqueid, fundCode, cusid)
+            strChkSumRet = objDAL.FuncCUS_sSelCheckSum(strUniqueid, strChkSum, cusid)
 
             ' In Visual Basic a Nothing string equals "", so an empty result and a missing result
             ' both take the "-1" path.
-            If tmpString(1) <> "" Then
-                dsresult = ObjTTdll.FnXMLToDS(tmpString(1), "")
+            If strChkSumRet(1) <> "" Then
+                dsresult = ObjTTdll.FnXMLToDS(strChkSumRet(1), "")
                 If ((AllowOverride = False)) Then
                     If dsresult.Tables.Count > 0 Then
                         If dsresult.Tables(0).Rows.Count > 0 Then
-                            tmpString(0) = "0"
+                            strChkSumRet(0) = "0"
                             ' V091 is always read in en-US, whatever the user's language, and is
                             ' filed under BREXCEPTIONS rather than VALIDATION.
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V091", "BREXCEPTIONS", ObjTTdll.FNReadResource("V091", "en-US", "MSG"), "")
-                            tmpString(1) = strerrmsg
-                            tmpString(1) = objxml.FuncSetXMLString(ColnEntVar, DsMfundDetails, strerrmsg)
+                            strChkSumRet(1) = strerrmsg
+                            strChkSumRet(1) = objxml.FuncSetXMLString(ColnEntVar, DsMfundDetails, strerrmsg)
                         Else
-                            tmpString(0) = "-1"
+                            strChkSumRet(0) = "-1"
                         End If
                     Else
-                        tmpString(0) = "-1"
+                        strChkSumRet(0) = "-1"
                     End If
                 ElseIf (AllowOverride = True) Then
-                    Return tmpString
+                    Return strChkSumRet
                 End If
             Else
-                tmpString(0) = "-1"
+                strChkSumRet(0) = "-1"
             End If
 
-            Return tmpString
+            Return strChkSumRet
         Catch ex As Exception
             Throw
         End Try

@@ -67,7 +67,7 @@ Public Class ClsBL_ScripMaster
         Dim strnumschid As String
         Dim pRefnoval As Boolean
         Dim TBLNAMECHK As String
-        Dim objDAL As DAL_SAMCommon
+        Dim objSAMCommon As DAL_SAMCommon
 
         Try
             Dim arrRetVal(2) As String
@@ -86,7 +86,7 @@ Public Class ClsBL_ScripMaster
             mode = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
             If mode = "N" Or mode = "M" Or mode = "V" Then
                 TBLNAMECHK = "TBLCONTROL"
-                objDAL = New DAL_SAMCommon
+                objSAMCommon = New DAL_SAMCommon
 
                 struniqueidB = ""
                 strScrnNm = ""
@@ -164,7 +164,7 @@ Public Class ClsBL_ScripMaster
     Public Function FnChkSum(ByVal strUniqueid As String, ByVal strxml As String, ByVal cusid As String, ByVal AllowOverride As Boolean) As String()
         Dim ColnEntVar() As Collection
         Dim dsxml As New DataSet
-        Dim dtCheckSumDetails As New DataSet
+        Dim dsCheckSumDetails As New DataSet
         Dim intA As Int32
         Dim strLclErrMsg As String
         Dim dtdate As String
@@ -178,19 +178,19 @@ Public Class ClsBL_ScripMaster
             objxml.FuncGetXMLString(strxml, ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
             ' This needs a TBLCONTROL table with at least one row. A missing table or row throws,
             ' and the Catch passes that on to the caller.
-            Dim _CheckSum As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("CheckSum")
+            Dim strCheckSum As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("CheckSum")
             ' Slot 1 of the data-layer result holds XML of the records matching this checksum. An
             ' empty string means none matched.
-            arrRet = objDAL.FuncCUS_sSelCheckSum(strUniqueid, _CheckSum, cusid)
+            arrRet = objDAL.FuncCUS_sSelCheckSum(strUniqueid, strCheckSum, cusid)
 
             If arrRet(1) <> "" Then
-                dtCheckSumDetails = ObjTTdll.FnXMLToDS(arrRet(1), "")
+                dsCheckSumDetails = ObjTTdll.FnXMLToDS(arrRet(1), "")
 
                 ' Without override, any matching row is reported as V091 and the method returns at
                 ' once with status "0". A result with no tables or no rows passes with "-1".
                 If AllowOverride = False Then
-                    If dtCheckSumDetails.Tables.Count > 0 Then
-                        If dtCheckSumDetails.Tables(0).Rows.Count > 0 Then
+                    If dsCheckSumDetails.Tables.Count > 0 Then
+                        If dsCheckSumDetails.Tables(0).Rows.Count > 0 Then
                             arrRet(0) = "0"
 
                             ' The V091 text is always read in en-US, not in the user's language.

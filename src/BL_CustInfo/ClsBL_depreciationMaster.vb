@@ -79,11 +79,11 @@ Public Class ClsBL_depreciationMaster
         Try
 
             Dim ColnEntVar() As Collection
-            Dim dsTarifMst As New DataSet
-            Dim strtarcode As String
+            Dim dsDepreMst As New DataSet
+            Dim strDepreCode As String
             Dim Strary(2) As String
             Dim StrRtn(2) As String
-            objxml.FuncGetXMLString(strxml, ColnEntVar, dsTarifMst, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, ColnEntVar, dsDepreMst, strerrmsg, _ScrXmlSchema)
             strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
@@ -91,13 +91,13 @@ Public Class ClsBL_depreciationMaster
             strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             mode = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
             ' TBLCONTROL must have a first row carrying DepreCode.
-            strtarcode = dsTarifMst.Tables("TBLCONTROL").Rows(0)("DepreCode")
+            strDepreCode = dsDepreMst.Tables("TBLCONTROL").Rows(0)("DepreCode")
             If Strary(0) = "0" Then
                 Strary(0) = "0"
                 ' V017 goes out as a PROCESS message in the user's language.
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", ObjTTdll.FNReadResource("V017", strlang, "MSG"), "")
                 Strary(1) = strerrmsg
-                Strary(1) = objxml.FuncSetXMLString(ColnEntVar, dsTarifMst, strerrmsg)
+                Strary(1) = objxml.FuncSetXMLString(ColnEntVar, dsDepreMst, strerrmsg)
             End If
 
             If Strary(0) = "0" Then
@@ -108,7 +108,7 @@ Public Class ClsBL_depreciationMaster
 
             End If
             ' Element 1 is rebuilt on both paths, so it always carries the full response XML.
-            StrRtn(1) = objxml.FuncSetXMLString(ColnEntVar, dsTarifMst, strerrmsg)
+            StrRtn(1) = objxml.FuncSetXMLString(ColnEntVar, dsDepreMst, strerrmsg)
             Return StrRtn
 
         Catch
