@@ -278,17 +278,17 @@ Public Class BL_IBUserCreationPWD
     ''' </summary>
     Private Function FnBuildHdrXML(ByVal strUniqueID As String, ByVal strBsnsXML As String, ByVal strOprBrID As String) As DataSet
         Try
-            Dim indx As Integer
+            Dim intHdrCount As Integer
             '***Branch ID and Department ID are the fields that is used to restrict Screen data based on Log IN branch
             '***Branch ID and Department ID fields constitutes the header level.All other fields will be referred as
             'The detail level
             '***Referred for both Header and Detail
-            Dim strtmp As String = "BrID,PrdID,AcctID"
+            Dim strPKFields As String = "BrID,PrdID,AcctID"
             ' CInt throws if HdrCnt is missing or not numeric, which ends the call before the
             ' header is built.
-            indx = CInt(dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt"))
+            intHdrCount = CInt(dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt"))
             'Generate header-detail xml and return dataset
-            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strtmp, strOprBrID, "", "", ""), "")
+            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strPKFields, strOprBrID, "", "", ""), "")
         Catch ex As Exception
             Throw
         End Try

@@ -74,7 +74,7 @@ Namespace BL_CustInfo
             Dim ErrMsg As String
             Dim arrResult() As String
             Dim strKeyField As String
-            Dim OprFld As String
+            Dim strCaptionTbl As String
             Dim tblName As String
             Dim tblNameOut As String
             Dim retobjCC As Boolean
@@ -108,17 +108,17 @@ Namespace BL_CustInfo
                     ' Rows(0) throws if TBLCONTROL is missing or has no rows, and a DBNull value
                     ' cannot convert to String. Either exception reaches the Catch below.
                     BrId = ds.Tables("TBLCONTROL").Rows(0)("BrID")
-                    OprFld = "TBLCONTROL"
+                    strCaptionTbl = "TBLCONTROL"
                     strKeyField = "BrId"
-                    Dim objdl As DAL_SAMCommon
-                    objdl = New DAL_SAMCommon
+                    Dim objSAMCommon As DAL_SAMCommon
+                    objSAMCommon = New DAL_SAMCommon
                     Opr_BrId = ds.Tables("TBLCONTROL").Rows(0)("OprBrId")
-                    If objdl.FnIsValidBrId(struniqueid, BrId, Opr_BrId, strScreen) = False Then
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, OprFld, strKeyField), ObjTTdll.FNReadResource("V025", strlang, "MSG")), "")
+                    If objSAMCommon.FnIsValidBrId(struniqueid, BrId, Opr_BrId, strScreen) = False Then
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strCaptionTbl, strKeyField), ObjTTdll.FNReadResource("V025", strlang, "MSG")), "")
                         ErrStatus(0) = "0"
                     End If
 
-                    OprFld = ""
+                    strCaptionTbl = ""
                     strKeyField = ""
                     tblName = ""
                     tblNameOut = ""
@@ -177,7 +177,7 @@ Namespace BL_CustInfo
                 ' row or column, or a DBNull value, throws.
                 BrId = ds.Tables("TBLCONTROL").Rows(0)("BrID")
                 PrdId = ds.Tables("TBLCONTROL").Rows(0)("PrdID")
-                AccountID = ds.Tables("TBLCONTROL").Rows(0)("AccountID")
+                AccountId = ds.Tables("TBLCONTROL").Rows(0)("AccountID")
 
                 If ErrStatus(0) = "0" Then
                     ErrStatus(0) = "0"

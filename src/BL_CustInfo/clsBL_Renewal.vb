@@ -134,7 +134,7 @@ Namespace BL_CustInfo
                 ' row or column, or a DBNull value, throws.
                 BrId = ds.Tables("TBLCONTROL").Rows(0)("BrID")
                 PrdId = ds.Tables("TBLCONTROL").Rows(0)("PrdID")
-                AccountID = ds.Tables("TBLCONTROL").Rows(0)("AccountID")
+                AccountId = ds.Tables("TBLCONTROL").Rows(0)("AccountID")
 
                 If ErrStatus(0) = "0" Then
                     ErrStatus(0) = "0"
