@@ -306,7 +306,7 @@ Namespace BL_CustInfo
                 Dim intHdrCount As Integer
                 intHdrCount = dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt")
                 Dim strBussXMl As String
-                strBussXMl = (objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strPKFields, strOprBrID, "", "", ""))
+                strBussXMl = objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strPKFields, strOprBrID, "", "", "")
                 Return objTDll.FnXMLToDS(strBussXMl, "")
 
 

@@ -172,7 +172,7 @@ Public Class BL_IBUserCreationPWD
             strevdatetime = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
             ' strLang is a field, so this language also applies to later calls on the same
             ' instance.
-            strLang = (objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"))
+            strLang = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
             ' strcallingresult is a fresh local, so element 0 starts as Nothing here and this
             ' yields "-1".
@@ -210,7 +210,7 @@ Public Class BL_IBUserCreationPWD
             strevusrid = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strevlogdt = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
             strevdatetime = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
-            strLang = (objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"))
+            strLang = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             ' StrRet here is a local that shadows the field of the same name. Its element 0 starts
             ' as Nothing, so this block is skipped and element 0 of the result becomes "-1".
             If StrRet(0) = "0" Then

@@ -66,7 +66,7 @@ Public Class ClsBL_BrokerCode
             ' Declaring (2) allocates three elements, 0 to 2. Only 0 and 1 are filled.
             Dim StrRet(2) As String
             Dim StrLclRet(2) As String
-            objxml.FuncGetXMLString((strxml), ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
             strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
@@ -93,7 +93,7 @@ Public Class ClsBL_BrokerCode
             Else
                 StrRet(0) = "-1"
             End If
-            StrRet(1) = objxml.FuncSetXMLString((ColnEntVar), dsxml, strerrmsg)
+            StrRet(1) = objxml.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
             Return StrRet
         Catch
             Throw
@@ -109,7 +109,7 @@ Public Class ClsBL_BrokerCode
             Dim dsxml As New DataSet
             Dim StrRet(2) As String
             Dim StrLclRet(2) As String
-            objxml.FuncGetXMLString((strxml), ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
             strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
@@ -120,7 +120,7 @@ Public Class ClsBL_BrokerCode
                 StrRet(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", ObjTTdll.FNReadResource("V017", strlang, "MSG"), "")
                 StrRet(1) = strerrmsg
-                StrRet(1) = objxml.FuncSetXMLString((ColnEntVar), dsxml, strerrmsg)
+                StrRet(1) = objxml.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
             End If
             ' StrRet(0) still holds Nothing at this point, so the status returned is "-1".
             If StrRet(0) = "0" Then
@@ -128,7 +128,7 @@ Public Class ClsBL_BrokerCode
             Else
                 StrLclRet(0) = "-1"
             End If
-            StrLclRet(1) = objxml.FuncSetXMLString((ColnEntVar), dsxml, strerrmsg)
+            StrLclRet(1) = objxml.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
             Return StrLclRet
         Catch
             Throw
@@ -145,7 +145,7 @@ Public Class ClsBL_BrokerCode
             Dim dsreturn As New DataSet
             Dim StrRet(2) As String
             Dim StrLclRet(2) As String
-            objxml.FuncGetXMLString((strxml), ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
             ' Throws if TBLCONTROL is missing or has no rows. The Catch below rethrows the error
             ' to the caller.
             Dim ChkSum As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("CheckSum")
@@ -165,7 +165,7 @@ Public Class ClsBL_BrokerCode
                             ' language.
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V091", "BREXCEPTIONS", ObjTTdll.FNReadResource("V091", "en-US", "MSG"), "")
                             StrLclRet(1) = strerrmsg
-                            StrLclRet(1) = objxml.FuncSetXMLString((ColnEntVar), dsxml, strerrmsg)
+                            StrLclRet(1) = objxml.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
                         Else
                             StrLclRet(0) = "-1"
                         End If

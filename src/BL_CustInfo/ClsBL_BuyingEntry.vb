@@ -64,7 +64,7 @@ Public Class ClsBL_BuyingEntry
             ' Declaring (2) allocates three elements, 0 to 2. Only 0 and 1 are filled.
             Dim StrRet(2) As String
             Dim StrLclRet(2) As String
-            objxml.FuncGetXMLString((strxml), ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
             strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
@@ -91,7 +91,7 @@ Public Class ClsBL_BuyingEntry
             Else
                 StrRet(0) = "-1"
             End If
-            StrRet(1) = objxml.FuncSetXMLString((ColnEntVar), dsxml, strerrmsg)
+            StrRet(1) = objxml.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
             Return StrRet
         Catch
             Throw
@@ -107,7 +107,7 @@ Public Class ClsBL_BuyingEntry
             Dim dsxml As New DataSet
             Dim StrRet(2) As String
             Dim StrLclRet(2) As String
-            objxml.FuncGetXMLString((strxml), ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
             strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
@@ -118,7 +118,7 @@ Public Class ClsBL_BuyingEntry
                 StrRet(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", ObjTTdll.FNReadResource("V017", strlang, "MSG"), "")
                 StrRet(1) = strerrmsg
-                StrRet(1) = objxml.FuncSetXMLString((ColnEntVar), dsxml, strerrmsg)
+                StrRet(1) = objxml.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
             End If
             ' StrRet(0) still holds Nothing at this point, so the status returned is "-1".
             If StrRet(0) = "0" Then
@@ -126,7 +126,7 @@ Public Class ClsBL_BuyingEntry
             Else
                 StrLclRet(0) = "-1"
             End If
-            StrLclRet(1) = objxml.FuncSetXMLString((ColnEntVar), dsxml, strerrmsg)
+            StrLclRet(1) = objxml.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
             Return StrLclRet
         Catch
             Throw
@@ -143,7 +143,7 @@ Public Class ClsBL_BuyingEntry
             Dim dsreturn As New DataSet
             Dim StrRet(2) As String
             Dim StrLclRet(2) As String
-            objxml.FuncGetXMLString((strxml), ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
             ' Throws if TBLCONTROL is missing or has no rows. The Catch below rethrows the error
             ' to the caller.
             Dim ChkSum As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("CheckSum")
@@ -163,7 +163,7 @@ Public Class ClsBL_BuyingEntry
                             ' language.
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V091", "BREXCEPTIONS", ObjTTdll.FNReadResource("V091", "en-US", "MSG"), "")
                             StrLclRet(1) = strerrmsg
-                            StrLclRet(1) = objxml.FuncSetXMLString((ColnEntVar), dsxml, strerrmsg)
+                            StrLclRet(1) = objxml.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
                         Else
                             StrLclRet(0) = "-1"
                         End If

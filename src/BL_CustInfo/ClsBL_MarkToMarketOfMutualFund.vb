@@ -134,7 +134,7 @@ Public Class ClsBL_MarkToMarketOfMutualFund
 
             If strRetArray(0) = "0" Then
                 strRetArray(0) = "0"
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", CStr(ObjTTdll.FNReadResource("V017", strlang, "MSG")), "")
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", ObjTTdll.FNReadResource("V017", strlang, "MSG"), "")
                 strRetArray(1) = strerrmsg
                 strRetArray(1) = objxml.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
             End If
@@ -177,7 +177,7 @@ Public Class ClsBL_MarkToMarketOfMutualFund
             ' both take the "-1" path.
             If strChkSumRet(1) <> "" Then
                 dsresult = ObjTTdll.FnXMLToDS(strChkSumRet(1), "")
-                If ((AllowOverride = False)) Then
+                If AllowOverride = False Then
                     If dsresult.Tables.Count > 0 Then
                         If dsresult.Tables(0).Rows.Count > 0 Then
                             strChkSumRet(0) = "0"
@@ -192,7 +192,7 @@ Public Class ClsBL_MarkToMarketOfMutualFund
                     Else
                         strChkSumRet(0) = "-1"
                     End If
-                ElseIf (AllowOverride = True) Then
+                ElseIf AllowOverride = True Then
                     Return strChkSumRet
                 End If
             Else
