@@ -152,7 +152,6 @@ Namespace BL_CustInfo
 
                 Return StrRet
             Catch ex As Exception
-                ' Throw without an argument keeps the original stack trace.
                 Throw
 
             End Try

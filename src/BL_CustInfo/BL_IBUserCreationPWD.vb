@@ -86,13 +86,9 @@ Public Class BL_IBUserCreationPWD
             '***End Initialization
             dsDep = New DataSet
 
-            '***Changes to be done for every screen
             '***Populate Collection and Dataset
             objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsDep, StrErrMsg, Me.XMLSchema)
-            '***You have to provide the mnu ID for getting the spl cases
             strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
-            'May 10, 2007:The DBAcessLayer component to be used in the screen validtor class needs to be 
-            'Changed to the product specific component
             strBsnsXML = CStr(dsDep.Tables("TBLCONTROL").Rows(0).Item("BOXML"))
             '***Build Header XML from
             dsHdrDet = New DataSet
@@ -146,7 +142,6 @@ Public Class BL_IBUserCreationPWD
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, StrErrMsg)
             Return StrRet
         Catch ex As Exception
-            ' A bare Throw keeps the original exception and stack trace for the caller.
             Throw
         End Try
     End Function

@@ -87,7 +87,6 @@ Public Class ClsBL_AssetCodeCreation
             Return strOutPara
         Catch ex As Exception
 
-            ' A bare Throw keeps the original stack trace.
             Throw
         End Try
 

@@ -188,7 +188,7 @@ Public Class ClsBL_BrokerCode
         End Try
 
     End Function
-#Region "Propeties"
+#Region "Properties"
     Public Property ScrXmlCaption() As String
         Get
             Return _ScrXmlCaption

@@ -186,7 +186,7 @@ Public Class ClsBL_BuyingEntry
         End Try
 
     End Function
-#Region "Propeties"
+#Region "Properties"
     Public Property ScrXmlCaption() As String
         Get
             Return _ScrXmlCaption

@@ -171,7 +171,6 @@ Public Class ClsBL_DividendReceivedEntry
             strOutParam = objDAL.FuncCUS_sSelCheckSum(strUniqueid, checksumval, cusid)
             If strOutParam(1) <> "" Then
                 dsChkSum = ObjTTdll.FnXMLToDS(strOutParam(1), "")
-                'tag_Add_Mode_valchksumexcp
                 If AllowOverride = False Then
                     If dsChkSum.Tables.Count > 0 Then
                         If dsChkSum.Tables(0).Rows.Count > 0 Then
@@ -204,8 +203,7 @@ Public Class ClsBL_DividendReceivedEntry
     End Function
 #End Region
 
-#Region "Dispose"
-    'tag_Dispose
+#Region "Properties"
     Public Property ScrXmlSchema() As String
         Get
             Return _ScrXmlSchema

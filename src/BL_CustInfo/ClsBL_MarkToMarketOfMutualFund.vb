@@ -153,7 +153,7 @@ Public Class ClsBL_MarkToMarketOfMutualFund
     End Function
 #End Region
 
-#Region "Calculate SUM"
+#Region "Check Sum"
     ''' <summary>
     ''' Looks up the CheckSum value from TBLCONTROL through FuncCUS_sSelCheckSum for the given
     ''' customer. Status "0" means a matching record exists and V091 was appended; "-1" means no

@@ -81,8 +81,6 @@ Namespace BL_CustInfo
 
             Try
                 ds = New DataSet()
-                ' New String(2) gives an upper bound of 2, so the array has three slots, indexes 0
-                ' to 2.
                 arrResult = New String(2) {}
                 ErrStatus = New String(2) {}
 
@@ -101,8 +99,7 @@ Namespace BL_CustInfo
                 struniqueid = strScreen & strcrtdby & strcrtddt
                 mode = objWELNONOGEN.FnRtnEntColValue(objcol, "evOprtnTag")
                 ' Only the N, M and V tags touch TBLCONTROL here. Any other tag skips it, so a
-                ' message without that table gets through this step. Or evaluates all three
-                ' comparisons, which is harmless because none has side effects.
+                ' message without that table gets through this step.
                 If mode = "N" Or mode = "M" Or mode = "V" Then
 
                     ' Rows(0) throws if TBLCONTROL is missing or has no rows, and a DBNull value
@@ -136,13 +133,11 @@ Namespace BL_CustInfo
                 Return arrResult
 
             Catch ex As Exception
-                ' A bare Throw rethrows the exception with its original stack trace, so the caller
-                ' sees where it arose.
                 Throw
             End Try
         End Function
         ''' <summary>
-        ''' Check for the Existense....
+        ''' Checks for the existence of the record.
         ''' </summary>
         Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String()
 

@@ -22,11 +22,11 @@ Namespace BL_CustInfo
         Private _ScrXmlSchema As String
         Private P_strType As String
         Private ObjWELNONO As WELNONO.DAL_WELNONO.clsWELNONO = New WELNONO.DAL_WELNONO.clsWELNONO
+        Private objxml As WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage = New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
         ''' <summary>
         ''' strerrmsg, strScreen, strlang, mode and the other instance fields are rewritten on every
         ''' call, so one instance should serve one request at a time.
         ''' </summary>
-        Private objxml As WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage = New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
         Private strerrmsg As String
         Private objWELNONOGEN As WELNONO.WELNONOGEN.clsWELNONOGEN = New WELNONO.WELNONOGEN.clsWELNONOGEN
         Private strScreen As String
@@ -80,7 +80,6 @@ Namespace BL_CustInfo
 
             Try
                 ds = New DataSet()
-                ' An upper bound of 2 gives three slots, indexes 0 to 2.
                 arrResult = New String(2) {}
                 ErrStatus = New String(2) {}
 
@@ -133,7 +132,6 @@ Namespace BL_CustInfo
                 Return arrResult
 
             Catch ex As Exception
-                ' A bare Throw keeps the original stack trace for the caller.
                 Throw
             End Try
         End Function
