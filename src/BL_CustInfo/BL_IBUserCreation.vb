@@ -152,7 +152,6 @@ Namespace BL_CustInfo
 
                 Return StrRet
             Catch ex As Exception
-                ' Throw without an argument keeps the original stack trace.
                 Throw
 
             End Try
@@ -306,7 +305,7 @@ Namespace BL_CustInfo
                 Dim intHdrCount As Integer
                 intHdrCount = dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt")
                 Dim strBussXMl As String
-                strBussXMl = (objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strPKFields, strOprBrID, "", "", ""))
+                strBussXMl = objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strPKFields, strOprBrID, "", "", "")
                 Return objTDll.FnXMLToDS(strBussXMl, "")
 
 

@@ -86,13 +86,9 @@ Public Class BL_IBUserCreationPWD
             '***End Initialization
             dsDep = New DataSet
 
-            '***Changes to be done for every screen
             '***Populate Collection and Dataset
             objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsDep, StrErrMsg, Me.XMLSchema)
-            '***You have to provide the mnu ID for getting the spl cases
             strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
-            'May 10, 2007:The DBAcessLayer component to be used in the screen validtor class needs to be 
-            'Changed to the product specific component
             strBsnsXML = CStr(dsDep.Tables("TBLCONTROL").Rows(0).Item("BOXML"))
             '***Build Header XML from
             dsHdrDet = New DataSet
@@ -146,7 +142,6 @@ Public Class BL_IBUserCreationPWD
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, StrErrMsg)
             Return StrRet
         Catch ex As Exception
-            ' A bare Throw keeps the original exception and stack trace for the caller.
             Throw
         End Try
     End Function
@@ -172,7 +167,7 @@ Public Class BL_IBUserCreationPWD
             strevdatetime = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
             ' strLang is a field, so this language also applies to later calls on the same
             ' instance.
-            strLang = (objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"))
+            strLang = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
             ' strcallingresult is a fresh local, so element 0 starts as Nothing here and this
             ' yields "-1".
@@ -210,7 +205,7 @@ Public Class BL_IBUserCreationPWD
             strevusrid = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strevlogdt = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
             strevdatetime = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
-            strLang = (objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"))
+            strLang = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             ' StrRet here is a local that shadows the field of the same name. Its element 0 starts
             ' as Nothing, so this block is skipped and element 0 of the result becomes "-1".
             If StrRet(0) = "0" Then
@@ -278,17 +273,17 @@ Public Class BL_IBUserCreationPWD
     ''' </summary>
     Private Function FnBuildHdrXML(ByVal strUniqueID As String, ByVal strBsnsXML As String, ByVal strOprBrID As String) As DataSet
         Try
-            Dim indx As Integer
+            Dim intHdrCount As Integer
             '***Branch ID and Department ID are the fields that is used to restrict Screen data based on Log IN branch
             '***Branch ID and Department ID fields constitutes the header level.All other fields will be referred as
             'The detail level
             '***Referred for both Header and Detail
-            Dim strtmp As String = "BrID,PrdID,AcctID"
+            Dim strPKFields As String = "BrID,PrdID,AcctID"
             ' CInt throws if HdrCnt is missing or not numeric, which ends the call before the
             ' header is built.
-            indx = CInt(dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt"))
+            intHdrCount = CInt(dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt"))
             'Generate header-detail xml and return dataset
-            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strtmp, strOprBrID, "", "", ""), "")
+            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strPKFields, strOprBrID, "", "", ""), "")
         Catch ex As Exception
             Throw
         End Try

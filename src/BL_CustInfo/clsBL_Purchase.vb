@@ -74,15 +74,13 @@ Namespace BL_CustInfo
             Dim ErrMsg As String
             Dim arrResult() As String
             Dim strKeyField As String
-            Dim OprFld As String
+            Dim strCaptionTbl As String
             Dim tblName As String
             Dim tblNameOut As String
             Dim retobjCC As Boolean
 
             Try
                 ds = New DataSet()
-                ' New String(2) gives an upper bound of 2, so the array has three slots, indexes 0
-                ' to 2.
                 arrResult = New String(2) {}
                 ErrStatus = New String(2) {}
 
@@ -101,24 +99,23 @@ Namespace BL_CustInfo
                 struniqueid = strScreen & strcrtdby & strcrtddt
                 mode = objWELNONOGEN.FnRtnEntColValue(objcol, "evOprtnTag")
                 ' Only the N, M and V tags touch TBLCONTROL here. Any other tag skips it, so a
-                ' message without that table gets through this step. Or evaluates all three
-                ' comparisons, which is harmless because none has side effects.
+                ' message without that table gets through this step.
                 If mode = "N" Or mode = "M" Or mode = "V" Then
 
                     ' Rows(0) throws if TBLCONTROL is missing or has no rows, and a DBNull value
                     ' cannot convert to String. Either exception reaches the Catch below.
                     BrId = ds.Tables("TBLCONTROL").Rows(0)("BrID")
-                    OprFld = "TBLCONTROL"
+                    strCaptionTbl = "TBLCONTROL"
                     strKeyField = "BrId"
-                    Dim objdl As DAL_SAMCommon
-                    objdl = New DAL_SAMCommon
+                    Dim objSAMCommon As DAL_SAMCommon
+                    objSAMCommon = New DAL_SAMCommon
                     Opr_BrId = ds.Tables("TBLCONTROL").Rows(0)("OprBrId")
-                    If objdl.FnIsValidBrId(struniqueid, BrId, Opr_BrId, strScreen) = False Then
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, OprFld, strKeyField), ObjTTdll.FNReadResource("V025", strlang, "MSG")), "")
+                    If objSAMCommon.FnIsValidBrId(struniqueid, BrId, Opr_BrId, strScreen) = False Then
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strCaptionTbl, strKeyField), ObjTTdll.FNReadResource("V025", strlang, "MSG")), "")
                         ErrStatus(0) = "0"
                     End If
 
-                    OprFld = ""
+                    strCaptionTbl = ""
                     strKeyField = ""
                     tblName = ""
                     tblNameOut = ""
@@ -136,13 +133,11 @@ Namespace BL_CustInfo
                 Return arrResult
 
             Catch ex As Exception
-                ' A bare Throw rethrows the exception with its original stack trace, so the caller
-                ' sees where it arose.
                 Throw
             End Try
         End Function
         ''' <summary>
-        ''' Check for the Existense....
+        ''' Checks for the existence of the record.
         ''' </summary>
         Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String()
 
@@ -177,7 +172,7 @@ Namespace BL_CustInfo
                 ' row or column, or a DBNull value, throws.
                 BrId = ds.Tables("TBLCONTROL").Rows(0)("BrID")
                 PrdId = ds.Tables("TBLCONTROL").Rows(0)("PrdID")
-                AccountID = ds.Tables("TBLCONTROL").Rows(0)("AccountID")
+                AccountId = ds.Tables("TBLCONTROL").Rows(0)("AccountID")
 
                 If ErrStatus(0) = "0" Then
                     ErrStatus(0) = "0"

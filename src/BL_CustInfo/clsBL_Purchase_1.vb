@@ -22,11 +22,11 @@ Namespace BL_CustInfo
         Private _ScrXmlSchema As String
         Private P_strType As String
         Private ObjWELNONO As WELNONO.DAL_WELNONO.clsWELNONO = New WELNONO.DAL_WELNONO.clsWELNONO
+        Private objxml As WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage = New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
         ''' <summary>
         ''' strerrmsg, strScreen, strlang, mode and the other instance fields are rewritten on every
         ''' call, so one instance should serve one request at a time.
         ''' </summary>
-        Private objxml As WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage = New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
         Private strerrmsg As String
         Private objWELNONOGEN As WELNONO.WELNONOGEN.clsWELNONOGEN = New WELNONO.WELNONOGEN.clsWELNONOGEN
         Private strScreen As String
@@ -73,14 +73,13 @@ Namespace BL_CustInfo
             Dim ErrMsg As String
             Dim arrResult() As String
             Dim strKeyField As String
-            Dim OprFld As String
+            Dim strCaptionTbl As String
             Dim tblName As String
             Dim tblNameOut As String
             Dim retobjCC As Boolean
 
             Try
                 ds = New DataSet()
-                ' An upper bound of 2 gives three slots, indexes 0 to 2.
                 arrResult = New String(2) {}
                 ErrStatus = New String(2) {}
 
@@ -105,17 +104,17 @@ Namespace BL_CustInfo
                     ' Rows(0) throws on a missing or empty TBLCONTROL, and DBNull cannot convert
                     ' to String.
                     BrId = ds.Tables("TBLCONTROL").Rows(0)("BrID")
-                    OprFld = "TBLCONTROL"
+                    strCaptionTbl = "TBLCONTROL"
                     strKeyField = "BrId"
-                    Dim objdl As DAL_SAMCommon
-                    objdl = New DAL_SAMCommon
+                    Dim objSAMCommon As DAL_SAMCommon
+                    objSAMCommon = New DAL_SAMCommon
                     Opr_BrId = ds.Tables("TBLCONTROL").Rows(0)("OprBrId")
-                    If objdl.FnIsValidBrId(struniqueid, BrId, Opr_BrId, strScreen) = False Then
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, OprFld, strKeyField), ObjTTdll.FNReadResource("V025", strlang, "MSG")), "")
+                    If objSAMCommon.FnIsValidBrId(struniqueid, BrId, Opr_BrId, strScreen) = False Then
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strCaptionTbl, strKeyField), ObjTTdll.FNReadResource("V025", strlang, "MSG")), "")
                         ErrStatus(0) = "0"
                     End If
 
-                    OprFld = ""
+                    strCaptionTbl = ""
                     strKeyField = ""
                     tblName = ""
                     tblNameOut = ""
@@ -133,7 +132,6 @@ Namespace BL_CustInfo
                 Return arrResult
 
             Catch ex As Exception
-                ' A bare Throw keeps the original stack trace for the caller.
                 Throw
             End Try
         End Function
@@ -172,7 +170,7 @@ Namespace BL_CustInfo
                 ' missing row or column, or a DBNull value, throws.
                 BrId = ds.Tables("TBLCONTROL").Rows(0)("BrID")
                 PrdId = ds.Tables("TBLCONTROL").Rows(0)("PrdID")
-                AccountID = ds.Tables("TBLCONTROL").Rows(0)("AccountID")
+                AccountId = ds.Tables("TBLCONTROL").Rows(0)("AccountID")
 
                 If ErrStatus(0) = "0" Then
                     ErrStatus(0) = "0"
