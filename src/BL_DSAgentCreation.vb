@@ -5,7 +5,7 @@ Imports TTDataAccess.FRW
 Imports TTDataAccess.FRW.TTDataAccess
 Imports THEMEPROCBS.THEMEPROCBSGEN
 ''' <summary>
-''' Declared under THEMEPROCBS, not THEMEPROCBS.BL_CustInfo like the other screen classes.
+''' Declared in the root namespace WELNONO, not in WELNONO.BL_CustInfo like the other screen classes.
 ''' </summary>
 Public Class BL_DSAgentCreation
 End Class
