@@ -39,7 +39,7 @@ Public Class BL_Nach_umnrno
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
         Try
             dsOM = New DataSet
-            Dim objDAL As New WELNONO.CustInfo.BL.DAL_SAMCommon
+            Dim objSAMDAL As New WELNONO.CustInfo.BL.DAL_SAMCommon
             Dim strUsrLang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             ' StrLclRet(0) is compared numerically. Nothing counts as 0, so on a fresh instance
             ' this branch is skipped. A non-numeric string raises InvalidCastException.
