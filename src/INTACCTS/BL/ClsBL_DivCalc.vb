@@ -74,7 +74,7 @@ Public Class ClsBL_DivCalc
                     ' row.
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
-                '@Branch Validation 
+                '@Product Validation 
                 StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                     StrLclRet(0) = "0"
@@ -113,7 +113,7 @@ Public Class ClsBL_DivCalc
         Dim strScreen, strcrtdby, strcrtddt, strEvDateTime As String
         Dim ObjPrimaryKey As DAL_SAMCommon
 
-        Dim structrlval, straccttype(), strOPyp() As String
+        Dim structrlval, strRetArr(), strVldRet() As String
         Dim mode, strpvalue, Brid, Typid, AcctType, BkAcctType, Yr, Mnth As String
 
         Dim checksumval, structrlrp15val, pkval, retval As String
@@ -123,8 +123,8 @@ Public Class ClsBL_DivCalc
 
         Try
             dsxmlval = New DataSet
-            strOPyp = New String(2) {}
-            straccttype = New String(2) {}
+            strVldRet = New String(2) {}
+            strRetArr = New String(2) {}
             objxml = New FRW.TTXMLMessage.clsXMLMessage
             objxml.FuncGetXMLString(strxml, ColnEntVar, dsxmlval, strerrmsg, ScrXmlSchema)
             strScreen = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
@@ -142,12 +142,12 @@ Public Class ClsBL_DivCalc
                 Dim expdt As DataSet
                 expdt = New DataSet
                 'tag_Add_Checkpmry
-                strOPyp = objDAL.FuncCus_sValidDivCalc(struniqueid, dsxmlval.Tables(0).Rows(0).Item("Fromyear"), dsxmlval.Tables(0).Rows(0).Item("OptionType"))
-                If strOPyp(0) = "0" Then
+                strVldRet = objDAL.FuncCus_sValidDivCalc(struniqueid, dsxmlval.Tables(0).Rows(0).Item("Fromyear"), dsxmlval.Tables(0).Rows(0).Item("OptionType"))
+                If strVldRet(0) = "0" Then
                     StrRet(0) = "0"
                     ' The DAL's own message text starts the buffer, so its messages come before
                     ' V023 in the returned XML.
-                    strerrmsg = strOPyp(1)
+                    strerrmsg = strVldRet(1)
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "Process", objTDll.FNReadResource("V023", "en-US", "MSG"), "")
                     StrRet(1) = objxml.FuncSetXMLString(ColnEntVar, dsxmlval, strerrmsg)
                     ' Returns immediately with status "0", and V023 is read in en-US.
@@ -157,15 +157,15 @@ Public Class ClsBL_DivCalc
                 End If
             End If
 
-            ' For modes other than N, strOPyp is still the freshly allocated array, so the status
+            ' For modes other than N, strVldRet is still the freshly allocated array, so the status
             ' is "-1".
-            If strOPyp(0) = "0" Then
-                straccttype(0) = "0"
+            If strVldRet(0) = "0" Then
+                strRetArr(0) = "0"
             Else
-                straccttype(0) = "-1"
+                strRetArr(0) = "-1"
             End If
-            straccttype(1) = objxml.FuncSetXMLString(ColnEntVar, dsxmlval, strerrmsg) 'xml from ds.. needs to be given back to the xml
-            Return straccttype 'returned to ajax.. consolidated error message will be returned. Errorno in the first pos..
+            strRetArr(1) = objxml.FuncSetXMLString(ColnEntVar, dsxmlval, strerrmsg) 'xml from ds.. needs to be given back to the xml
+            Return strRetArr 'returned to ajax.. consolidated error message will be returned. Errorno in the first pos..
         Catch ex As Exception
             Throw
         End Try
@@ -259,16 +259,14 @@ Public Class ClsBL_DivCalc
         Dim strOprHdrCdFlds As String
         Dim intOprHdrCnt As Integer
         Dim tmpXMLStr As String
-        Dim tmpDSStr As DataSet
         Try
             ' Comma-separated field list. These names become the columns FnKeyFieldValdtion reads
             ' for each row.
             strOprHdrCdFlds = "BrID,PrdID,AcctID"
             ' TBLCONTROL's first row must have HdrCnt, or this read throws.
-            intOprHdrCnt = dsDep.Tables(("TBLCONTROL")).Rows(0).Item("HdrCnt")
+            intOprHdrCnt = dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt")
             tmpXMLStr = objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strOprHdrCdFlds, strOprBrID, "", "", "")
-            tmpDSStr = objTDll.FnXMLToDS(tmpXMLStr, "")
-            Return tmpDSStr
+            Return objTDll.FnXMLToDS(tmpXMLStr, "")
         Catch ex As Exception
             Throw
         End Try
