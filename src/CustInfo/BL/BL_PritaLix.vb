@@ -8,7 +8,7 @@ Imports THEMEPROCBS.BSmain.BLCommon
 
 Namespace CustInfo.BL
 ''' <summary>
-''' Screen validator with the same return contract: element 0 is "-1" for pass and "0" for fail, and
+''' Key-field and record checks for the screen: element 0 is "-1" for pass and "0" for fail, and
 ''' element 1 is the rebuilt screen XML with messages.
 ''' </summary>
 Public Class BL_PritaLix
