@@ -36,7 +36,7 @@ Public Class BL_CDSCRecon
     Dim P_CnStr As String
 
     '''<summary>
-    '''String Type Variable
+    '''Screen XML schema
     '''</summary>
     '''<remarks></remarks>
     Private _ScrXmlSchema As String
@@ -81,15 +81,14 @@ Public Class BL_CDSCRecon
         Try
             Dim dsxml As New DataSet
             Dim colParam As Collection()
-            ' New String(2) {} gives three elements, indexes 0 to 2.
             Dim strRetValKeyValidation() As String = New String(2) {}
-            Dim intCnt As Integer
+            Dim intUnder18 As Integer
             Dim strField As String
             Dim strTable As String
             Dim StrBrId As String
             Dim strMsg As String
             Dim StrMsgParam As String
-            Dim strCondName As String
+            Dim strCaption As String
             Dim strRetValKey() As String = New String(2) {}
 
             ' Everything after this reads colParam and row 0 of the dsxml tables, so the request
@@ -111,14 +110,14 @@ Public Class BL_CDSCRecon
                 strField = "BrId"
                 Dim objsamcom As DAL_SAMCommon
                 objsamcom = New DAL_SAMCommon
-                Dim strBrId1 As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
-                Dim blnvalid As Boolean = objsamcom.FnIsValidBrId(struniqueid, StrBrId, strBrId1, strScreen)
+                Dim strOprBrId As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
+                Dim blnvalid As Boolean = objsamcom.FnIsValidBrId(struniqueid, StrBrId, strOprBrId, strScreen)
                 If blnvalid = False Then
                     ' The caption of the table and field is put into the V025 text, so the message
                     ' names the field that failed.
-                    strCondName = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
+                    strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                     StrMsgParam = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                    strMsg = clsXMLMessage.FnAssgnMsgParam(strCondName, StrMsgParam)
+                    strMsg = clsXMLMessage.FnAssgnMsgParam(strCaption, StrMsgParam)
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsg, "")
                     strRetValKey(1) = strerrmsg
                     strRetValKeyValidation(0) = "0"
@@ -127,7 +126,7 @@ Public Class BL_CDSCRecon
                 ' Cleared so the next check does not pick up this check's caption or message text.
                 strTable = ""
                 strField = ""
-                strCondName = ""
+                strCaption = ""
                 StrMsgParam = ""
 
             End If
@@ -145,9 +144,9 @@ Public Class BL_CDSCRecon
                 strRetValKey = objDAL.FunCusIDChk(struniqueid, CusId)
 
                 If strRetValKey(0) = "0" Then
-                    strCondName = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
+                    strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                     StrMsgParam = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                    strMsg = clsXMLMessage.FnAssgnMsgParam(strCondName, StrMsgParam)
+                    strMsg = clsXMLMessage.FnAssgnMsgParam(strCaption, StrMsgParam)
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsg, "")
                     strRetValKey(1) = strerrmsg
                     strRetValKeyValidation(0) = "0"
@@ -158,17 +157,15 @@ Public Class BL_CDSCRecon
 
 
             StrBrId = ""
-            'cond 1
-            'cond 2
             If mode <> "N" And mode <> "M" And mode <> "V" Then
 
                 StrBrId = ""
                 strTable = "TBLCONTROL"
                 strField = "Address"
                 If dsxml.Tables("TBLCONTROL").Rows(0).Item("Address") = "" Then
-                    strCondName = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
+                    strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                     StrMsgParam = ObjTTdll.FNReadResource("V001", strlang, "MSG")
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(strCondName, StrMsgParam), "")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(strCaption, StrMsgParam), "")
                     strRetValKey(1) = strerrmsg
                     strRetValKeyValidation(0) = "0"
                 End If
@@ -181,9 +178,9 @@ Public Class BL_CDSCRecon
                 If StrBrId <> "" Then
                     strRetValKey = objdalcom.FuncIsValidConstitution(struniqueid, StrBrId)
                     If strRetValKey(0) = "0" Then
-                        strCondName = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
+                        strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                         StrMsgParam = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                        strMsg = clsXMLMessage.FnAssgnMsgParam(strCondName, StrMsgParam)
+                        strMsg = clsXMLMessage.FnAssgnMsgParam(strCaption, StrMsgParam)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsg, "")
                         strRetValKey(1) = strerrmsg
                         strRetValKeyValidation(0) = "0"
@@ -196,7 +193,7 @@ Public Class BL_CDSCRecon
 
                     strTable = ""
                     strField = ""
-                    strCondName = ""
+                    strCaption = ""
                     StrMsgParam = ""
                     StrBrId = ""
                     StrBrId = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
@@ -206,9 +203,9 @@ Public Class BL_CDSCRecon
 
                         strRetValKey = objdalcom.FuncIsValidConstituent(struniqueid, StrBrId)
                         If strRetValKey(0) = "0" Then
-                            strCondName = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             StrMsgParam = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            strMsg = clsXMLMessage.FnAssgnMsgParam(strCondName, StrMsgParam)
+                            strMsg = clsXMLMessage.FnAssgnMsgParam(strCaption, StrMsgParam)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsg, "")
                             strRetValKey(1) = strerrmsg
                             strRetValKeyValidation(0) = "0"
@@ -218,7 +215,7 @@ Public Class BL_CDSCRecon
 
                     strTable = ""
                     strField = ""
-                    strCondName = ""
+                    strCaption = ""
                     StrMsgParam = ""
                     StrBrId = ""
                     StrBrId = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
@@ -228,9 +225,9 @@ Public Class BL_CDSCRecon
 
                         strRetValKey = objDAL.FuncIsValidProduct(struniqueid, StrBrId)
                         If strRetValKey(0) = "0" Then
-                            strCondName = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             StrMsgParam = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            strMsg = clsXMLMessage.FnAssgnMsgParam(strCondName, StrMsgParam)
+                            strMsg = clsXMLMessage.FnAssgnMsgParam(strCaption, StrMsgParam)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsg, "")
                             strRetValKey(1) = strerrmsg
                             strRetValKeyValidation(0) = "0"
@@ -241,10 +238,9 @@ Public Class BL_CDSCRecon
                 End If
 
 
-                'cond 3
                 strTable = ""
                 strField = ""
-                strCondName = ""
+                strCaption = ""
                 StrMsgParam = ""
                 StrBrId = ""
                 ' This introducer check runs in all field-check modes; NC, MC and GC also check
@@ -256,9 +252,9 @@ Public Class BL_CDSCRecon
 
                     strRetValKey = objdalcom.FuncIsValidCusID(struniqueid, StrBrId)
                     If strRetValKey(0) = "0" Then
-                        strCondName = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
+                        strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                         StrMsgParam = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                        strMsg = clsXMLMessage.FnAssgnMsgParam(strCondName, StrMsgParam)
+                        strMsg = clsXMLMessage.FnAssgnMsgParam(strCaption, StrMsgParam)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsg, "")
                         strRetValKey(1) = strerrmsg
                         strRetValKeyValidation(0) = "0"
@@ -266,18 +262,18 @@ Public Class BL_CDSCRecon
                 End If
                 ' ID proof, age and introducer-branch checks run only for modes NC, MC and GC.
                 If mode = "NC" Or mode = "MC" Or mode = "GC" Then
-                    Dim dsdist1 As New DataSet
-                    Dim dsdist As New DataSet
+                    Dim dsIdProof As New DataSet
+                    Dim dsIdProofErr As New DataSet
                     Dim strIdXml As String
 
                     strTable = "CUS_tMemTypes"
                     strField = "IdShrtDescr"
                     strIdXml = dsxml.Tables("CUS_tMemTypes").Rows(0).Item("Description_GrdXml")
-                    dsdist1 = ObjTTdll.FnXMLToDS(strIdXml, "")
+                    dsIdProof = ObjTTdll.FnXMLToDS(strIdXml, "")
                     ' Replaces run innermost first: &lt; and &gt; first, then the double-escaped
                     ' forms. "&amp;gt;&amp;#xD;&amp;#xA;" becomes a single ">", which also drops
                     ' the escaped line break.
-                    strIdXml = Replace((Replace((Replace((Replace((Replace(ObjTTdll.FnDSToXML(dsdist1), "&lt;", "<")), "&gt;", ">")), "&amp;quot;", """")), "&amp;lt;", "<")), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                    strIdXml = Replace((Replace((Replace((Replace((Replace(ObjTTdll.FnDSToXML(dsIdProof), "&lt;", "<")), "&gt;", ">")), "&amp;quot;", """")), "&amp;lt;", "<")), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
                     If strIdXml <> "" Then
 
@@ -288,14 +284,14 @@ Public Class BL_CDSCRecon
                         ' once the messages are appended.
                         If strRetValKey(0) = "1" Then
 
-                            dsdist = ObjTTdll.FnXMLToDS(strRetValKey(1), "")
+                            dsIdProofErr = ObjTTdll.FnXMLToDS(strRetValKey(1), "")
 
-                            For intA As Integer = 0 To dsdist.Tables(0).Rows.Count - 1
-                                strMsg = objxml.FnGetMsg(dsdist.Tables(0).Rows(intA).Item("ERRORNO"), strlang, dsdist.Tables(0).Rows(intA).Item("CTRL"), strTable, _ScrXmlCaption)
+                            For intA As Integer = 0 To dsIdProofErr.Tables(0).Rows.Count - 1
+                                strMsg = objxml.FnGetMsg(dsIdProofErr.Tables(0).Rows(intA).Item("ERRORNO"), strlang, dsIdProofErr.Tables(0).Rows(intA).Item("CTRL"), strTable, _ScrXmlCaption)
                                 ' The offending VALUE is appended to the message text after a
                                 ' space.
-                                strMsg = strMsg + " " + dsdist.Tables(0).Rows(intA).Item("VALUE")
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsdist.Tables(0).Rows(intA).Item("ERRORNO"), "VALIDATION", strMsg, "")
+                                strMsg = strMsg + " " + dsIdProofErr.Tables(0).Rows(intA).Item("VALUE")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsIdProofErr.Tables(0).Rows(intA).Item("ERRORNO"), "VALIDATION", strMsg, "")
 
                             Next
 
@@ -311,15 +307,15 @@ Public Class BL_CDSCRecon
 
                     strTable = ""
                     strField = ""
-                    strCondName = ""
+                    strCaption = ""
                     StrMsgParam = ""
                     StrBrId = ""
-                    Dim DOb1 As Date
-                    Dim BDte1 As Date
+                    Dim dtDOB As Date
+                    Dim dtBusnsDate As Date
                     ' DOB and BusnsDate must convert to Date; a value that cannot convert throws,
                     ' and the Catch rethrows it.
-                    DOb1 = dsxml.Tables("CUS_tCusMst").Rows(0).Item("DOB")
-                    BDte1 = dsxml.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
+                    dtDOB = dsxml.Tables("CUS_tCusMst").Rows(0).Item("DOB")
+                    dtBusnsDate = dsxml.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
 
                     ' For ConstCode "17", V261 is raised when the customer has reached 18 years
                     ' (216 months). DateDiff by month ignores the day, so inside the 216th month
@@ -327,27 +323,27 @@ Public Class BL_CDSCRecon
                     ' flagged; business day 13 or earlier is not.
                     If dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode") = "17" Then
 
-                        If DateDiff(DateInterval.Month, DOb1, BDte1) >= 216 Then
-                            If DateDiff(DateInterval.Month, DOb1, BDte1) = 216 Then
-                                If BDte1.Day >= DOb1.Day Then
-                                    intCnt = 0
-                                ElseIf BDte1.Day = DOb1.Day - 1 Then
-                                    intCnt = 0
+                        If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate) >= 216 Then
+                            If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate) = 216 Then
+                                If dtBusnsDate.Day >= dtDOB.Day Then
+                                    intUnder18 = 0
+                                ElseIf dtBusnsDate.Day = dtDOB.Day - 1 Then
+                                    intUnder18 = 0
                                 Else
-                                    intCnt = 1
+                                    intUnder18 = 1
                                 End If
                             Else
-                                intCnt = 0
+                                intUnder18 = 0
                             End If
                         Else
-                            intCnt = 1
+                            intUnder18 = 1
                         End If
 
-                        ' intCnt = 0 marks the age as not allowed for this constitution.
-                        If intCnt = 0 Then
+                        ' intUnder18 = 0 marks the age as not allowed for this constitution.
+                        If intUnder18 = 0 Then
                             strTable = "CUS_tCusMst"
                             strField = "DOB"
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "") 'msg gen
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
                             strRetValKey(1) = strerrmsg
                             strRetValKeyValidation(0) = "0"
                         End If
@@ -360,10 +356,10 @@ Public Class BL_CDSCRecon
                         ArrRetConst = objDAL.FuncConstTypeValidation(struniqueid, StrConstCode)
                         If ArrRetConst(1) = "Individual" Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
-                            If DOb1.AddYears(125) <= BDte1 Or DOb1.AddYears(18) > BDte1 Then
+                            If dtDOB.AddYears(125) <= dtBusnsDate Or dtDOB.AddYears(18) > dtBusnsDate Then
                                 strTable = "CUS_tCusMst"
                                 strField = "DOB"
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "") 'msg gen
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
                                 strRetValKey(1) = strerrmsg
                                 strRetValKeyValidation(0) = "0"
                             End If
@@ -372,24 +368,24 @@ Public Class BL_CDSCRecon
 
                     strTable = ""
                     strField = ""
-                    strCondName = ""
+                    strCaption = ""
                     StrMsgParam = ""
                     StrBrId = ""
 
                     ' The introducer is checked together with its branch IntroBrID and reported as
                     ' V048.
                     StrBrId = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
-                    Dim IStrBrId As String
-                    IStrBrId = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
+                    Dim strIntroBrID As String
+                    strIntroBrID = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
                     strTable = "CUS_tCusMst"
                     strField = "IntroducerID"
                     If StrBrId <> "" Then
 
-                        strRetValKey = objDAL.FuncIsValidIntroId(struniqueid, StrBrId, IStrBrId)
+                        strRetValKey = objDAL.FuncIsValidIntroId(struniqueid, StrBrId, strIntroBrID)
                         If strRetValKey(0) = "0" Then
-                            strCondName = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             StrMsgParam = ObjTTdll.FNReadResource("V048", strlang, "MSG")
-                            strMsg = clsXMLMessage.FnAssgnMsgParam(strCondName, StrMsgParam)
+                            strMsg = clsXMLMessage.FnAssgnMsgParam(strCaption, StrMsgParam)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", strMsg, "")
                             strRetValKey(1) = strerrmsg
                             strRetValKeyValidation(0) = "0"
@@ -400,7 +396,7 @@ Public Class BL_CDSCRecon
 
                 strTable = ""
                 strField = ""
-                strCondName = ""
+                strCaption = ""
                 StrMsgParam = ""
                 StrBrId = ""
                 ' Staff types TS and RS need EmpId validated; an empty EmpId skips the check.
@@ -412,9 +408,9 @@ Public Class BL_CDSCRecon
                         strField = "EmpId"
                         strRetValKey = objDAL.FuncIsValidEmpId(struniqueid, StrBrId)
                         If strRetValKey(0) = "0" Then
-                            strCondName = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             StrMsgParam = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            strMsg = clsXMLMessage.FnAssgnMsgParam(strCondName, StrMsgParam)
+                            strMsg = clsXMLMessage.FnAssgnMsgParam(strCaption, StrMsgParam)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsg, "")
                             strRetValKey(1) = strerrmsg
                             strRetValKeyValidation(0) = "0"
@@ -422,7 +418,7 @@ Public Class BL_CDSCRecon
 
                         strTable = ""
                         strField = ""
-                        strCondName = ""
+                        strCaption = ""
                         StrMsgParam = ""
 
                     End If
