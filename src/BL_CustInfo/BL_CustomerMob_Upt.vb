@@ -57,7 +57,7 @@ Public Class BL_CustomerMob_Upt
         Dim ds As DataSet
         Dim strKeyValues(2), strvaldtn(2) As String
         Dim strBrID, strcolnm, StrMsg, strcaption, strTblnm As String
-        Dim strDOB As Date
+        Dim dtDOB As Date
 
         Try
 #Region "Standard Attributes and Variable Declarations"
@@ -82,13 +82,11 @@ Public Class BL_CustomerMob_Upt
                 strBrID = ds.Tables("CUS_tCusMst").Rows(0).Item("BrID")
                 strTblnm = "CUS_tCusMst"
                 strcolnm = "BrId"
-                ' This local objDAL hides the class-level clsDAL_CustomerMaster field only inside
-                ' this If block. The objDAL calls further down use the field.
-                Dim objDAL As New DAL_SAMCommon
+                Dim objSAMCom As New DAL_SAMCommon
                 Dim OprBrID As String = ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
                 ' The branch from the customer record is validated against the operating branch in
                 ' TBLCONTROL for this screen.
-                Dim bln As Boolean = objDAL.FnIsValidBrId(struniqueid, strBrID, OprBrID, strScreen)
+                Dim bln As Boolean = objSAMCom.FnIsValidBrId(struniqueid, strBrID, OprBrID, strScreen)
                 If bln <> True Then
                     strcaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblnm, strcolnm)
                     StrMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
@@ -235,8 +233,8 @@ Public Class BL_CustomerMob_Upt
                 ' tags.
                 If mode = "NC" Or mode = "MC" Or mode = "GC" Then
 
-                    Dim dsIDProof As New DataSet, strIDProof, StrIDLast As String
-                    Dim dtRS As New DataSet
+                    Dim dsIDProof As New DataSet, strIDProof, strIDMsg As String
+                    Dim dsIDProofErr As New DataSet
                     Dim intLast As Integer
 
 
@@ -257,12 +255,12 @@ Public Class BL_CustomerMob_Upt
                         strKeyValues = objDAL.FN_FuncIsValidIDProof(struniqueid, strIDProof)
                         'This code is when grid have data
                         If strKeyValues(0) = "1" Then
-                            dtRS = ObjTTdll.FnXMLToDS(strKeyValues(1), "")
-                            intLast = dtRS.Tables(0).Rows.Count - 1
+                            dsIDProofErr = ObjTTdll.FnXMLToDS(strKeyValues(1), "")
+                            intLast = dsIDProofErr.Tables(0).Rows.Count - 1
                             For intCnt = 0 To intLast
-                                StrIDLast = objxml.FnGetMsg(dtRS.Tables(0).Rows(intCnt).Item("ERRORNO"), strlang, dtRS.Tables(0).Rows(intCnt).Item("CTRL"), strTblnm, _ScrXmlCaption)
-                                StrIDLast = StrIDLast + " " + dtRS.Tables(0).Rows(intCnt).Item("VALUE")
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dtRS.Tables(0).Rows(intCnt).Item("ERRORNO"), "VALIDATION", StrIDLast, "")
+                                strIDMsg = objxml.FnGetMsg(dsIDProofErr.Tables(0).Rows(intCnt).Item("ERRORNO"), strlang, dsIDProofErr.Tables(0).Rows(intCnt).Item("CTRL"), strTblnm, _ScrXmlCaption)
+                                strIDMsg = strIDMsg + " " + dsIDProofErr.Tables(0).Rows(intCnt).Item("VALUE")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsIDProofErr.Tables(0).Rows(intCnt).Item("ERRORNO"), "VALIDATION", strIDMsg, "")
                             Next
                             strKeyValues(0) = "0"
                             strKeyValues(1) = strerrmsg
@@ -279,24 +277,24 @@ Public Class BL_CustomerMob_Upt
                     StrMsg = ""
                     strBrID = ""
 
-                    Dim CurrDate As Date
-                    strDOB = ds.Tables("CUS_tCusMst").Rows(0).Item("DOB")
-                    CurrDate = ds.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
+                    Dim dtBusnsDate As Date
+                    dtDOB = ds.Tables("CUS_tCusMst").Rows(0).Item("DOB")
+                    dtBusnsDate = ds.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
 
                     ' For constitution code "17", V261 is raised once the date of birth is 216
                     ' months (18 years) or more before the business date.
                     If ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode") = "17" Then
                         ' This local hides the class-level intResult field within this block.
                         Dim intResult As Integer
-                        If DateDiff(DateInterval.Month, strDOB, CurrDate) >= 216 Then
+                        If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate) >= 216 Then
                             ' DateDiff by month counts month boundaries, not whole months. When
                             ' the count is exactly 216, the day of month decides. Example: birth
                             ' day 15 and business day 14 gives 14 = 15 - 1, which still counts as
                             ' reached. Business day 13 does not.
-                            If DateDiff(DateInterval.Month, strDOB, CurrDate) = 216 Then
-                                If CurrDate.Day >= strDOB.Day Then
+                            If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate) = 216 Then
+                                If dtBusnsDate.Day >= dtDOB.Day Then
                                     intResult = 0
-                                ElseIf CurrDate.Day = (strDOB.Day - 1) Then
+                                ElseIf dtBusnsDate.Day = (dtDOB.Day - 1) Then
                                     intResult = 0
                                 Else
                                     intResult = 1
@@ -326,7 +324,7 @@ Public Class BL_CustomerMob_Upt
                         ' "Individual" gets the age range check.
                         If strMsgConstCodeType(1) = "Individual" Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
-                            If strDOB.AddYears(125) <= CurrDate Or strDOB.AddYears(18) > CurrDate Then
+                            If dtDOB.AddYears(125) <= dtBusnsDate Or dtDOB.AddYears(18) > dtBusnsDate Then
                                 strTblnm = "CUS_tCusMst"
                                 strcolnm = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
