@@ -53,10 +53,10 @@ Public Class ClsBL_Mastercreationforvendors
     ''' </summary>
     Public Function FnKeyvaldtn(ByVal struniqueid As String, ByVal strxml As String) As String()
         Dim ColnEntVar() As Collection, dsxml As DataSet, intMsgNo As Int32
-        Dim strBrId As String, StrMsgParam As String, strCusID As Object
-        Dim strtable As String, stropbrid As String
+        Dim strBrId As String, strCaption As String, strCusID As Object
+        Dim strtable As String, strMsgText As String
         Dim strcustid As String, strcol As String, strIdProofXml As String, strret As String()
-        Dim strlclcashcustcode As String, strctrlval() As String
+        Dim strMsg As String, strctrlval() As String
         Try
             dsxml = New DataSet
             strctrlval = New String(2) {}
@@ -77,24 +77,22 @@ Public Class ClsBL_Mastercreationforvendors
                 strtable = "CUS_tCusMst"
                 strcol = "BrId"
                 Dim boolval As Boolean
-                Dim myobject As New DAL_SAMCommon
-                Dim strretval As String
-                ' This local strretval hides the field of the same name, so the field is untouched
-                ' here.
-                strretval = dsxml.Tables("TBLCONTROL").Rows(0)("OprBrId")
-                boolval = myobject.FnIsValidBrId(struniqueid, strBrId, strretval, strScreen)
+                Dim objSAMCom As New DAL_SAMCommon
+                Dim strOprBrId As String
+                strOprBrId = dsxml.Tables("TBLCONTROL").Rows(0)("OprBrId")
+                boolval = objSAMCom.FnIsValidBrId(struniqueid, strBrId, strOprBrId, strScreen)
                 If boolval = False Then
-                    StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
-                    strlclcashcustcode = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                    stropbrid = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strlclcashcustcode)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stropbrid, "")
+                    strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
+                    strMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                    strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsg)
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsgText, "")
                     strret(1) = strerrmsg
                     strctrlval(0) = "0"
                 End If
                 strtable = ""
                 strcol = ""
-                StrMsgParam = ""
-                strlclcashcustcode = ""
+                strCaption = ""
+                strMsg = ""
             End If
 
             ' For M and V the customer must already exist; FunCusIDChk returning "0" is treated as
@@ -107,10 +105,10 @@ Public Class ClsBL_Mastercreationforvendors
                 ' with the message text.
                 strret = objDAL.FunCusIDChk(struniqueid, strCusID)
                 If (strret(0) = "0") Then
-                    StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
-                    strlclcashcustcode = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                    stropbrid = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strlclcashcustcode)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stropbrid, "")
+                    strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
+                    strMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                    strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsg)
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsgText, "")
                     strret(1) = strerrmsg
                     strctrlval(0) = "0"
                 End If
@@ -127,10 +125,10 @@ Public Class ClsBL_Mastercreationforvendors
                 strcol = "Address"
                 If (dsxml.Tables("TBLCONTROL").Rows(0)("Address") = "") Then
 
-                    StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
-                    strlclcashcustcode = ObjTTdll.FNReadResource("V001", strlang, "MSG")
-                    stropbrid = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strlclcashcustcode)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", stropbrid, "")
+                    strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
+                    strMsg = ObjTTdll.FNReadResource("V001", strlang, "MSG")
+                    strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsg)
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", strMsgText, "")
                     strret(1) = strerrmsg
                     strctrlval(0) = "0"
                 End If
@@ -142,10 +140,10 @@ Public Class ClsBL_Mastercreationforvendors
                 If (strBrId <> "") Then
                     strret = objdalcom.FuncIsValidConstitution(struniqueid, strBrId)
                     If (strret(0) = "0") Then
-                        StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
-                        strlclcashcustcode = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                        stropbrid = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strlclcashcustcode)
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stropbrid, "")
+                        strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
+                        strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                        strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsg)
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText, "")
                         strret(1) = strerrmsg
                         strctrlval(0) = "0"
                     End If
@@ -156,40 +154,40 @@ Public Class ClsBL_Mastercreationforvendors
                 If (dsxml.Tables("CUS_tCusMst").Rows(0)("CustomerType") = "Member") Then
                     strtable = ""
                     strcol = ""
-                    StrMsgParam = ""
-                    strlclcashcustcode = ""
+                    strCaption = ""
+                    strMsg = ""
                     strcustid = ""
                     strcustid = dsxml.Tables("CUS_tShrAcctMst").Rows(0)("Constituent")
                     strtable = "CUS_tShrAcctMst"
                     strcol = "Constituent"
-                    If (strcustid <> "") Then 'CR_1818 and CR_1819
+                    If (strcustid <> "") Then
                         strret = objdalcom.FuncIsValidConstituent(struniqueid, strcustid)
                         If (strret(0) = "0") Then
-                            StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
-                            strlclcashcustcode = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            stropbrid = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strlclcashcustcode)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stropbrid, "")
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
+                            strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsg)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText, "")
                             strret(1) = strerrmsg
                             strctrlval(0) = "0"
                         End If
                     End If
                     strtable = ""
                     strcol = ""
-                    StrMsgParam = ""
-                    strlclcashcustcode = ""
+                    strCaption = ""
+                    strMsg = ""
                     strcustid = ""
 
                     strcustid = dsxml.Tables("CUS_tShrAcctMst").Rows(0)("PrdID")
                     strtable = "CUS_tShrAcctMst"
                     strcol = "PrdID"
                     ' An empty value skips the lookup, so a blank product is never reported here.
-                    If (strcustid <> "") Then 'CR_1820 and CR_1821
+                    If (strcustid <> "") Then
                         strret = objDAL.FuncIsValidProduct(struniqueid, strcustid)
                         If (strret(0) = "0") Then
-                            StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
-                            strlclcashcustcode = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            stropbrid = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strlclcashcustcode)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stropbrid, "")
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
+                            strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsg)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText, "")
                             strret(1) = strerrmsg
                             strctrlval(0) = "0"
                         End If
@@ -199,20 +197,20 @@ Public Class ClsBL_Mastercreationforvendors
 
                 strtable = ""
                 strcol = ""
-                StrMsgParam = ""
-                strlclcashcustcode = ""
+                strCaption = ""
+                strMsg = ""
                 strcustid = ""
 
                 strcustid = dsxml.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
                 strtable = "CUS_tCusMst"
                 strcol = "IntroducerID"
-                If (strcustid <> "") Then 'CR_23157
+                If (strcustid <> "") Then
                     strret = objdalcom.FuncIsValidCusID(struniqueid, strcustid)
                     If (strret(0) = "0") Then
-                        StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
-                        strlclcashcustcode = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                        stropbrid = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strlclcashcustcode)
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stropbrid, "")
+                        strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
+                        strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                        strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsg)
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText, "")
                         strret(1) = strerrmsg
                         strctrlval(0) = "0"
                     End If
@@ -220,29 +218,29 @@ Public Class ClsBL_Mastercreationforvendors
 
                 ' ID proof, age and introducer-branch checks apply only to the NC, MC and GC tags.
                 If mode = "NC" Or mode = "MC" Or mode = "GC" Then
-                    Dim Rs As New DataSet
-                    Dim strIdproofErr As New DataSet
+                    Dim dsIdProof As New DataSet
+                    Dim dsIdProofErr As New DataSet
                     strtable = "CUS_tMemTypes"
                     strcol = "IdShrtDescr"
 
                     strIdProofXml = dsxml.Tables("CUS_tMemTypes").Rows(0)("Description_GrdXml")
-                    Rs = ObjTTdll.FnXMLToDS(strIdProofXml, "")
+                    dsIdProof = ObjTTdll.FnXMLToDS(strIdProofXml, "")
                     ' The grid XML comes back with entity-escaped markup after the DataSet round
                     ' trip. These replacements turn it back into raw tags and quotes before it
                     ' goes to the DAL.
-                    strIdProofXml = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(Rs), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                    strIdProofXml = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIdProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                     If strIdProofXml <> "" Then
                         strret = objDAL.FN_FuncIsValidIDProof(struniqueid, strIdProofXml)
                         ' "1" here means the DAL returned error rows (ERRORNO, CTRL, VALUE) as
                         ' XML. Each row becomes a message, and the result is then folded into the
                         ' "0" failure flag.
                         If strret(0) = "1" Then
-                            strIdproofErr = ObjTTdll.FnXMLToDS(strret(1), "")
+                            dsIdProofErr = ObjTTdll.FnXMLToDS(strret(1), "")
                             Dim strErrMsg1 As String
-                            For intMsgNo = 0 To strIdproofErr.Tables(0).Rows.Count - 1
-                                strErrMsg1 = objxml.FnGetMsg(strIdproofErr.Tables(0).Rows(intMsgNo)("ERRORNO"), strlang, strIdproofErr.Tables(0).Rows(intMsgNo)("CTRL"), strtable, _ScrXmlCaption)
-                                strErrMsg1 = strErrMsg1 + " " + strIdproofErr.Tables(0).Rows(intMsgNo)("VALUE")
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, strIdproofErr.Tables(0).Rows(intMsgNo)("ERRORNO"), "VALIDATION", strErrMsg1, "")
+                            For intMsgNo = 0 To dsIdProofErr.Tables(0).Rows.Count - 1
+                                strErrMsg1 = objxml.FnGetMsg(dsIdProofErr.Tables(0).Rows(intMsgNo)("ERRORNO"), strlang, dsIdProofErr.Tables(0).Rows(intMsgNo)("CTRL"), strtable, _ScrXmlCaption)
+                                strErrMsg1 = strErrMsg1 + " " + dsIdProofErr.Tables(0).Rows(intMsgNo)("VALUE")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsIdProofErr.Tables(0).Rows(intMsgNo)("ERRORNO"), "VALIDATION", strErrMsg1, "")
                             Next
                             strret(0) = "0"
                             strret(1) = strerrmsg
@@ -253,48 +251,48 @@ Public Class ClsBL_Mastercreationforvendors
                     End If
                     strtable = ""
                     strcol = ""
-                    StrMsgParam = ""
-                    strlclcashcustcode = ""
+                    strCaption = ""
+                    strMsg = ""
                     strcustid = ""
 
 
-                    Dim introducerdob As Date
-                    Dim todaysdate As Date
-                    Dim diffdays As Integer
+                    Dim dtDOB As Date
+                    Dim dtBusnsDate As Date
+                    Dim intUnder18 As Integer
                     ' Both dates are implicitly converted to Date, so a null or unparsable DOB or
                     ' BusnsDate throws and is rethrown to the caller.
-                    introducerdob = dsxml.Tables("CUS_tCusMst").Rows(0)("DOB")
-                    todaysdate = dsxml.Tables("TBLCONTROL").Rows(0)("BusnsDate")
+                    dtDOB = dsxml.Tables("CUS_tCusMst").Rows(0)("DOB")
+                    dtBusnsDate = dsxml.Tables("TBLCONTROL").Rows(0)("BusnsDate")
                     ' For ConstCode "17" the rule is reversed: V261 is raised when the age reaches
                     ' 18, and under 18 passes.
                     If dsxml.Tables("CUS_tCusMst").Rows(0)("ConstCode") = "17" Then
                         ' DateDiff by month counts calendar-month boundaries, not whole months, so
                         ' 216 (18 x 12) can be reached before the 18th birthday. Only at exactly
                         ' 216 does the day of month decide. Above 216 the person is 18 or older.
-                        If DateDiff(DateInterval.Month, introducerdob, todaysdate) >= 216 Then
-                            If DateDiff(DateInterval.Month, introducerdob, todaysdate) = 216 Then
-                                ' At exactly 216 months, diffdays 0 means the age counts as 18 and
+                        If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate) >= 216 Then
+                            If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate) = 216 Then
+                                ' At exactly 216 months, intUnder18 0 means the age counts as 18 and
                                 ' V261 is raised. The check allows one day early: with a DOB on
                                 ' day 15, a business date on day 14 or later fails, and day 13
                                 ' passes.
-                                If todaysdate.Day >= introducerdob.Day Then
-                                    diffdays = 0
+                                If dtBusnsDate.Day >= dtDOB.Day Then
+                                    intUnder18 = 0
                                 Else
-                                    If todaysdate.Day = introducerdob.Day - 1 Then
-                                        diffdays = 0
+                                    If dtBusnsDate.Day = dtDOB.Day - 1 Then
+                                        intUnder18 = 0
                                     Else
-                                        diffdays = 1
+                                        intUnder18 = 1
                                     End If
 
                                 End If
                             Else
-                                diffdays = 0
+                                intUnder18 = 0
                             End If
                         Else
-                            diffdays = 1
+                            intUnder18 = 1
                         End If
 
-                        If diffdays = 0 Then
+                        If intUnder18 = 0 Then
 
                             strtable = "CUS_tCusMst"
                             strcol = "DOB"
@@ -306,13 +304,13 @@ Public Class ClsBL_Mastercreationforvendors
                     Else
                         ' Other constitution codes are age-checked only when
                         ' FuncConstTypeValidation reports them as Individual in slot 1.
-                        Dim strIntruducer() As String = New String(2) {}
-                        Dim strintrucertype As String
-                        strintrucertype = dsxml.Tables("CUS_tCusMst").Rows(0)("ConstCode")
-                        strIntruducer = objDAL.FuncConstTypeValidation(struniqueid, strintrucertype)
-                        If strIntruducer(1) = "Individual" Then
+                        Dim strConstType() As String = New String(2) {}
+                        Dim strConstCode As String
+                        strConstCode = dsxml.Tables("CUS_tCusMst").Rows(0)("ConstCode")
+                        strConstType = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
+                        If strConstType(1) = "Individual" Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
-                            If introducerdob.AddYears(125) <= todaysdate Or introducerdob.AddYears(18) > todaysdate Then
+                            If dtDOB.AddYears(125) <= dtBusnsDate Or dtDOB.AddYears(18) > dtBusnsDate Then
                                 strtable = "CUS_tCusMst"
                                 strcol = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
@@ -325,24 +323,24 @@ Public Class ClsBL_Mastercreationforvendors
 
                     strtable = ""
                     strcol = ""
-                    StrMsgParam = ""
-                    strlclcashcustcode = ""
+                    strCaption = ""
+                    strMsg = ""
                     strcustid = ""
 
                     ' The introducer was already checked above as a customer ID (V002). For these
                     ' modes it is checked again against IntroBrID and reported as V048.
                     strcustid = dsxml.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
-                    Dim IntrudBrid As String
-                    IntrudBrid = dsxml.Tables("CUS_tCusMst").Rows(0)("IntroBrID")
+                    Dim strIntroBrID As String
+                    strIntroBrID = dsxml.Tables("CUS_tCusMst").Rows(0)("IntroBrID")
                     strtable = "CUS_tCusMst"
                     strcol = "IntroducerID"
-                    If (strcustid <> "") Then 'CR_23157
-                        strret = objDAL.FuncIsValidIntroId(struniqueid, strcustid, IntrudBrid)
+                    If (strcustid <> "") Then
+                        strret = objDAL.FuncIsValidIntroId(struniqueid, strcustid, strIntroBrID)
                         If (strret(0) = "0") Then
-                            StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
-                            strlclcashcustcode = ObjTTdll.FNReadResource("V048", strlang, "MSG")
-                            stropbrid = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strlclcashcustcode)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", stropbrid, "")
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
+                            strMsg = ObjTTdll.FNReadResource("V048", strlang, "MSG")
+                            strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsg)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", strMsgText, "")
                             strret(1) = strerrmsg
                             strctrlval(0) = "0"
                         End If
@@ -351,30 +349,30 @@ Public Class ClsBL_Mastercreationforvendors
 
                 strtable = ""
                 strcol = ""
-                StrMsgParam = ""
-                strlclcashcustcode = ""
+                strCaption = ""
+                strMsg = ""
                 strcustid = ""
                 ' EmpId is looked up only when WhetherStaff is TS or RS, and only if it is not
                 ' blank.
                 If dsxml.Tables("CUS_tCusMst").Rows(0)("WhetherStaff") = "TS" Or dsxml.Tables("CUS_tCusMst").Rows(0)("WhetherStaff") = "RS" Then
 
                     strcustid = dsxml.Tables("CUS_tCusMst").Rows(0)("EmpId")
-                    If (strcustid <> "") Then 'CR_3234
+                    If (strcustid <> "") Then
                         strtable = "CUS_tCusMst"
                         strcol = "EmpId"
                         strret = objDAL.FuncIsValidEmpId(struniqueid, strcustid)
                         If (strret(0) = "0") Then
-                            StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
-                            strlclcashcustcode = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            stropbrid = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strlclcashcustcode)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stropbrid, "")
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
+                            strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, strMsg)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText, "")
                             strret(1) = strerrmsg
                             strctrlval(0) = "0"
                         End If
                         strtable = ""
                         strcol = ""
-                        StrMsgParam = ""
-                        strlclcashcustcode = ""
+                        strCaption = ""
+                        strMsg = ""
                     End If
                 End If
             End If
