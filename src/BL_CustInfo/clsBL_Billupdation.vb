@@ -82,8 +82,8 @@ Public Class clsBL_Billupdation
                 strerrtable = "CUS_tCusMst"
                 strerrorfield = "BrId"
 
-                Dim obj As DAL_SAMCommon
-                obj = New DAL_SAMCommon
+                Dim objSAMCom As DAL_SAMCommon
+                objSAMCom = New DAL_SAMCommon
                 Dim strBrdSCusId As String
                 Dim blnValid As Boolean
                 Dim strOprBrId As String
@@ -91,7 +91,7 @@ Public Class clsBL_Billupdation
                 strOprBrId = CType(ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId"), String)
                 ' Validity is judged against the operating branch from TBLCONTROL and the screen
                 ' ID. A false result adds V025 with the BrId caption.
-                blnValid = obj.FnIsValidBrId(struniqueid, strAccval, strOprBrId, strScreen)
+                blnValid = objSAMCom.FnIsValidBrId(struniqueid, strAccval, strOprBrId, strScreen)
                 If blnValid = False Then
                     strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                     strMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
@@ -107,7 +107,7 @@ Public Class clsBL_Billupdation
             End If
             If mode = "M" Or mode = "V" Then
                 Dim cusid As Object
-                cusid = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("CusID"), Object)
+                cusid = ds.Tables("CUS_tCusMst").Rows(0).Item("CusID")
                 strerrtable = "CUS_tCusMst"
                 strerrorfield = "CusID"
                 strArr = objDAL.FunCusIDChk(struniqueid, cusid)
@@ -216,20 +216,20 @@ Public Class clsBL_Billupdation
 
                 If mode = "NC" Or mode = "MC" Or mode = "GC" Then
                     Dim strGrid As String
-                    Dim stridDtl As DataSet
-                    Dim idDs As DataSet
-                    stridDtl = New DataSet
-                    idDs = New DataSet
+                    Dim dsIdProof As DataSet
+                    Dim dsIdProofErr As DataSet
+                    dsIdProof = New DataSet
+                    dsIdProofErr = New DataSet
                     strerrtable = "CUS_tMemTypes"
                     strerrorfield = "IdShrtDescr"
                     strGrid = ds.Tables("CUS_tMemTypes").Rows(0).Item("Description_GrdXml")
-                    stridDtl = ObjTTdll.FnXMLToDS(strGrid)
+                    dsIdProof = ObjTTdll.FnXMLToDS(strGrid)
 
                     ' The grid column carries XML as text, so the dataset round trip leaves it
                     ' entity-escaped. These replaces unescape it before it goes to the DAL. The
                     ' last one turns an escaped ">" followed by an escaped CR LF into a bare ">",
                     ' dropping the line break.
-                    strGrid = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(stridDtl), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                    strGrid = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIdProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
                     If strGrid <> "" Then
                         strArr = objDAL.FN_FuncIsValidIDProof(struniqueid, strGrid)
@@ -238,14 +238,14 @@ Public Class clsBL_Billupdation
                         ' checks, where "0" means failure. strArr(0) is then set to "0" so the
                         ' code below treats it as a failure.
                         If strArr(0) = "1" Then
-                            idDs = ObjTTdll.FnXMLToDS(strArr(1))
+                            dsIdProofErr = ObjTTdll.FnXMLToDS(strArr(1))
                             Dim iCount As Integer
-                            For iCount = 0 To idDs.Tables(0).Rows.Count - 1
+                            For iCount = 0 To dsIdProofErr.Tables(0).Rows.Count - 1
                                 ' One message per returned row, keyed by its ERRORNO, with the
                                 ' row's VALUE appended to the text.
-                                strMsg = objxml.FnGetMsg(CStr(idDs.Tables(0).Rows(iCount).Item("ERRORNO")), strlang, idDs.Tables(0).Rows(iCount).Item("CTRL"), strerrtable, _ScrXmlCaption)
-                                strMsg = strMsg + " " + idDs.Tables(0).Rows(iCount).Item("VALUE")
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, CStr(idDs.Tables(0).Rows(iCount).Item("ERRORNO")), "VALIDATION", strMsg)
+                                strMsg = objxml.FnGetMsg(CStr(dsIdProofErr.Tables(0).Rows(iCount).Item("ERRORNO")), strlang, dsIdProofErr.Tables(0).Rows(iCount).Item("CTRL"), strerrtable, _ScrXmlCaption)
+                                strMsg = strMsg + " " + dsIdProofErr.Tables(0).Rows(iCount).Item("VALUE")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, CStr(dsIdProofErr.Tables(0).Rows(iCount).Item("ERRORNO")), "VALIDATION", strMsg)
                             Next
                             strArr(0) = "0"
                             strArr(1) = strerrmsg
@@ -299,14 +299,14 @@ Public Class clsBL_Billupdation
                         End If
 
                     Else
-                        Dim ctypevalid(2) As String
-                        Dim Chcktype As String
+                        Dim strConstType(2) As String
+                        Dim strConstCode As String
                         Dim chkdt1 As Integer
-                        Chcktype = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode"), String)
+                        strConstCode = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode"), String)
                         ' Element 1 of the result is the constitution category. Only "Individual"
                         ' gets the age limits below, and other categories get no age check.
-                        ctypevalid = objDAL.FuncConstTypeValidation(struniqueid, Chcktype)
-                        If ctypevalid(1) = "Individual" Then
+                        strConstType = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
+                        If strConstType(1) = "Individual" Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
                             If dob.AddYears(125) <= busnsdt Or dob.AddYears(18) > busnsdt Then
                                 strerrtable = "CUS_tCusMst"
@@ -323,14 +323,14 @@ Public Class clsBL_Billupdation
                     strMsg = ""
                     strAccval = ""
                     strAccval = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID"), String)
-                    Dim stibrid As String
-                    stibrid = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID"), String)
+                    Dim strIntroBrID As String
+                    strIntroBrID = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID"), String)
                     strerrtable = "CUS_tCusMst"
                     strerrorfield = "IntroducerID"
                     If strAccval <> "" Then
                         ' The introducer is checked together with the introducer's branch,
                         ' IntroBrID, and a "0" result adds V048.
-                        strArr = objDAL.FuncIsValidIntroId(struniqueid, strAccval, stibrid)
+                        strArr = objDAL.FuncIsValidIntroId(struniqueid, strAccval, strIntroBrID)
                         If strArr(0) = "0" Then
                             strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                             strMsg = ObjTTdll.FNReadResource("V048", strlang, "MSG")
