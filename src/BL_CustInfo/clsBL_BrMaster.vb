@@ -243,7 +243,7 @@ Public Class clsBL_BrMaster
                     'Check age is 18 or greater ans less than 125 years
 
                     Dim dtDOB, dtBusinessDt As Date
-                    Dim intNoOfYears As Integer
+                    Dim intUnder18 As Integer
                     Dim strConstCode As String
                     Dim strConstType() As String
                     dtDOB = dsxml.Tables("CUS_tCusMst").Rows(0).Item("DOB")
@@ -257,20 +257,20 @@ Public Class clsBL_BrMaster
                         If DateDiff(DateInterval.Month, dtDOB, dtBusinessDt) >= 216 Then
                             If DateDiff(DateInterval.Month, dtDOB, dtBusinessDt) = 216 Then
                                 If dtBusinessDt.Day >= dtDOB.Day Then
-                                    intNoOfYears = 0
+                                    intUnder18 = 0
                                 ElseIf dtBusinessDt.Day = dtDOB.Day - 1 Then
-                                    intNoOfYears = 0
+                                    intUnder18 = 0
                                 Else
-                                    intNoOfYears = 1
+                                    intUnder18 = 1
                                 End If
                             Else
-                                intNoOfYears = 0
+                                intUnder18 = 0
                             End If
                         Else
-                            intNoOfYears = 1
+                            intUnder18 = 1
                         End If
                         ' A value of 0 means the limit was reached and V261 is raised.
-                        If intNoOfYears = 0 Then
+                        If intUnder18 = 0 Then
                             strtablename = "CUS_tCusMst"
                             strcol = "DOB"
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"))

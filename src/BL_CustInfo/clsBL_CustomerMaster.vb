@@ -79,11 +79,11 @@ Namespace BL_CustInfo
                     '-- Code to do other Validations
                     strTable = "CUS_tCusMst"
                     strControl = "BrId"
-                    Dim objrfcomm As New DAL_SAMCommon
+                    Dim objSAMCom As New DAL_SAMCommon
 
                     Dim isValidbr As Boolean
-                    Dim strControlbrID As String = ds.Tables("TBLCONTROL").Rows(0)("OprBrId")
-                    isValidbr = objrfcomm.FnIsValidBrId(struniqueid, strBrID, strControlbrID, strScreen)
+                    Dim strOprBrId As String = ds.Tables("TBLCONTROL").Rows(0)("OprBrId")
+                    isValidbr = objSAMCom.FnIsValidBrId(struniqueid, strBrID, strOprBrId, strScreen)
                     If isValidbr = False Then
                         strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strControl)
                         strMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
@@ -230,24 +230,23 @@ Namespace BL_CustInfo
                         '--- Validate ID proof code 
 
 
-                        Dim ds_IDPROOF = New DataSet
-                        Dim ds_xmltods = New DataSet
+                        Dim dsIdProof = New DataSet
+                        Dim dsIdProofErr = New DataSet
 
                         strTable = "CUS_tMemTypes"
                         strControl = "IdShrtDescr"
 
-                        'Added for validating ID Proof for every Constitution
 
                         Dim strIDproof As String
                         strIDproof = ds.Tables("CUS_tMemTypes").Rows(0)("Description_GrdXml")
-                        ds_IDPROOF = ObjTTdll.FnXMLToDS(strIDproof, "")
+                        dsIdProof = ObjTTdll.FnXMLToDS(strIDproof, "")
 
                         ' The grid XML goes into a DataSet and back out, and then its escaped
                         ' markup is unwrapped. The single escapes "&lt;" and "&gt;" are replaced
                         ' first, then the double-escaped quote, "<" and the escaped ">" followed
                         ' by CR LF. The single patterns cannot match inside the double-escaped
                         ' ones, so this order leaves those for the later steps.
-                        strIDproof = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(ds_IDPROOF), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                        strIDproof = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIdProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
                         If strIDproof <> "" Then
 
@@ -257,15 +256,15 @@ Namespace BL_CustInfo
                             ' columns. After the loop the flag is set to "0" so that the test
                             ' below records a failure.
                             If errDescription(0) = "1" Then
-                                ds_xmltods = ObjTTdll.FnXMLToDS(errDescription(1), "")
+                                dsIdProofErr = ObjTTdll.FnXMLToDS(errDescription(1), "")
 
-                                Dim strIdCaption As String
-                                For intcount As Integer = 0 To ds_xmltods.Tables(0).Rows.Count - 1
-                                    strIdCaption = objxml.FnGetMsg(ds_xmltods.Tables(0).Rows(intcount).Item("ERRORNO"), strlang, ds_xmltods.Tables(0).Rows(intcount).Item("CTRL"), strTable, _ScrXmlCaption)
+                                Dim strIdMsg As String
+                                For intcount As Integer = 0 To dsIdProofErr.Tables(0).Rows.Count - 1
+                                    strIdMsg = objxml.FnGetMsg(dsIdProofErr.Tables(0).Rows(intcount).Item("ERRORNO"), strlang, dsIdProofErr.Tables(0).Rows(intcount).Item("CTRL"), strTable, _ScrXmlCaption)
 
-                                    strIdCaption = strIdCaption + " " + ds_xmltods.Tables(0).Rows(intcount).Item("VALUE")
+                                    strIdMsg = strIdMsg + " " + dsIdProofErr.Tables(0).Rows(intcount).Item("VALUE")
 
-                                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, ds_xmltods.Tables(0).Rows(intcount).Item("ERRORNO"), "VALIDATION", strIdCaption, "")
+                                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsIdProofErr.Tables(0).Rows(intcount).Item("ERRORNO"), "VALIDATION", strIdMsg, "")
 
                                 Next
 
@@ -277,7 +276,6 @@ Namespace BL_CustInfo
                                 strValues(0) = "0"
                             End If
                         End If
-                        'End of Added for ID Proof
 
 
                         strTable = ""
