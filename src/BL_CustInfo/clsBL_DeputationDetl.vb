@@ -74,7 +74,7 @@ Public Class clsBL_DeputationDetl
             Dim strKeyFieldName As String
             Dim intloopcount As Integer
             Dim strMsg As String
-            Dim StrSuccessMsg As String
+            Dim strCaption As String
             Dim strkeyvalue1 As String
             Dim strkeyvalue2 As String
 
@@ -96,22 +96,22 @@ Public Class clsBL_DeputationDetl
                 strkeyvalue1 = dsxml.Tables("CUS_tCusMst").Rows(0).Item("BrID")
                 strTableName = "CUS_tCusMst"
                 strKeyFieldName = "BrId"
-                Dim DAL As New DAL_SAMCommon
-                Dim BrId As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
+                Dim objSAMCom As New DAL_SAMCommon
+                Dim strOprBrId As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
                 Dim returnVal As Boolean
-                returnVal = DAL.FnIsValidBrId(struniqueid, strkeyvalue1, BrId, strScreen)
+                returnVal = objSAMCom.FnIsValidBrId(struniqueid, strkeyvalue1, strOprBrId, strScreen)
                 If returnVal = False Then
-                    StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
+                    strCaption = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                     strMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                    Dim strdtls As String
-                    strdtls = objxml.FnAssgnMsgParam(StrSuccessMsg, strMsg)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strdtls)
+                    Dim strMsgText As String
+                    strMsgText = objxml.FnAssgnMsgParam(strCaption, strMsg)
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsgText)
                     Result(1) = strerrmsg
                     strValue(0) = "0"
                 End If
                 strTableName = ""
                 strKeyFieldName = ""
-                StrSuccessMsg = ""
+                strCaption = ""
                 strMsg = ""
             End If
 
@@ -127,11 +127,11 @@ Public Class clsBL_DeputationDetl
                 Result = objDAL.FunCusIDChk(struniqueid, strCusID)
 
                 If Result(0) = "0" Then
-                    StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
+                    strCaption = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                     strMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                    Dim strdtls As String
-                    strdtls = objxml.FnAssgnMsgParam(StrSuccessMsg, strMsg)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strdtls)
+                    Dim strMsgText As String
+                    strMsgText = objxml.FnAssgnMsgParam(strCaption, strMsg)
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsgText)
                     Result(1) = strerrmsg
                     strValue(0) = "0"
                 End If
@@ -150,9 +150,9 @@ Public Class clsBL_DeputationDetl
                 strKeyFieldName = "Address"
                 ' Address is mandatory. An empty value raises V001.
                 If (dsxml.Tables("TBLCONTROL").Rows(0).Item("Address") = "") Then
-                    StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
+                    strCaption = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                     strMsg = ObjTTdll.FNReadResource("V001", strlang, "MSG")
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", objxml.FnAssgnMsgParam(StrSuccessMsg, strMsg))
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", objxml.FnAssgnMsgParam(strCaption, strMsg))
                     Result(1) = strerrmsg
                     strValue(0) = "0"
                 End If
@@ -163,11 +163,11 @@ Public Class clsBL_DeputationDetl
                 If (strkeyvalue1 <> "") Then
                     Result = objdalcom.FuncIsValidConstitution(struniqueid, strkeyvalue1)
                     If (Result(0) = "0") Then
-                        StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
+                        strCaption = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                        Dim strr As String
-                        strr = objxml.FnAssgnMsgParam(StrSuccessMsg, strMsg)
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strr)
+                        Dim strMsgText As String
+                        strMsgText = objxml.FnAssgnMsgParam(strCaption, strMsg)
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText)
                         Result(1) = strerrmsg
                         strValue(0) = "0"
                     End If
@@ -179,7 +179,7 @@ Public Class clsBL_DeputationDetl
 
                     strTableName = ""
                     strKeyFieldName = ""
-                    StrSuccessMsg = ""
+                    strCaption = ""
                     strMsg = ""
                     strkeyvalue1 = ""
                     strkeyvalue1 = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
@@ -188,18 +188,18 @@ Public Class clsBL_DeputationDetl
                     If (strkeyvalue1 <> "") Then
                         Result = objdalcom.FuncIsValidConstituent(struniqueid, strkeyvalue1)
                         If (Result(0) = "0") Then
-                            StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
+                            strCaption = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            Dim strq As String
-                            strq = objxml.FnAssgnMsgParam(StrSuccessMsg, strMsg)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strq)
+                            Dim strMsgText As String
+                            strMsgText = objxml.FnAssgnMsgParam(strCaption, strMsg)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText)
                             Result(1) = strerrmsg
                             strValue(0) = "0"
                         End If
                     End If
                     strTableName = ""
                     strKeyFieldName = ""
-                    StrSuccessMsg = ""
+                    strCaption = ""
                     strMsg = ""
                     strkeyvalue1 = ""
                     strkeyvalue1 = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
@@ -211,11 +211,11 @@ Public Class clsBL_DeputationDetl
                         ' raises V002 against PrdID.
                         Result = objDAL.FuncIsValidProduct(struniqueid, strkeyvalue1)
                         If (Result(0) = "0") Then
-                            StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
+                            strCaption = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            Dim strs As String
-                            strs = objxml.FnAssgnMsgParam(StrSuccessMsg, strMsg)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strs)
+                            Dim strMsgText As String
+                            strMsgText = objxml.FnAssgnMsgParam(strCaption, strMsg)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText)
                             Result(1) = strerrmsg
                             strValue(0) = "0"
                         End If
@@ -225,7 +225,7 @@ Public Class clsBL_DeputationDetl
 
                 strTableName = ""
                 strKeyFieldName = ""
-                StrSuccessMsg = ""
+                strCaption = ""
                 strMsg = ""
                 strkeyvalue1 = ""
                 strkeyvalue1 = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
@@ -235,11 +235,11 @@ Public Class clsBL_DeputationDetl
                 If (strkeyvalue1 <> "") Then
                     Result = objdalcom.FuncIsValidCusID(struniqueid, strkeyvalue1)
                     If (Result(0) = "0") Then
-                        StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
+                        strCaption = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                        Dim strt As String
-                        strt = objxml.FnAssgnMsgParam(StrSuccessMsg, strMsg)
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strt)
+                        Dim strMsgText As String
+                        strMsgText = objxml.FnAssgnMsgParam(strCaption, strMsg)
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText)
                         Result(1) = strerrmsg
                         strValue(0) = "0"
                     End If
@@ -252,41 +252,41 @@ Public Class clsBL_DeputationDetl
                     Dim DOB As Date
                     Dim ProcDate As Date
                     Dim CustState As Integer
-                    Dim CustomerType As String
-                    Dim ds As New DataSet
+                    Dim strConstCode As String
+                    Dim dsIdProof As New DataSet
                     Dim dsType As New DataSet
                     strTableName = "CUS_tMemTypes"
                     strKeyFieldName = "IdShrtDescr"
-                    Dim CustTypeXml As String
-                    CustTypeXml = dsxml.Tables("CUS_tMemTypes").Rows(0).Item("Description_GrdXml")
+                    Dim strIdProofXml As String
+                    strIdProofXml = dsxml.Tables("CUS_tMemTypes").Rows(0).Item("Description_GrdXml")
 
-                    ds = ObjTTdll.FnXMLToDS(CustTypeXml)
+                    dsIdProof = ObjTTdll.FnXMLToDS(strIdProofXml)
                     ' The grid XML arrives escaped, and some of it is escaped twice. Each pass
                     ' turns one escaped form back into markup, and the last pass also drops an
                     ' escaped line break after a closing bracket. The DAL call below needs the raw
                     ' XML.
-                    CustTypeXml = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(ds), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                    strIdProofXml = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIdProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
 
-                    If (CustTypeXml <> "") Then
+                    If (strIdProofXml <> "") Then
 
-                        Dim TypeRs As New DataSet
+                        Dim dsIdProofErr As New DataSet
 
-                        Result = objDAL.FN_FuncIsValidIDProof(struniqueid, CustTypeXml)
+                        Result = objDAL.FN_FuncIsValidIDProof(struniqueid, strIdProofXml)
 
                         ' "1" here means the DAL found ID-proof problems and returned them as XML
                         ' rows. Each row becomes one message, and the status is then forced to "0"
                         ' so the screen reports a failure.
                         If (Result(0) = "1") Then
-                            TypeRs = ObjTTdll.FnXMLToDS(Result(1))
+                            dsIdProofErr = ObjTTdll.FnXMLToDS(Result(1))
                             'if record found
-                            For intloopcount = 0 To TypeRs.Tables(0).Rows.Count - 1
+                            For intloopcount = 0 To dsIdProofErr.Tables(0).Rows.Count - 1
                                 strerrval = ""
                                 ' The message text comes from the row's error number and control
                                 ' name. The offending value is appended after a space.
-                                strerrval = objxml.FnGetMsg(TypeRs.Tables(0).Rows(intloopcount).Item("ERRORNO"), strlang, TypeRs.Tables(0).Rows(intloopcount).Item("CTRL"), strTableName, _ScrXmlCaption)
-                                strerrval = strerrval & " " + TypeRs.Tables(0).Rows(intloopcount).Item("VALUE")
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, TypeRs.Tables(0).Rows(intloopcount).Item("ERRORNO"), "VALIDATION", strerrval)
+                                strerrval = objxml.FnGetMsg(dsIdProofErr.Tables(0).Rows(intloopcount).Item("ERRORNO"), strlang, dsIdProofErr.Tables(0).Rows(intloopcount).Item("CTRL"), strTableName, _ScrXmlCaption)
+                                strerrval = strerrval & " " + dsIdProofErr.Tables(0).Rows(intloopcount).Item("VALUE")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsIdProofErr.Tables(0).Rows(intloopcount).Item("ERRORNO"), "VALIDATION", strerrval)
                             Next
 
                             Result(0) = "0"
@@ -301,7 +301,7 @@ Public Class clsBL_DeputationDetl
 
                     strTableName = ""
                     strKeyFieldName = ""
-                    StrSuccessMsg = ""
+                    strCaption = ""
                     strMsg = ""
                     strkeyvalue1 = ""
 
@@ -347,15 +347,15 @@ Public Class clsBL_DeputationDetl
 
                     Else
 
-                        Dim AssoCode(2) As String
+                        Dim strConstType(2) As String
 
-                        CustomerType = dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                        strConstCode = dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
 
                         ' Element 1 of the DAL result holds the associated constitution type. The
                         ' age limits apply only when it is "Individual".
-                        AssoCode = objDAL.FuncConstTypeValidation(struniqueid, CustomerType)
+                        strConstType = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
 
-                        If AssoCode(1) = "Individual" Then
+                        If strConstType(1) = "Individual" Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
                             If DOB.AddYears(125) <= ProcDate Or DOB.AddYears(18) > ProcDate Then
 
@@ -373,7 +373,7 @@ Public Class clsBL_DeputationDetl
 
                     strTableName = ""
                     strKeyFieldName = ""
-                    StrSuccessMsg = ""
+                    strCaption = ""
                     strMsg = ""
                     strkeyvalue1 = ""
 
@@ -386,11 +386,11 @@ Public Class clsBL_DeputationDetl
                         ' result raises V048.
                         Result = objDAL.FuncIsValidIntroId(struniqueid, strkeyvalue1, strkeyvalue2)
                         If (Result(0) = "0") Then
-                            StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
+                            strCaption = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                             strMsg = ObjTTdll.FNReadResource("V048", strlang, "MSG")
-                            Dim stru As String
-                            stru = objxml.FnAssgnMsgParam(StrSuccessMsg, strMsg)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", stru)
+                            Dim strMsgText As String
+                            strMsgText = objxml.FnAssgnMsgParam(strCaption, strMsg)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", strMsgText)
 
                             Result(1) = strerrmsg
                             strValue(0) = "0"
@@ -401,7 +401,7 @@ Public Class clsBL_DeputationDetl
 
                 strTableName = ""
                 strKeyFieldName = ""
-                StrSuccessMsg = ""
+                strCaption = ""
                 strMsg = ""
                 strkeyvalue1 = ""
 
@@ -414,17 +414,17 @@ Public Class clsBL_DeputationDetl
                         strKeyFieldName = "EmpId"
                         Result = objDAL.FuncIsValidEmpId(struniqueid, strkeyvalue1)
                         If (Result(0) = "0") Then
-                            StrSuccessMsg = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
+                            strCaption = objxml.FnReadCaption(_ScrXmlCaption, strTableName, strKeyFieldName)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            Dim stry As String
-                            stry = objxml.FnAssgnMsgParam(StrSuccessMsg, strMsg)
-                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stry)
+                            Dim strMsgText As String
+                            strMsgText = objxml.FnAssgnMsgParam(strCaption, strMsg)
+                            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText)
                             Result(1) = strerrmsg
                             strValue(0) = "0"
                         End If
                         strTableName = ""
                         strKeyFieldName = ""
-                        StrSuccessMsg = ""
+                        strCaption = ""
                         strMsg = ""
                     End If
                 End If
