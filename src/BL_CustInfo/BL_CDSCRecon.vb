@@ -85,7 +85,7 @@ Public Class BL_CDSCRecon
             Dim intUnder18 As Integer
             Dim strField As String
             Dim strTable As String
-            Dim StrBrId As String
+            Dim strFieldValue As String
             Dim strMsg As String
             Dim StrMsgParam As String
             Dim strCaption As String
@@ -105,13 +105,13 @@ Public Class BL_CDSCRecon
 
                 ' The customer's BrID is checked against the operating branch OprBrId from
                 ' TBLCONTROL for the current screen.
-                StrBrId = dsxml.Tables("CUS_tCusMst").Rows(0).Item("BrID")
+                strFieldValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("BrID")
                 strTable = "CUS_tCusMst"
                 strField = "BrId"
                 Dim objsamcom As DAL_SAMCommon
                 objsamcom = New DAL_SAMCommon
                 Dim strOprBrId As String = dsxml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
-                Dim blnvalid As Boolean = objsamcom.FnIsValidBrId(struniqueid, StrBrId, strOprBrId, strScreen)
+                Dim blnvalid As Boolean = objsamcom.FnIsValidBrId(struniqueid, strFieldValue, strOprBrId, strScreen)
                 If blnvalid = False Then
                     ' The caption of the table and field is put into the V025 text, so the message
                     ' names the field that failed.
@@ -156,10 +156,10 @@ Public Class BL_CDSCRecon
             End If
 
 
-            StrBrId = ""
+            strFieldValue = ""
             If mode <> "N" And mode <> "M" And mode <> "V" Then
 
-                StrBrId = ""
+                strFieldValue = ""
                 strTable = "TBLCONTROL"
                 strField = "Address"
                 If dsxml.Tables("TBLCONTROL").Rows(0).Item("Address") = "" Then
@@ -170,13 +170,13 @@ Public Class BL_CDSCRecon
                     strRetValKeyValidation(0) = "0"
                 End If
 
-                ' StrBrId holds whichever value is being checked next, not only branch ids. An
-                ' empty value skips that check.
-                StrBrId = dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                ' strFieldValue holds each value checked in turn. An empty value skips that
+                ' check.
+                strFieldValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                 strTable = "CUS_tCusMst"
                 strField = "ConstCode"
-                If StrBrId <> "" Then
-                    strRetValKey = objdalcom.FuncIsValidConstitution(struniqueid, StrBrId)
+                If strFieldValue <> "" Then
+                    strRetValKey = objdalcom.FuncIsValidConstitution(struniqueid, strFieldValue)
                     If strRetValKey(0) = "0" Then
                         strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                         StrMsgParam = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -195,13 +195,13 @@ Public Class BL_CDSCRecon
                     strField = ""
                     strCaption = ""
                     StrMsgParam = ""
-                    StrBrId = ""
-                    StrBrId = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
+                    strFieldValue = ""
+                    strFieldValue = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
                     strTable = "CUS_tShrAcctMst"
                     strField = "Constituent"
-                    If StrBrId <> "" Then
+                    If strFieldValue <> "" Then
 
-                        strRetValKey = objdalcom.FuncIsValidConstituent(struniqueid, StrBrId)
+                        strRetValKey = objdalcom.FuncIsValidConstituent(struniqueid, strFieldValue)
                         If strRetValKey(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             StrMsgParam = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -217,13 +217,13 @@ Public Class BL_CDSCRecon
                     strField = ""
                     strCaption = ""
                     StrMsgParam = ""
-                    StrBrId = ""
-                    StrBrId = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+                    strFieldValue = ""
+                    strFieldValue = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
                     strTable = "CUS_tShrAcctMst"
                     strField = "PrdID"
-                    If StrBrId <> "" Then
+                    If strFieldValue <> "" Then
 
-                        strRetValKey = objDAL.FuncIsValidProduct(struniqueid, StrBrId)
+                        strRetValKey = objDAL.FuncIsValidProduct(struniqueid, strFieldValue)
                         If strRetValKey(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             StrMsgParam = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -242,15 +242,15 @@ Public Class BL_CDSCRecon
                 strField = ""
                 strCaption = ""
                 StrMsgParam = ""
-                StrBrId = ""
+                strFieldValue = ""
                 ' This introducer check runs in all field-check modes; NC, MC and GC also check
                 ' the introducer against IntroBrID further down.
-                StrBrId = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                strFieldValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                 strTable = "CUS_tCusMst"
                 strField = "IntroducerID"
-                If StrBrId <> "" Then
+                If strFieldValue <> "" Then
 
-                    strRetValKey = objdalcom.FuncIsValidCusID(struniqueid, StrBrId)
+                    strRetValKey = objdalcom.FuncIsValidCusID(struniqueid, strFieldValue)
                     If strRetValKey(0) = "0" Then
                         strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                         StrMsgParam = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -309,7 +309,7 @@ Public Class BL_CDSCRecon
                     strField = ""
                     strCaption = ""
                     StrMsgParam = ""
-                    StrBrId = ""
+                    strFieldValue = ""
                     Dim dtDOB As Date
                     Dim dtBusnsDate As Date
                     ' DOB and BusnsDate must convert to Date; a value that cannot convert throws,
@@ -370,18 +370,18 @@ Public Class BL_CDSCRecon
                     strField = ""
                     strCaption = ""
                     StrMsgParam = ""
-                    StrBrId = ""
+                    strFieldValue = ""
 
                     ' The introducer is checked together with its branch IntroBrID and reported as
                     ' V048.
-                    StrBrId = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                    strFieldValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                     Dim strIntroBrID As String
                     strIntroBrID = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
                     strTable = "CUS_tCusMst"
                     strField = "IntroducerID"
-                    If StrBrId <> "" Then
+                    If strFieldValue <> "" Then
 
-                        strRetValKey = objDAL.FuncIsValidIntroId(struniqueid, StrBrId, strIntroBrID)
+                        strRetValKey = objDAL.FuncIsValidIntroId(struniqueid, strFieldValue, strIntroBrID)
                         If strRetValKey(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             StrMsgParam = ObjTTdll.FNReadResource("V048", strlang, "MSG")
@@ -398,15 +398,15 @@ Public Class BL_CDSCRecon
                 strField = ""
                 strCaption = ""
                 StrMsgParam = ""
-                StrBrId = ""
+                strFieldValue = ""
                 ' Staff types TS and RS need EmpId validated; an empty EmpId skips the check.
                 If dsxml.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "TS" Or dsxml.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "RS" Then
 
-                    StrBrId = dsxml.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
-                    If StrBrId <> "" Then
+                    strFieldValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
+                    If strFieldValue <> "" Then
                         strTable = "CUS_tCusMst"
                         strField = "EmpId"
-                        strRetValKey = objDAL.FuncIsValidEmpId(struniqueid, StrBrId)
+                        strRetValKey = objDAL.FuncIsValidEmpId(struniqueid, strFieldValue)
                         If strRetValKey(0) = "0" Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strField)
                             StrMsgParam = ObjTTdll.FNReadResource("V002", strlang, "MSG")

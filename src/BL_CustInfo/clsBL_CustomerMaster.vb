@@ -52,7 +52,7 @@ Namespace BL_CustInfo
                 Dim errDescription() As String = New String(2) {}
                 Dim strValues() As String = New String(2) {}
                 Dim strReturn As String
-                Dim strBrID As String
+                Dim strFieldValue As String
                 Dim strTable As String
                 Dim strControl As String
                 Dim strCaption As String
@@ -74,7 +74,7 @@ Namespace BL_CustInfo
                 If (mode = "N" Or mode = "M" Or mode = "V") Then
                     ' Assigning a DBNull column to a String throws here and at the other String
                     ' reads of row columns.
-                    strBrID = ds.Tables("CUS_tCusMst").Rows(0)("BrID")
+                    strFieldValue = ds.Tables("CUS_tCusMst").Rows(0)("BrID")
 
                     '-- Code to do other Validations
                     strTable = "CUS_tCusMst"
@@ -83,7 +83,7 @@ Namespace BL_CustInfo
 
                     Dim isValidbr As Boolean
                     Dim strOprBrId As String = ds.Tables("TBLCONTROL").Rows(0)("OprBrId")
-                    isValidbr = objSAMCom.FnIsValidBrId(struniqueid, strBrID, strOprBrId, strScreen)
+                    isValidbr = objSAMCom.FnIsValidBrId(struniqueid, strFieldValue, strOprBrId, strScreen)
                     If isValidbr = False Then
                         strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strControl)
                         strMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
@@ -119,10 +119,10 @@ Namespace BL_CustInfo
                     End If
 
                 End If
-                strBrID = ""
+                strFieldValue = ""
 
                 If mode <> "N" And mode <> "M" And mode <> "V" Then
-                    strBrID = ""
+                    strFieldValue = ""
                     strTable = "TBLCONTROL"
                     strControl = "Address"
                     ' The address is taken from TBLCONTROL, not from the customer table. An empty
@@ -135,15 +135,15 @@ Namespace BL_CustInfo
                         strValues(0) = "0"
                     End If
 
-                    strBrID = ds.Tables("CUS_tCusMst").Rows(0)("ConstCode")
+                    strFieldValue = ds.Tables("CUS_tCusMst").Rows(0)("ConstCode")
                     strTable = "CUS_tCusMst"
                     strControl = "ConstCode"
-                    ' strBrID is reused as a general value holder. An empty code skips the lookup,
+                    ' strFieldValue holds each value checked in turn. An empty value skips the lookup,
                     ' so blank optional fields pass.
-                    If strBrID <> "" Then
+                    If strFieldValue <> "" Then
 
 
-                        errDescription = objdalcom.FuncIsValidConstitution(struniqueid, strBrID)
+                        errDescription = objdalcom.FuncIsValidConstitution(struniqueid, strFieldValue)
                         If errDescription(0) = "0" Then
                             strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strControl)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -162,12 +162,12 @@ Namespace BL_CustInfo
                         strControl = ""
                         strCaption = ""
                         strMsg = ""
-                        strBrID = ""
-                        strBrID = ds.Tables("CUS_tShrAcctMst").Rows(0)("Constituent")
+                        strFieldValue = ""
+                        strFieldValue = ds.Tables("CUS_tShrAcctMst").Rows(0)("Constituent")
                         strTable = "CUS_tShrAcctMst"
                         strControl = "Constituent"
-                        If strBrID <> "" Then
-                            errDescription = objdalcom.FuncIsValidConstituent(struniqueid, strBrID)
+                        If strFieldValue <> "" Then
+                            errDescription = objdalcom.FuncIsValidConstituent(struniqueid, strFieldValue)
                             If errDescription(0) = "0" Then
                                 strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strControl)
                                 strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -182,12 +182,12 @@ Namespace BL_CustInfo
                         strControl = ""
                         strCaption = ""
                         strMsg = ""
-                        strBrID = ""
-                        strBrID = ds.Tables("CUS_tShrAcctMst").Rows(0)("PrdID")
+                        strFieldValue = ""
+                        strFieldValue = ds.Tables("CUS_tShrAcctMst").Rows(0)("PrdID")
                         strTable = "CUS_tShrAcctMst"
                         strControl = "PrdID"
-                        If strBrID <> "" Then
-                            errDescription = objDAL.FuncIsValidProduct(struniqueid, strBrID)
+                        If strFieldValue <> "" Then
+                            errDescription = objDAL.FuncIsValidProduct(struniqueid, strFieldValue)
                             If errDescription(0) = "0" Then
                                 strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strControl)
                                 strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -203,14 +203,14 @@ Namespace BL_CustInfo
                     strControl = ""
                     strCaption = ""
                     strMsg = ""
-                    strBrID = ""
+                    strFieldValue = ""
 
 
-                    strBrID = ds.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
+                    strFieldValue = ds.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
                     strTable = "CUS_tCusMst"
                     strControl = "IntroducerID"
-                    If strBrID <> "" Then
-                        errDescription = objdalcom.FuncIsValidCusID(struniqueid, strBrID)
+                    If strFieldValue <> "" Then
+                        errDescription = objdalcom.FuncIsValidCusID(struniqueid, strFieldValue)
                         If errDescription(0) = "0" Then
                             strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strControl)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -282,7 +282,7 @@ Namespace BL_CustInfo
                         strControl = ""
                         strCaption = ""
                         strMsg = ""
-                        strBrID = ""
+                        strFieldValue = ""
 
 
                         'Check for DOB
@@ -353,19 +353,19 @@ Namespace BL_CustInfo
                         strControl = ""
                         strCaption = ""
                         strMsg = ""
-                        strBrID = ""
+                        strFieldValue = ""
 
                         'To check whether introducer IDs are valid for all customer type
 
-                        strBrID = ds.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
+                        strFieldValue = ds.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
                         ' This second introducer check also uses IntroBrID and reports V048. A bad
                         ' introducer can therefore produce both V002 and V048.
                         Dim intrbrid As String = ds.Tables("CUS_tCusMst").Rows(0)("IntroBrID")
                         strTable = "CUS_tCusMst"
                         strControl = "IntroducerID"
 
-                        If strBrID <> "" Then
-                            errDescription = objDAL.FuncIsValidIntroId(struniqueid, strBrID, intrbrid)
+                        If strFieldValue <> "" Then
+                            errDescription = objDAL.FuncIsValidIntroId(struniqueid, strFieldValue, intrbrid)
 
                             If errDescription(0) = "0" Then
                                 strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strControl)
@@ -385,16 +385,16 @@ Namespace BL_CustInfo
                     strControl = ""
                     strCaption = ""
                     strMsg = ""
-                    strBrID = ""
+                    strFieldValue = ""
                     ' The staff ID is looked up only for TS and RS. An empty EmpId passes without
                     ' a lookup.
                     If ds.Tables("CUS_tCusMst").Rows(0)("WhetherStaff") = "TS" Or ds.Tables("CUS_tCusMst").Rows(0)("WhetherStaff") = "RS" Then
 
-                        strBrID = ds.Tables("CUS_tCusMst").Rows(0)("EmpId")
-                        If strBrID <> "" Then
+                        strFieldValue = ds.Tables("CUS_tCusMst").Rows(0)("EmpId")
+                        If strFieldValue <> "" Then
                             strTable = "CUS_tCusMst"
                             strControl = "EmpId"
-                            errDescription = objDAL.FuncIsValidEmpId(struniqueid, strBrID)
+                            errDescription = objDAL.FuncIsValidEmpId(struniqueid, strFieldValue)
                             If errDescription(0) = "0" Then
 
                                 strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strControl)
