@@ -56,7 +56,7 @@ Public Class BL_CustomerMob_Upt
 
         Dim ds As DataSet
         Dim strKeyValues(2), strvaldtn(2) As String
-        Dim strBrID, strcolnm, StrMsg, strcaption, strTblnm As String
+        Dim strFieldValue, strcolnm, StrMsg, strcaption, strTblnm As String
         Dim dtDOB As Date
 
         Try
@@ -79,14 +79,14 @@ Public Class BL_CustomerMob_Upt
             ' Every other tag skips both and takes the full block below.
             If mode = "N" Or mode = "M" Or mode = "V" Then
 
-                strBrID = ds.Tables("CUS_tCusMst").Rows(0).Item("BrID")
+                strFieldValue = ds.Tables("CUS_tCusMst").Rows(0).Item("BrID")
                 strTblnm = "CUS_tCusMst"
                 strcolnm = "BrId"
                 Dim objSAMCom As New DAL_SAMCommon
                 Dim OprBrID As String = ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
                 ' The branch from the customer record is validated against the operating branch in
                 ' TBLCONTROL for this screen.
-                Dim bln As Boolean = objSAMCom.FnIsValidBrId(struniqueid, strBrID, OprBrID, strScreen)
+                Dim bln As Boolean = objSAMCom.FnIsValidBrId(struniqueid, strFieldValue, OprBrID, strScreen)
                 If bln <> True Then
                     strcaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblnm, strcolnm)
                     StrMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
@@ -121,11 +121,11 @@ Public Class BL_CustomerMob_Upt
                 End If
             End If
 
-            strBrID = ""
+            strFieldValue = ""
 
             ' Reached for any tag other than N, M or V, including NC, MC and GC.
             If (mode = "N") = False And (mode = "M") = False And (mode = "V") = False Then
-                strBrID = ""
+                strFieldValue = ""
                 strTblnm = "TBLCONTROL"
                 strcolnm = "Address"
 
@@ -140,11 +140,11 @@ Public Class BL_CustomerMob_Upt
 
                 '#################### Constitution validations start ##############################################################################
 
-                strBrID = ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                strFieldValue = ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                 strTblnm = "CUS_tCusMst"
                 strcolnm = "ConstCode"
-                If strBrID <> "" Then
-                    strKeyValues = objdalcom.FuncIsValidConstitution(struniqueid, strBrID)
+                If strFieldValue <> "" Then
+                    strKeyValues = objdalcom.FuncIsValidConstitution(struniqueid, strFieldValue)
                     If strKeyValues(0) = "0" Then
                         strcaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblnm, strcolnm)
                         StrMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -164,12 +164,12 @@ Public Class BL_CustomerMob_Upt
                     strcaption = ""
                     StrMsg = ""
 
-                    strBrID = ""
-                    strBrID = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
+                    strFieldValue = ""
+                    strFieldValue = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
                     strTblnm = "CUS_tShrAcctMst"
                     strcolnm = "Constituent"
-                    If strBrID <> "" Then
-                        strKeyValues = objdalcom.FuncIsValidConstituent(struniqueid, strBrID)
+                    If strFieldValue <> "" Then
+                        strKeyValues = objdalcom.FuncIsValidConstituent(struniqueid, strFieldValue)
                         If strKeyValues(0) = "0" Then
                             strcaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblnm, strcolnm)
                             StrMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -186,12 +186,12 @@ Public Class BL_CustomerMob_Upt
                     strcaption = ""
                     StrMsg = ""
 
-                    strBrID = ""
-                    strBrID = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+                    strFieldValue = ""
+                    strFieldValue = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
                     strTblnm = "CUS_tShrAcctMst"
                     strcolnm = "PrdID"
-                    If strBrID <> "" Then
-                        strKeyValues = objDAL.FuncIsValidProduct(struniqueid, strBrID)
+                    If strFieldValue <> "" Then
+                        strKeyValues = objDAL.FuncIsValidProduct(struniqueid, strFieldValue)
                         If strKeyValues(0) = "0" Then
                             strcaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblnm, strcolnm)
                             StrMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -210,14 +210,14 @@ Public Class BL_CustomerMob_Upt
                 strcolnm = ""
                 strcaption = ""
                 StrMsg = ""
-                strBrID = ""
+                strFieldValue = ""
 
-                strBrID = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                strFieldValue = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                 strTblnm = "CUS_tCusMst"
                 strcolnm = "IntroducerID"
 
-                If strBrID <> "" Then
-                    strKeyValues = objdalcom.FuncIsValidCusID(struniqueid, strBrID)
+                If strFieldValue <> "" Then
+                    strKeyValues = objdalcom.FuncIsValidCusID(struniqueid, strFieldValue)
                     If strKeyValues(0) = "0" Then
                         strcaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblnm, strcolnm)
                         StrMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -275,7 +275,7 @@ Public Class BL_CustomerMob_Upt
                     strcolnm = ""
                     strcaption = ""
                     StrMsg = ""
-                    strBrID = ""
+                    strFieldValue = ""
 
                     Dim dtBusnsDate As Date
                     dtDOB = ds.Tables("CUS_tCusMst").Rows(0).Item("DOB")
@@ -339,17 +339,17 @@ Public Class BL_CustomerMob_Upt
                     strcolnm = ""
                     strcaption = ""
                     StrMsg = ""
-                    strBrID = ""
+                    strFieldValue = ""
                     Dim strIntroBrID As String
-                    strBrID = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                    strFieldValue = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                     strIntroBrID = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
                     strTblnm = "CUS_tCusMst"
                     strcolnm = "IntroducerID"
 
-                    If strBrID <> "" Then
+                    If strFieldValue <> "" Then
                         ' The introducer ID is checked together with the introducer's branch. A
                         ' mismatch gives V048.
-                        strKeyValues = objDAL.FuncIsValidIntroId(struniqueid, strBrID, strIntroBrID)
+                        strKeyValues = objDAL.FuncIsValidIntroId(struniqueid, strFieldValue, strIntroBrID)
                         If strKeyValues(0) = "0" Then
                             strcaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblnm, strcolnm)
                             StrMsg = ObjTTdll.FNReadResource("V048", strlang, "MSG")
@@ -365,18 +365,18 @@ Public Class BL_CustomerMob_Upt
                 strcolnm = ""
                 strcaption = ""
                 StrMsg = ""
-                strBrID = ""
+                strFieldValue = ""
 
                 ' The employee ID is checked only when the staff flag is TS or RS and an EmpId is
                 ' supplied.
                 If ds.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "TS" Or ds.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "RS" Then '#### Check whether staff or not #####
 
-                    strBrID = ds.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
-                    If strBrID <> "" Then
+                    strFieldValue = ds.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
+                    If strFieldValue <> "" Then
                         strTblnm = "CUS_tCusMst"
                         strcolnm = "EmpId"
 
-                        strKeyValues = objDAL.FuncIsValidEmpId(struniqueid, strBrID)
+                        strKeyValues = objDAL.FuncIsValidEmpId(struniqueid, strFieldValue)
                         If strKeyValues(0) = "0" Then
                             strcaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblnm, strcolnm)
                             StrMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")

@@ -55,7 +55,7 @@ Public Class ClsBL_Mastercreationforvendors
         Dim ColnEntVar() As Collection, dsxml As DataSet, intMsgNo As Int32
         Dim strBrId As String, strCaption As String, strCusID As Object
         Dim strtable As String, strMsgText As String
-        Dim strcustid As String, strcol As String, strIdProofXml As String, strret As String()
+        Dim strFieldValue As String, strcol As String, strIdProofXml As String, strret As String()
         Dim strMsg As String, strctrlval() As String
         Try
             dsxml = New DataSet
@@ -156,12 +156,12 @@ Public Class ClsBL_Mastercreationforvendors
                     strcol = ""
                     strCaption = ""
                     strMsg = ""
-                    strcustid = ""
-                    strcustid = dsxml.Tables("CUS_tShrAcctMst").Rows(0)("Constituent")
+                    strFieldValue = ""
+                    strFieldValue = dsxml.Tables("CUS_tShrAcctMst").Rows(0)("Constituent")
                     strtable = "CUS_tShrAcctMst"
                     strcol = "Constituent"
-                    If (strcustid <> "") Then
-                        strret = objdalcom.FuncIsValidConstituent(struniqueid, strcustid)
+                    If (strFieldValue <> "") Then
+                        strret = objdalcom.FuncIsValidConstituent(struniqueid, strFieldValue)
                         If (strret(0) = "0") Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -175,14 +175,14 @@ Public Class ClsBL_Mastercreationforvendors
                     strcol = ""
                     strCaption = ""
                     strMsg = ""
-                    strcustid = ""
+                    strFieldValue = ""
 
-                    strcustid = dsxml.Tables("CUS_tShrAcctMst").Rows(0)("PrdID")
+                    strFieldValue = dsxml.Tables("CUS_tShrAcctMst").Rows(0)("PrdID")
                     strtable = "CUS_tShrAcctMst"
                     strcol = "PrdID"
                     ' An empty value skips the lookup, so a blank product is never reported here.
-                    If (strcustid <> "") Then
-                        strret = objDAL.FuncIsValidProduct(struniqueid, strcustid)
+                    If (strFieldValue <> "") Then
+                        strret = objDAL.FuncIsValidProduct(struniqueid, strFieldValue)
                         If (strret(0) = "0") Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -199,13 +199,13 @@ Public Class ClsBL_Mastercreationforvendors
                 strcol = ""
                 strCaption = ""
                 strMsg = ""
-                strcustid = ""
+                strFieldValue = ""
 
-                strcustid = dsxml.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
+                strFieldValue = dsxml.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
                 strtable = "CUS_tCusMst"
                 strcol = "IntroducerID"
-                If (strcustid <> "") Then
-                    strret = objdalcom.FuncIsValidCusID(struniqueid, strcustid)
+                If (strFieldValue <> "") Then
+                    strret = objdalcom.FuncIsValidCusID(struniqueid, strFieldValue)
                     If (strret(0) = "0") Then
                         strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -253,7 +253,7 @@ Public Class ClsBL_Mastercreationforvendors
                     strcol = ""
                     strCaption = ""
                     strMsg = ""
-                    strcustid = ""
+                    strFieldValue = ""
 
 
                     Dim dtDOB As Date
@@ -325,17 +325,17 @@ Public Class ClsBL_Mastercreationforvendors
                     strcol = ""
                     strCaption = ""
                     strMsg = ""
-                    strcustid = ""
+                    strFieldValue = ""
 
                     ' The introducer was already checked above as a customer ID (V002). For these
                     ' modes it is checked again against IntroBrID and reported as V048.
-                    strcustid = dsxml.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
+                    strFieldValue = dsxml.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
                     Dim strIntroBrID As String
                     strIntroBrID = dsxml.Tables("CUS_tCusMst").Rows(0)("IntroBrID")
                     strtable = "CUS_tCusMst"
                     strcol = "IntroducerID"
-                    If (strcustid <> "") Then
-                        strret = objDAL.FuncIsValidIntroId(struniqueid, strcustid, strIntroBrID)
+                    If (strFieldValue <> "") Then
+                        strret = objDAL.FuncIsValidIntroId(struniqueid, strFieldValue, strIntroBrID)
                         If (strret(0) = "0") Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
                             strMsg = ObjTTdll.FNReadResource("V048", strlang, "MSG")
@@ -351,16 +351,16 @@ Public Class ClsBL_Mastercreationforvendors
                 strcol = ""
                 strCaption = ""
                 strMsg = ""
-                strcustid = ""
+                strFieldValue = ""
                 ' EmpId is looked up only when WhetherStaff is TS or RS, and only if it is not
                 ' blank.
                 If dsxml.Tables("CUS_tCusMst").Rows(0)("WhetherStaff") = "TS" Or dsxml.Tables("CUS_tCusMst").Rows(0)("WhetherStaff") = "RS" Then
 
-                    strcustid = dsxml.Tables("CUS_tCusMst").Rows(0)("EmpId")
-                    If (strcustid <> "") Then
+                    strFieldValue = dsxml.Tables("CUS_tCusMst").Rows(0)("EmpId")
+                    If (strFieldValue <> "") Then
                         strtable = "CUS_tCusMst"
                         strcol = "EmpId"
-                        strret = objDAL.FuncIsValidEmpId(struniqueid, strcustid)
+                        strret = objDAL.FuncIsValidEmpId(struniqueid, strFieldValue)
                         If (strret(0) = "0") Then
                             strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strcol)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")

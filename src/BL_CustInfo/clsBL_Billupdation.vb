@@ -55,7 +55,7 @@ Public Class clsBL_Billupdation
 
             Dim objTxnCtrl As Collection()
             Dim ds As New DataSet
-            Dim strAccval As String
+            Dim strFieldValue As String
             Dim strMsg As String
             Dim strerrorfield As String
             Dim strerrtable As String
@@ -78,7 +78,7 @@ Public Class clsBL_Billupdation
             If mode = "N" Or mode = "M" Or mode = "V" Then
                 ' Only the first row of each table is read. A missing table or row raises an
                 ' exception, which the Catch rethrows.
-                strAccval = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("BrID"), String)
+                strFieldValue = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("BrID"), String)
                 strerrtable = "CUS_tCusMst"
                 strerrorfield = "BrId"
 
@@ -91,7 +91,7 @@ Public Class clsBL_Billupdation
                 strOprBrId = CType(ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId"), String)
                 ' Validity is judged against the operating branch from TBLCONTROL and the screen
                 ' ID. A false result adds V025 with the BrId caption.
-                blnValid = objSAMCom.FnIsValidBrId(struniqueid, strAccval, strOprBrId, strScreen)
+                blnValid = objSAMCom.FnIsValidBrId(struniqueid, strFieldValue, strOprBrId, strScreen)
                 If blnValid = False Then
                     strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                     strMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
@@ -122,10 +122,10 @@ Public Class clsBL_Billupdation
                     strArrNo(0) = "0"
                 End If
             End If
-            strAccval = ""
+            strFieldValue = ""
             If mode <> "N" And mode <> "M" And mode <> "V" Then
 
-                strAccval = ""
+                strFieldValue = ""
                 strerrtable = "TBLCONTROL"
                 strerrorfield = "Address"
                 ' Address is mandatory in these modes, and an empty value adds V001.
@@ -136,11 +136,11 @@ Public Class clsBL_Billupdation
                     strArr(1) = strerrmsg
                     strArrNo(0) = "0"
                 End If
-                strAccval = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode"), String)
+                strFieldValue = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode"), String)
                 strerrtable = "CUS_tCusMst"
                 strerrorfield = "ConstCode"
-                If strAccval <> "" Then
-                    strArr = objdalcom.FuncIsValidConstitution(struniqueid, strAccval)
+                If strFieldValue <> "" Then
+                    strArr = objdalcom.FuncIsValidConstitution(struniqueid, strFieldValue)
                     If strArr(0) = "0" Then
                         strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -157,12 +157,12 @@ Public Class clsBL_Billupdation
                     strerrorfield = ""
                     strCaption = ""
                     strMsg = ""
-                    strAccval = ""
-                    strAccval = CType(ds.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent"), String)
+                    strFieldValue = ""
+                    strFieldValue = CType(ds.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent"), String)
                     strerrtable = "CUS_tShrAcctMst"
                     strerrorfield = "Constituent"
-                    If strAccval <> "" Then
-                        strArr = objdalcom.FuncIsValidConstituent(struniqueid, strAccval)
+                    If strFieldValue <> "" Then
+                        strArr = objdalcom.FuncIsValidConstituent(struniqueid, strFieldValue)
                         If strArr(0) = "0" Then
                             strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -176,12 +176,12 @@ Public Class clsBL_Billupdation
                     strerrorfield = ""
                     strCaption = ""
                     strMsg = ""
-                    strAccval = ""
-                    strAccval = CType(ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID"), String)
+                    strFieldValue = ""
+                    strFieldValue = CType(ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID"), String)
                     strerrtable = "CUS_tShrAcctMst"
                     strerrorfield = "PrdID"
-                    If strAccval <> "" Then
-                        strArr = objDAL.FuncIsValidProduct(struniqueid, strAccval)
+                    If strFieldValue <> "" Then
+                        strArr = objDAL.FuncIsValidProduct(struniqueid, strFieldValue)
                         If strArr(0) = "0" Then
                             strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -197,13 +197,13 @@ Public Class clsBL_Billupdation
                 strerrorfield = ""
                 strCaption = ""
                 strMsg = ""
-                strAccval = ""
+                strFieldValue = ""
 
-                strAccval = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID"), String)
+                strFieldValue = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID"), String)
                 strerrtable = "CUS_tCusMst"
                 strerrorfield = "IntroducerID"
-                If strAccval <> "" Then
-                    strArr = objdalcom.FuncIsValidCusID(struniqueid, strAccval)
+                If strFieldValue <> "" Then
+                    strArr = objdalcom.FuncIsValidCusID(struniqueid, strFieldValue)
                     If strArr(0) = "0" Then
                         strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                         strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
@@ -259,7 +259,7 @@ Public Class clsBL_Billupdation
                     strerrorfield = ""
                     strCaption = ""
                     strMsg = ""
-                    strAccval = ""
+                    strFieldValue = ""
 
                     Dim dob As Date
                     Dim busnsdt As Date
@@ -321,16 +321,16 @@ Public Class clsBL_Billupdation
                     strerrorfield = ""
                     strCaption = ""
                     strMsg = ""
-                    strAccval = ""
-                    strAccval = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID"), String)
+                    strFieldValue = ""
+                    strFieldValue = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID"), String)
                     Dim strIntroBrID As String
                     strIntroBrID = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID"), String)
                     strerrtable = "CUS_tCusMst"
                     strerrorfield = "IntroducerID"
-                    If strAccval <> "" Then
+                    If strFieldValue <> "" Then
                         ' The introducer is checked together with the introducer's branch,
                         ' IntroBrID, and a "0" result adds V048.
-                        strArr = objDAL.FuncIsValidIntroId(struniqueid, strAccval, strIntroBrID)
+                        strArr = objDAL.FuncIsValidIntroId(struniqueid, strFieldValue, strIntroBrID)
                         If strArr(0) = "0" Then
                             strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                             strMsg = ObjTTdll.FNReadResource("V048", strlang, "MSG")
@@ -345,15 +345,15 @@ Public Class clsBL_Billupdation
                 strerrorfield = ""
                 strCaption = ""
                 strMsg = ""
-                strAccval = ""
+                strFieldValue = ""
                 ' EmpId is checked only for TS or RS staff and only when filled in, so a blank
                 ' EmpId passes.
                 If ds.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "TS" Or ds.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "RS" Then
-                    strAccval = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("EmpId"), String)
-                    If strAccval <> "" Then
+                    strFieldValue = CType(ds.Tables("CUS_tCusMst").Rows(0).Item("EmpId"), String)
+                    If strFieldValue <> "" Then
                         strerrtable = "CUS_tCusMst"
                         strerrorfield = "EmpId"
-                        strArr = objDAL.FuncIsValidEmpId(struniqueid, strAccval)
+                        strArr = objDAL.FuncIsValidEmpId(struniqueid, strFieldValue)
                         If strArr(0) = "0" Then
                             strCaption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strerrtable, strerrorfield)
                             strMsg = ObjTTdll.FNReadResource("V002", strlang, "MSG")
