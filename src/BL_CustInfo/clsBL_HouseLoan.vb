@@ -51,7 +51,7 @@ Public Class clsBL_HouseLoan
         ' The result is ErrArr(0) = "0" when any check failed and "-1" when none did. ErrArr(1)
         ' carries the screen XML with the collected messages.
         Try
-            Dim EntcomObjerr() As Collection
+            Dim colEntity() As Collection
             Dim dsCusInfo As New DataSet
             Dim ErrArr() As String
             Dim ErrArray(2) As String
@@ -60,24 +60,24 @@ Public Class clsBL_HouseLoan
             Dim ctr As String
             Dim tblName As String
             Dim colName As String
-            Dim strBrIdCaption As String
+            Dim strCaption As String
             Dim strBrIdValue As String
             Dim strCusIDValue As String
             Dim strStaff As String
             Dim strErrorString As String
-            Dim strCusID As String
+            Dim strKeyValue As String
             Dim DtlXml As String
             Dim strXmlToChk As String
             ' All reads below take Rows(0) of CUS_tCusMst and TBLCONTROL, so both tables must hold
             ' at least one row or the call throws.
-            objxml.FuncGetXMLString(strxml, EntcomObjerr, dsCusInfo, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, colEntity, dsCusInfo, strerrmsg, _ScrXmlSchema)
 
-            strScreen = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evMnuId")
-            strcrtdby = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evUsrId")
-            strcrtddt = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evLogDt")
-            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evDateTime")
-            strlang = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evUsrBrwLang")
-            mode = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evOprtnTag")
+            strScreen = objWELNONOGEN.FnRtnEntColValue(colEntity, "evMnuId")
+            strcrtdby = objWELNONOGEN.FnRtnEntColValue(colEntity, "evUsrId")
+            strcrtddt = objWELNONOGEN.FnRtnEntColValue(colEntity, "evLogDt")
+            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(colEntity, "evDateTime")
+            strlang = objWELNONOGEN.FnRtnEntColValue(colEntity, "evUsrBrwLang")
+            mode = objWELNONOGEN.FnRtnEntColValue(colEntity, "evOprtnTag")
 
             ' The branch in the record is checked against the operator's branch (OprBrId) for the
             ' current screen in modes N, M and V.
@@ -92,9 +92,9 @@ Public Class clsBL_HouseLoan
                 BrValid = objcusmst.FnIsValidBrId(struniqueid, strBrIdValue, UsrBrCod, strScreen)
 
                 If BrValid = False Then
-                    strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
+                    strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                     strErrorString = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                    DtlXml = clsXMLMessage.FnAssgnMsgParam(strBrIdCaption, strErrorString)
+                    DtlXml = clsXMLMessage.FnAssgnMsgParam(strCaption, strErrorString)
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", DtlXml, "")
                     ' ErrArr(0) = "0" is the failure flag that is kept to the end. ErrArray(1) is
                     ' only a working copy of the messages.
@@ -103,7 +103,7 @@ Public Class clsBL_HouseLoan
                 End If
                 ' Shared caption and message variables are cleared so a later check cannot reuse
                 ' this check's caption.
-                tblName = "" : colName = "" : strBrIdCaption = "" : strErrorString = ""
+                tblName = "" : colName = "" : strCaption = "" : strErrorString = ""
             End If
 
             ' The CusID existence check runs only in modes M and V. A DAL result of "0" raises
@@ -117,9 +117,9 @@ Public Class clsBL_HouseLoan
                 colName = "CusID"
                 ErrArray = objDAL.FunCusIDChk(struniqueid, CusID)
                 If ErrArray(0) = "0" Then
-                    strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
+                    strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                     strErrorString = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                    DtlXml = clsXMLMessage.FnAssgnMsgParam(strBrIdCaption, strErrorString)
+                    DtlXml = clsXMLMessage.FnAssgnMsgParam(strCaption, strErrorString)
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", DtlXml, "")
                     ErrArray(1) = strerrmsg
                     ErrArr(0) = "0"
@@ -127,32 +127,32 @@ Public Class clsBL_HouseLoan
             End If
             ''*****************
             ''***************** Checking ConstCode is Valid
-            strCusID = "" : ctr = "" : strStaff = ""
+            strKeyValue = "" : ctr = "" : strStaff = ""
             ' Any mode other than N, M and V (for example NC, MC, GC) gets the full field checks
             ' below instead of the branch and CusID checks.
             If mode <> "N" And mode <> "M" And mode <> "V" Then
-                strCusID = "" : ctr = ""
+                strKeyValue = "" : ctr = ""
                 tblName = "TBLCONTROL"
                 colName = "Address"
                 ' An empty Address raises V001.
                 If dsCusInfo.Tables("TBLCONTROL").Rows(0)("Address") = "" Then
-                    strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
+                    strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                     strErrorString = ObjTTdll.FNReadResource("V001", strlang, "MSG")
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(strBrIdCaption, strErrorString), "")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(strCaption, strErrorString), "")
                     ErrArray(1) = strerrmsg
                     ErrArr(0) = "0"
                 End If
 
 
-                strCusID = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("ConstCode")
+                strKeyValue = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("ConstCode")
                 tblName = "CUS_tCusMst"
                 colName = "ConstCode"
-                If strCusID <> "" Then
-                    ErrArray = objdalcom.FuncIsValidConstitution(struniqueid, strCusID)
+                If strKeyValue <> "" Then
+                    ErrArray = objdalcom.FuncIsValidConstitution(struniqueid, strKeyValue)
                     If ErrArray(0) = "0" Then
-                        strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
+                        strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                         strErrorString = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                        DtlXml = clsXMLMessage.FnAssgnMsgParam(strBrIdCaption, strErrorString)
+                        DtlXml = clsXMLMessage.FnAssgnMsgParam(strCaption, strErrorString)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", DtlXml, "")
                         ErrArray(1) = strerrmsg
                         ErrArr(0) = "0"
@@ -162,16 +162,16 @@ Public Class clsBL_HouseLoan
                 ' Share-account fields are read only for a "Member" customer, so CUS_tShrAcctMst
                 ' needs a row only in that case.
                 If dsCusInfo.Tables("CUS_tCusMst").Rows(0)("CustomerType") = "Member" Then
-                    tblName = "" : colName = "" : strBrIdCaption = "" : strErrorString = "" : strCusID = ""
-                    strCusID = dsCusInfo.Tables("CUS_tShrAcctMst").Rows(0)("Constituent")
+                    tblName = "" : colName = "" : strCaption = "" : strErrorString = "" : strKeyValue = ""
+                    strKeyValue = dsCusInfo.Tables("CUS_tShrAcctMst").Rows(0)("Constituent")
                     tblName = "CUS_tShrAcctMst"
                     colName = "Constituent"
-                    If strCusID <> "" Then
-                        ErrArray = objdalcom.FuncIsValidConstituent(struniqueid, strCusID)
+                    If strKeyValue <> "" Then
+                        ErrArray = objdalcom.FuncIsValidConstituent(struniqueid, strKeyValue)
                         If ErrArray(0) = "0" Then
-                            strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                             strErrorString = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            DtlXml = clsXMLMessage.FnAssgnMsgParam(strBrIdCaption, strErrorString)
+                            DtlXml = clsXMLMessage.FnAssgnMsgParam(strCaption, strErrorString)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", DtlXml, "")
                             ErrArray(1) = strerrmsg
                             ErrArr(0) = "0"
@@ -180,16 +180,16 @@ Public Class clsBL_HouseLoan
 
                     ''*****************
                     'Checking if the PrdId does not exists
-                    tblName = "" : colName = "" : strBrIdCaption = "" : strErrorString = "" : strCusID = ""
-                    strCusID = dsCusInfo.Tables("CUS_tShrAcctMst").Rows(0)("PrdID")
+                    tblName = "" : colName = "" : strCaption = "" : strErrorString = "" : strKeyValue = ""
+                    strKeyValue = dsCusInfo.Tables("CUS_tShrAcctMst").Rows(0)("PrdID")
                     tblName = "CUS_tShrAcctMst"
                     colName = "PrdID"
-                    If strCusID <> "" Then
-                        ErrArray = objDAL.FuncIsValidProduct(struniqueid, strCusID)
+                    If strKeyValue <> "" Then
+                        ErrArray = objDAL.FuncIsValidProduct(struniqueid, strKeyValue)
                         If ErrArray(0) = "0" Then
-                            strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                             strErrorString = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            DtlXml = clsXMLMessage.FnAssgnMsgParam(strBrIdCaption, strErrorString)
+                            DtlXml = clsXMLMessage.FnAssgnMsgParam(strCaption, strErrorString)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", DtlXml, "")
                             ErrArray(1) = strerrmsg
                             ErrArr(0) = "0"
@@ -198,16 +198,16 @@ Public Class clsBL_HouseLoan
                 End If
                 ''*****************
                 'Checking if the IntroducerID does not exists
-                tblName = "" : colName = "" : strBrIdCaption = "" : strErrorString = "" : strCusID = ""
-                strCusID = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
+                tblName = "" : colName = "" : strCaption = "" : strErrorString = "" : strKeyValue = ""
+                strKeyValue = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
                 tblName = "CUS_tCusMst"
                 colName = "IntroducerID"
-                If strCusID <> "" Then
-                    ErrArray = objdalcom.FuncIsValidCusID(struniqueid, strCusID)
+                If strKeyValue <> "" Then
+                    ErrArray = objdalcom.FuncIsValidCusID(struniqueid, strKeyValue)
                     If ErrArray(0) = "0" Then
-                        strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
+                        strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                         strErrorString = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                        DtlXml = clsXMLMessage.FnAssgnMsgParam(strBrIdCaption, strErrorString)
+                        DtlXml = clsXMLMessage.FnAssgnMsgParam(strCaption, strErrorString)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", DtlXml, "")
                         ErrArray(1) = strerrmsg
                         ErrArr(0) = "0"
@@ -217,27 +217,27 @@ Public Class clsBL_HouseLoan
                 ''*****************
                 'Checking the ID proof validation if the mode is NC,MC & GC
                 If mode = "NC" Or mode = "MC" Or mode = "GC" Then
-                    Dim dstmp_And As New DataSet
-                    Dim dsOut_And As New DataSet
+                    Dim dsIdProof As New DataSet
+                    Dim dsIdProofErr As New DataSet
                     Dim tmpStr As String
                     Dim intj As Integer
                     tblName = "CUS_tMemTypes"
                     colName = "IdShrtDescr"
                     tmpStr = dsCusInfo.Tables("CUS_tMemTypes").Rows(0)("Description_GrdXml")
-                    dstmp_And = ObjTTdll.FnXMLToDS(tmpStr, "")
+                    dsIdProof = ObjTTdll.FnXMLToDS(tmpStr, "")
                     ' Entity-escaped angle brackets and quotes in the grid XML are turned back
                     ' into markup before the ID-proof check receives it.
-                    tmpStr = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dstmp_And), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                    tmpStr = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIdProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                     If tmpStr <> "" Then
                         ErrArray = objDAL.FN_FuncIsValidIDProof(struniqueid, tmpStr)
                         ' Here "1" from the DAL means failures were found. ErrArray(1) then holds
                         ' a row list with ERRORNO, CTRL and VALUE, one message per row.
                         If ErrArray(0) = "1" Then
-                            dsOut_And = ObjTTdll.FnXMLToDS(ErrArray(1), "")
-                            For intj = 0 To dsOut_And.Tables(0).Rows.Count - 1
-                                strErrorString = objxml.FnGetMsg(dsOut_And.Tables(0).Rows(intj)("ERRORNO"), strlang, dsOut_And.Tables(0).Rows(intj)("CTRL"), tblName, _ScrXmlCaption)
-                                strErrorString = strErrorString + " " + dsOut_And.Tables(0).Rows(intj)("VALUE")
-                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsOut_And.Tables(0).Rows(intj)("ERRORNO"), "VALIDATION", strErrorString, "")
+                            dsIdProofErr = ObjTTdll.FnXMLToDS(ErrArray(1), "")
+                            For intj = 0 To dsIdProofErr.Tables(0).Rows.Count - 1
+                                strErrorString = objxml.FnGetMsg(dsIdProofErr.Tables(0).Rows(intj)("ERRORNO"), strlang, dsIdProofErr.Tables(0).Rows(intj)("CTRL"), tblName, _ScrXmlCaption)
+                                strErrorString = strErrorString + " " + dsIdProofErr.Tables(0).Rows(intj)("VALUE")
+                                strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsIdProofErr.Tables(0).Rows(intj)("ERRORNO"), "VALIDATION", strErrorString, "")
                             Next
                             ' The flag is flipped to "0" so the failure path below treats this the
                             ' same as the other checks.
@@ -250,37 +250,37 @@ Public Class clsBL_HouseLoan
                     End If
 
                     ''*****************
-                    tblName = "" : colName = "" : strBrIdCaption = "" : strErrorString = ""
-                    strCusID = ""
+                    tblName = "" : colName = "" : strCaption = "" : strErrorString = ""
+                    strKeyValue = ""
                     'Checking the Date of Birth (DOB) against the age limits
-                    Dim dtIntroDt As Date
+                    Dim dtDOB As Date
                     Dim dtBusDt As Date
-                    Dim intRows As Integer
-                    dtIntroDt = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("DOB")
+                    Dim intUnder18 As Integer
+                    dtDOB = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("DOB")
                     dtBusDt = dsCusInfo.Tables("TBLCONTROL").Rows(0)("BusnsDate")
                     ' ConstCode "17" has its own age rule. V261 is raised when the customer has
                     ' reached 216 months (18 years) by the business date.
                     If dsCusInfo.Tables("CUS_tCusMst").Rows(0)("ConstCode") = "17" Then
                         ' DateDiff by month counts calendar-month boundaries and ignores the day,
                         ' so exactly 216 needs the day comparison below.
-                        If DateDiff(DateInterval.Month, dtIntroDt, dtBusDt) >= 216 Then
-                            If DateDiff(DateInterval.Month, dtIntroDt, dtBusDt) = 216 Then
-                                If dtBusDt.Day >= dtIntroDt.Day Then
-                                    intRows = 0
-                                ElseIf dtBusDt.Day = dtIntroDt.Day - 1 Then
-                                    intRows = 0
+                        If DateDiff(DateInterval.Month, dtDOB, dtBusDt) >= 216 Then
+                            If DateDiff(DateInterval.Month, dtDOB, dtBusDt) = 216 Then
+                                If dtBusDt.Day >= dtDOB.Day Then
+                                    intUnder18 = 0
+                                ElseIf dtBusDt.Day = dtDOB.Day - 1 Then
+                                    intUnder18 = 0
                                 Else
-                                    ' intRows = 1 means under 18, which is the accepted case here.
-                                    intRows = 1
+                                    ' intUnder18 = 1 means under 18, which is the accepted case here.
+                                    intUnder18 = 1
                                 End If
                             Else
-                                intRows = 0
+                                intUnder18 = 0
                             End If
                         Else
-                            intRows = 1
+                            intUnder18 = 1
                         End If
 
-                        If intRows = 0 Then
+                        If intUnder18 = 0 Then
                             tblName = "CUS_tCusMst"
                             colName = "DOB"
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
@@ -288,16 +288,16 @@ Public Class clsBL_HouseLoan
                             ErrArr(0) = "0"
                         End If
                     Else
-                        Dim strErrmsgArr() As String
+                        Dim strConstTypeArr() As String
                         Dim strConstCode As String
-                        ReDim strErrmsgArr(2)
+                        ReDim strConstTypeArr(2)
                         strConstCode = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("ConstCode")
                         ' The DAL returns the constitution type in element (1). Only "Individual"
                         ' types get the 18 to 124 age range.
-                        strErrmsgArr = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
-                        If strErrmsgArr(1) = "Individual" Then
+                        strConstTypeArr = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
+                        If strConstTypeArr(1) = "Individual" Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
-                            If dtIntroDt.AddYears(125) <= dtBusDt Or dtIntroDt.AddYears(18) > dtBusDt Then
+                            If dtDOB.AddYears(125) <= dtBusDt Or dtDOB.AddYears(18) > dtBusDt Then
                                 tblName = "CUS_tCusMst"
                                 colName = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
@@ -308,22 +308,22 @@ Public Class clsBL_HouseLoan
                     End If
                     ''*****************
                     'Checking if the Introduer id does not exists
-                    tblName = "" : colName = "" : strBrIdCaption = "" : strErrorString = "" : strCusID = ""
-                    Dim strIntoducerID, strBranchID As String
+                    tblName = "" : colName = "" : strCaption = "" : strErrorString = "" : strKeyValue = ""
+                    Dim strIntroducerID, strIntroBrID As String
 
-                    strIntoducerID = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
-                    strBranchID = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("IntroBrID")
+                    strIntroducerID = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("IntroducerID")
+                    strIntroBrID = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("IntroBrID")
 
                     tblName = "CUS_tCusMst"
                     colName = "IntroducerID"
-                    If strIntoducerID <> "" Then
+                    If strIntroducerID <> "" Then
                         ' The introducer is checked together with its own branch (IntroBrID), not
                         ' the customer's branch.
-                        ErrArray = objDAL.FuncIsValidIntroId(struniqueid, strIntoducerID, strBranchID)
+                        ErrArray = objDAL.FuncIsValidIntroId(struniqueid, strIntroducerID, strIntroBrID)
                         If ErrArray(0) = "0" Then
-                            strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                             strErrorString = ObjTTdll.FNReadResource("V048", strlang, "MSG")
-                            DtlXml = clsXMLMessage.FnAssgnMsgParam(strBrIdCaption, strErrorString)
+                            DtlXml = clsXMLMessage.FnAssgnMsgParam(strCaption, strErrorString)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", DtlXml, "")
                             ErrArray(1) = strerrmsg
                             ErrArr(0) = "0"
@@ -331,27 +331,27 @@ Public Class clsBL_HouseLoan
                     End If
                 End If
 
-                tblName = "" : colName = "" : strBrIdCaption = "" : strErrorString = "" : strCusID = ""
+                tblName = "" : colName = "" : strCaption = "" : strErrorString = "" : strKeyValue = ""
 
                 ' The employee ID is checked only for the staff flags TS and RS, and only when an
                 ' EmpId is given.
                 If dsCusInfo.Tables("CUS_tCusMst").Rows(0)("WhetherStaff") = "TS" Or dsCusInfo.Tables("CUS_tCusMst").Rows(0)("WhetherStaff") = "RS" Then
-                    strCusID = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("EmpId")
-                    If Not strCusID = "" Then
+                    strKeyValue = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("EmpId")
+                    If Not strKeyValue = "" Then
                         tblName = "CUS_tCusMst"
                         colName = "EmpId"
 
-                        ErrArray = objDAL.FuncIsValidEmpId(struniqueid, strCusID)
+                        ErrArray = objDAL.FuncIsValidEmpId(struniqueid, strKeyValue)
                         If ErrArray(0) = "0" Then
-                            strBrIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
+                            strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tblName, colName)
                             strErrorString = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            DtlXml = clsXMLMessage.FnAssgnMsgParam(strBrIdCaption, strErrorString)
+                            DtlXml = clsXMLMessage.FnAssgnMsgParam(strCaption, strErrorString)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", DtlXml, "")
                             ErrArray(1) = strerrmsg
                             ErrArr(0) = "0"
                         End If
 
-                        tblName = "" : colName = "" : strBrIdCaption = "" : strErrorString = ""
+                        tblName = "" : colName = "" : strCaption = "" : strErrorString = ""
                     End If
                 End If
             End If
@@ -365,7 +365,7 @@ Public Class clsBL_HouseLoan
 
             ' The messages go back to the caller inside the screen XML rebuilt from the parsed
             ' header and dataset.
-            ErrArr(1) = objxml.FuncSetXMLString(EntcomObjerr, dsCusInfo, strerrmsg)
+            ErrArr(1) = objxml.FuncSetXMLString(colEntity, dsCusInfo, strerrmsg)
 
             Return ErrArr
         Catch ex As Exception
@@ -381,19 +381,19 @@ Public Class clsBL_HouseLoan
 
     Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String()
         Dim dsCusInfo As New DataSet
-        Dim EntcomObjerr() As Collection
+        Dim colEntity() As Collection
         Dim strBrId As String
         Dim strCusId As String
         Dim Err_Array(2) As String
         Dim result_code(2) As String
         Try
-            objxml.FuncGetXMLString(strxml, EntcomObjerr, dsCusInfo, strerrmsg, _ScrXmlSchema)
-            strScreen = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evMnuId")
-            strcrtdby = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evUsrId")
-            strcrtddt = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evLogDt")
-            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evDateTime")
-            strlang = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evUsrBrwLang")
-            mode = objWELNONOGEN.FnRtnEntColValue(EntcomObjerr, "evOprtnTag")
+            objxml.FuncGetXMLString(strxml, colEntity, dsCusInfo, strerrmsg, _ScrXmlSchema)
+            strScreen = objWELNONOGEN.FnRtnEntColValue(colEntity, "evMnuId")
+            strcrtdby = objWELNONOGEN.FnRtnEntColValue(colEntity, "evUsrId")
+            strcrtddt = objWELNONOGEN.FnRtnEntColValue(colEntity, "evLogDt")
+            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(colEntity, "evDateTime")
+            strlang = objWELNONOGEN.FnRtnEntColValue(colEntity, "evUsrBrwLang")
+            mode = objWELNONOGEN.FnRtnEntColValue(colEntity, "evOprtnTag")
 
             strBrId = dsCusInfo.Tables("CUS_tCusMst").Rows(0)("BrID")
             ' DataSet table lookup ignores case when only one table matches, so "Cus_tCusMst"
@@ -408,7 +408,7 @@ Public Class clsBL_HouseLoan
                 Err_Array(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", ObjTTdll.FNReadResource("V017", strlang, "MSG"), "")
                 Err_Array(1) = strerrmsg
-                Err_Array(1) = objxml.FuncSetXMLString(EntcomObjerr, dsCusInfo, strerrmsg)
+                Err_Array(1) = objxml.FuncSetXMLString(colEntity, dsCusInfo, strerrmsg)
             End If
 
             If Err_Array(0) = "0" Then
@@ -418,7 +418,7 @@ Public Class clsBL_HouseLoan
             End If
             ' result_code(1) is always rebuilt from the current messages, so it includes V017 when
             ' that message was raised.
-            result_code(1) = objxml.FuncSetXMLString(EntcomObjerr, dsCusInfo, strerrmsg)
+            result_code(1) = objxml.FuncSetXMLString(colEntity, dsCusInfo, strerrmsg)
 
             Return result_code
         Catch ex As Exception
@@ -428,12 +428,12 @@ Public Class clsBL_HouseLoan
     Public Function FnChkSum(ByVal strUniqueid As String, ByVal strxml As String, ByVal cusid As String, ByVal AllowOverride As Boolean) As String()
         Dim dsCusInfo As New DataSet
         Dim ds As New DataSet
-        Dim EntcomObjerr() As Collection
+        Dim colEntity() As Collection
         Dim CheckSum As String
         Dim Err_Array(2) As String
         Dim result_code(2) As String
         Try
-            objxml.FuncGetXMLString(strxml, EntcomObjerr, dsCusInfo, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, colEntity, dsCusInfo, strerrmsg, _ScrXmlSchema)
 
 
             ' Only the first row's CheckSum is compared against stored records.
@@ -453,7 +453,7 @@ Public Class clsBL_HouseLoan
                             ' This message is always read in en-US, not in the user's language.
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V091", "BREXCEPTIONS", ObjTTdll.FNReadResource("V091", "en-US", "MSG"), "")
                             Err_Array(1) = strerrmsg
-                            Err_Array(1) = objxml.FuncSetXMLString(EntcomObjerr, dsCusInfo, strerrmsg)
+                            Err_Array(1) = objxml.FuncSetXMLString(colEntity, dsCusInfo, strerrmsg)
                         Else
                             Err_Array(0) = "-1"
                         End If
