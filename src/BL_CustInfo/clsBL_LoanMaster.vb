@@ -63,17 +63,17 @@ Public Class clsBL_LoanMaster
             Dim dsTemp As New DataSet
             Dim strRetVal(2) As String
             Dim arrRetString(2) As String
-            Dim ecolResultCustOnbdg As Collection()
+            Dim ecolResult As Collection()
 
-            objxml.FuncGetXMLString(strxml, ecolResultCustOnbdg, dsTemp, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, ecolResult, dsTemp, strerrmsg, _ScrXmlSchema)
 
 
-            strScreen = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evMnuId")
-            strcrtdby = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evUsrId")
-            strcrtddt = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evLogDt")
-            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evDateTime")
-            strlang = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evUsrBrwLang")
-            mode = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evOprtnTag")
+            strScreen = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evMnuId")
+            strcrtdby = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evUsrId")
+            strcrtddt = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evLogDt")
+            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evDateTime")
+            strlang = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evUsrBrwLang")
+            mode = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evOprtnTag")
 
 
             ' Modes N, M and V check only the branch, plus the customer id for M and V. Every
@@ -82,11 +82,11 @@ Public Class clsBL_LoanMaster
                 strKeyValue = dsTemp.Tables("CUS_tCusMst").Rows(0).Item("BrID")
                 strKeyTable = "CUS_tCusMst"
                 strCtrlName = "BrId"
-                Dim objDALdocs As New DAL_SAMCommon
+                Dim objSAMCommon As New DAL_SAMCommon
                 ' The operating branch from TBLCONTROL and the screen id are passed along with the
                 ' branch so the DAL can judge the branch for this user and screen.
-                Dim strOprId As String = dsTemp.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
-                Dim blnrtn As Boolean = objDALdocs.FnIsValidBrId(struniqueid, strKeyValue, strOprId, strScreen)
+                Dim strOprBrId As String = dsTemp.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
+                Dim blnrtn As Boolean = objSAMCommon.FnIsValidBrId(struniqueid, strKeyValue, strOprBrId, strScreen)
                 If Not blnrtn Then
                     strCtrlCaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strKeyTable, strCtrlName)
                     strMsg = ObjTTdll.FNReadResource("V025", strlang, "MSG")
@@ -258,7 +258,7 @@ Public Class clsBL_LoanMaster
                     strMsg = ""
                     strKeyValue = ""
                     Dim dtBirth As Date = CDate(dsTemp.Tables("CUS_tCusMst").Rows(0).Item("DOB"))
-                    Dim dtLoginDt As Date = CDate(dsTemp.Tables("TBLCONTROL").Rows(0).Item("BusnsDate"))
+                    Dim dtBusnsDate As Date = CDate(dsTemp.Tables("TBLCONTROL").Rows(0).Item("BusnsDate"))
                     ' Constitution code "17" uses the month-based rule below. Every other code
                     ' goes through FuncConstTypeValidation.
                     If (dsTemp.Tables("CUS_tCusMst").Rows(0).Item("ConstCode") = "17") Then
@@ -268,11 +268,11 @@ Public Class clsBL_LoanMaster
                         ' birthday. On the 216th month the day check decides. For someone born on
                         ' the 20th, business dates from the 19th onward set intResult to 0, and
                         ' earlier days set it to 1.
-                        If (DateDiff(DateInterval.Month, dtBirth, dtLoginDt) >= 216) Then
-                            If (DateDiff(DateInterval.Month, dtBirth, dtLoginDt) = 216) Then
-                                If (dtLoginDt.Day >= dtBirth.Day) Then
+                        If (DateDiff(DateInterval.Month, dtBirth, dtBusnsDate) >= 216) Then
+                            If (DateDiff(DateInterval.Month, dtBirth, dtBusnsDate) = 216) Then
+                                If (dtBusnsDate.Day >= dtBirth.Day) Then
                                     intResult = 0
-                                ElseIf (dtLoginDt.Day = dtBirth.Day - 1) Then
+                                ElseIf (dtBusnsDate.Day = dtBirth.Day - 1) Then
                                     intResult = 0
                                 Else
                                     intResult = 1
@@ -295,14 +295,14 @@ Public Class clsBL_LoanMaster
                         End If
                     Else
                         Dim arrConstTypeValidation(2) As String
-                        Dim strConsTypeVal As String
-                        strConsTypeVal = dsTemp.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
-                        arrConstTypeValidation = objDAL.FuncConstTypeValidation(struniqueid, strConsTypeVal)
+                        Dim strConstCode As String
+                        strConstCode = dsTemp.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                        arrConstTypeValidation = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
                         ' The age range is enforced only when the constitution code resolves to
                         ' "Individual".
                         If (arrConstTypeValidation(1) = "Individual") Then
                             ' Age in completed years at the business date: under 18, or 125 and over, fails.
-                            If (dtBirth.AddYears(125) <= dtLoginDt) Or (dtBirth.AddYears(18) > dtLoginDt) Then
+                            If (dtBirth.AddYears(125) <= dtBusnsDate) Or (dtBirth.AddYears(18) > dtBusnsDate) Then
                                 strKeyTable = "CUS_tCusMst"
                                 strCtrlName = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"))
@@ -317,14 +317,14 @@ Public Class clsBL_LoanMaster
                     strMsg = ""
                     strKeyValue = ""
                     strKeyValue = dsTemp.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
-                    Dim strQuesVal As String = dsTemp.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
+                    Dim strIntroBrId As String = dsTemp.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
                     strKeyTable = "CUS_tCusMst"
                     strCtrlName = "IntroducerID"
                     ' The introducer id is checked together with its branch (IntroBrID). A blank
                     ' introducer id skips the check.
                     If strKeyValue <> "" Then
 
-                        arrRetString = objDAL.FuncIsValidIntroId(struniqueid, strKeyValue, strQuesVal)
+                        arrRetString = objDAL.FuncIsValidIntroId(struniqueid, strKeyValue, strIntroBrId)
                         If arrRetString(0) = "0" Then
                             strCtrlCaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strKeyTable, strCtrlName)
                             strMsg = ObjTTdll.FNReadResource("V048", strlang, "MSG")
@@ -376,7 +376,7 @@ Public Class clsBL_LoanMaster
                 strRetVal(0) = "-1"
             End If
             ' Element 1 is the screen XML rebuilt with every message collected in strerrmsg.
-            strRetVal(1) = objxml.FuncSetXMLString(ecolResultCustOnbdg, dsTemp, strerrmsg)
+            strRetVal(1) = objxml.FuncSetXMLString(ecolResult, dsTemp, strerrmsg)
 
 
             Return strRetVal
@@ -391,7 +391,7 @@ Public Class clsBL_LoanMaster
     Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String()
         Try
 
-            Dim ecolResultCustOnbdg As Collection()
+            Dim ecolResult As Collection()
             Dim dsCust As New DataSet
             Dim strRetVal() As String
             Dim arrRetString() As String
@@ -400,14 +400,14 @@ Public Class clsBL_LoanMaster
             ReDim strRetVal(2)
             ReDim arrRetString(2)
 
-            objxml.FuncGetXMLString(strxml, ecolResultCustOnbdg, dsCust, strerrmsg, _ScrXmlSchema)
+            objxml.FuncGetXMLString(strxml, ecolResult, dsCust, strerrmsg, _ScrXmlSchema)
 
-            strScreen = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evMnuId")
-            strcrtdby = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evUsrId")
-            strcrtddt = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evLogDt")
-            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evDateTime")
-            strlang = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evUsrBrwLang")
-            mode = objWELNONOGEN.FnRtnEntColValue(ecolResultCustOnbdg, "evOprtnTag")
+            strScreen = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evMnuId")
+            strcrtdby = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evUsrId")
+            strcrtddt = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evLogDt")
+            strCrtdDtTime = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evDateTime")
+            strlang = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evUsrBrwLang")
+            mode = objWELNONOGEN.FnRtnEntColValue(ecolResult, "evOprtnTag")
 
             strBrId = dsCust.Tables("CUS_tCusMst").Rows(0).Item("BrID")
             strCusId = dsCust.Tables("Cus_tCusMst").Rows(0).Item("CusId")
@@ -417,7 +417,7 @@ Public Class clsBL_LoanMaster
                 arrRetString(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", ObjTTdll.FNReadResource("V017", strlang, "MSG"))
                 arrRetString(1) = strerrmsg
-                arrRetString(1) = objxml.FuncSetXMLString(ecolResultCustOnbdg, dsCust, strerrmsg)
+                arrRetString(1) = objxml.FuncSetXMLString(ecolResult, dsCust, strerrmsg)
             End If
 
 
@@ -426,7 +426,7 @@ Public Class clsBL_LoanMaster
             Else
                 strRetVal(0) = "-1"
             End If
-            strRetVal(1) = objxml.FuncSetXMLString(ecolResultCustOnbdg, dsCust, strerrmsg)
+            strRetVal(1) = objxml.FuncSetXMLString(ecolResult, dsCust, strerrmsg)
 
             Return strRetVal
         Catch
