@@ -67,8 +67,8 @@ Namespace BL_CustInfo
                 Dim dsInXml As New DataSet
                 Dim ctrl As String
                 Dim tbl As String
-                Dim values As String
-                Dim ret As String
+                Dim caption As String
+                Dim msgText As String
                 Dim ErrorCode(), arrOutput() As String
                 Dim BrId As String
                 Dim msg As String
@@ -96,12 +96,12 @@ Namespace BL_CustInfo
                     Dim objDAL_SAMCommon As New DAL_SAMCommon
                     ' The branch is checked together with the operating branch from TBLCONTROL and
                     ' the menu id, not on its own.
-                    Dim BranchCode As String = dsInXml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
-                    If Not (objDAL_SAMCommon.FnIsValidBrId(struniqueid, BrId, BranchCode, strScreen)) Then
-                        values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
-                        ret = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                    Dim OprBrId As String = dsInXml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
+                    If Not (objDAL_SAMCommon.FnIsValidBrId(struniqueid, BrId, OprBrId, strScreen)) Then
+                        caption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
+                        msgText = ObjTTdll.FNReadResource("V025", strlang, "MSG")
                         Dim outstr As String
-                        outstr = clsXMLMessage.FnAssgnMsgParam(values, ret)
+                        outstr = clsXMLMessage.FnAssgnMsgParam(caption, msgText)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", outstr, "")
                         ErrorCode(1) = strerrmsg
                         arrOutput(0) = "0"
@@ -109,8 +109,8 @@ Namespace BL_CustInfo
                     End If
                     tbl = ""
                     ctrl = ""
-                    values = ""
-                    ret = ""
+                    caption = ""
+                    msgText = ""
                 End If
                 If mode = "M" Or mode = "V" Then
                     ' Kept as Object so the raw cell value, including DBNull, goes to the DAL
@@ -123,10 +123,10 @@ Namespace BL_CustInfo
                     ' customer id.
                     ErrorCode = objDAL.FunCusIDChk(struniqueid, CusID)
                     If ErrorCode(0) = "0" Then
-                        values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
-                        ret = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                        caption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
+                        msgText = ObjTTdll.FNReadResource("V025", strlang, "MSG")
                         Dim outstr As String
-                        outstr = clsXMLMessage.FnAssgnMsgParam(values, ret)
+                        outstr = clsXMLMessage.FnAssgnMsgParam(caption, msgText)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", outstr, "")
                         ErrorCode(1) = strerrmsg
                         arrOutput(0) = "0"
@@ -138,33 +138,33 @@ Namespace BL_CustInfo
                 ' both the branch and the customer-id checks above, and mode N gets only the
                 ' branch check.
                 If mode <> "N" And mode <> "M" And mode <> "V" Then
-                    Dim BaseBrID As String = ""
+                    Dim KeyValue As String = ""
                     'To validate whether ConstCode exists or not
 
-                    BaseBrID = ""
+                    KeyValue = ""
                     tbl = "TBLCONTROL"
                     ctrl = "Address"
                     If dsInXml.Tables("TBLCONTROL").Rows(0).Item("Address") = "" Then
-                        values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
-                        ret = ObjTTdll.FNReadResource("V001", strlang, "MSG")
+                        caption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
+                        msgText = ObjTTdll.FNReadResource("V001", strlang, "MSG")
                         Dim outstr As String
-                        outstr = clsXMLMessage.FnAssgnMsgParam(values, ret)
+                        outstr = clsXMLMessage.FnAssgnMsgParam(caption, msgText)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", outstr, "")
                         ErrorCode(1) = strerrmsg
                         arrOutput(0) = "0"
 
                     End If
-                    BaseBrID = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                    KeyValue = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                     tbl = "CUS_tCusMst"
                     ctrl = "ConstCode"
-                    If BaseBrID <> "" Then
-                        ErrorCode = objdalcom.FuncIsValidConstitution(struniqueid, BaseBrID)
+                    If KeyValue <> "" Then
+                        ErrorCode = objdalcom.FuncIsValidConstitution(struniqueid, KeyValue)
                         If ErrorCode(0) = "0" Then
 
-                            values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
-                            ret = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            caption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
+                            msgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
                             Dim outstr As String
-                            outstr = clsXMLMessage.FnAssgnMsgParam(values, ret)
+                            outstr = clsXMLMessage.FnAssgnMsgParam(caption, msgText)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", outstr, "")
                             ErrorCode(1) = strerrmsg
                             arrOutput(0) = "0"
@@ -174,19 +174,19 @@ Namespace BL_CustInfo
                     If dsInXml.Tables("CUS_tCusMst").Rows(0).Item("CustomerType") = "Member" Then
                         tbl = ""
                         ctrl = ""
-                        values = ""
-                        ret = ""
-                        BaseBrID = ""
-                        BaseBrID = dsInXml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
+                        caption = ""
+                        msgText = ""
+                        KeyValue = ""
+                        KeyValue = dsInXml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
                         tbl = "CUS_tShrAcctMst"
                         ctrl = "Constituent"
-                        If BaseBrID <> "" Then
-                            ErrorCode = objdalcom.FuncIsValidConstituent(struniqueid, BaseBrID)
+                        If KeyValue <> "" Then
+                            ErrorCode = objdalcom.FuncIsValidConstituent(struniqueid, KeyValue)
                             If ErrorCode(0) = "0" Then
-                                values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
-                                ret = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                caption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
+                                msgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
                                 Dim outstr As String
-                                outstr = clsXMLMessage.FnAssgnMsgParam(values, ret)
+                                outstr = clsXMLMessage.FnAssgnMsgParam(caption, msgText)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", outstr, "")
                                 ErrorCode(1) = strerrmsg
                                 arrOutput(0) = "0"
@@ -195,21 +195,21 @@ Namespace BL_CustInfo
                         End If
                         tbl = ""
                         ctrl = ""
-                        values = ""
-                        ret = ""
-                        BaseBrID = ""
-                        BaseBrID = dsInXml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+                        caption = ""
+                        msgText = ""
+                        KeyValue = ""
+                        KeyValue = dsInXml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
                         tbl = "CUS_tShrAcctMst"
                         ctrl = "PrdID"
-                        If BaseBrID <> "" Then
+                        If KeyValue <> "" Then
                             ' Only a non-empty product id is sent for lookup. If slot 0 is "0",
                             ' V002 is raised against PrdID.
-                            ErrorCode = objDAL.FuncIsValidProduct(struniqueid, BaseBrID)
+                            ErrorCode = objDAL.FuncIsValidProduct(struniqueid, KeyValue)
                             If ErrorCode(0) = "0" Then
-                                values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
-                                ret = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                caption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
+                                msgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
                                 Dim outstr As String
-                                outstr = clsXMLMessage.FnAssgnMsgParam(values, ret)
+                                outstr = clsXMLMessage.FnAssgnMsgParam(caption, msgText)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", outstr, "")
                                 ErrorCode(1) = strerrmsg
                                 arrOutput(0) = "0"
@@ -224,20 +224,20 @@ Namespace BL_CustInfo
 
                     tbl = ""
                     ctrl = ""
-                    values = ""
-                    ret = ""
-                    BaseBrID = ""
-                    BaseBrID = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                    caption = ""
+                    msgText = ""
+                    KeyValue = ""
+                    KeyValue = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                     tbl = "CUS_tCusMst"
                     ctrl = "IntroducerID"
-                    If BaseBrID <> "" Then
-                        ErrorCode = objdalcom.FuncIsValidCusID(struniqueid, BaseBrID)
+                    If KeyValue <> "" Then
+                        ErrorCode = objdalcom.FuncIsValidCusID(struniqueid, KeyValue)
                         If ErrorCode(0) = "0" Then
 
-                            values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
-                            ret = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            caption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
+                            msgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
                             Dim outstr As String
-                            outstr = clsXMLMessage.FnAssgnMsgParam(values, ret)
+                            outstr = clsXMLMessage.FnAssgnMsgParam(caption, msgText)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", outstr, "")
                             ErrorCode(1) = strerrmsg
                             arrOutput(0) = "0"
@@ -249,7 +249,7 @@ Namespace BL_CustInfo
                     If mode = "NC" Or mode = "MC" Or mode = "GC" Then
 
                         Dim ds As New DataSet
-                        Dim dsgrd As New DataSet
+                        Dim dsIdProofErr As New DataSet
                         tbl = "CUS_tMemTypes"
                         ctrl = "IdShrtDescr"
                         ' The grid arrives as XML text inside a column. It is parsed and
@@ -266,13 +266,13 @@ Namespace BL_CustInfo
                             ' Slot 0 "1" means the DAL returned a list of failures as XML in slot
                             ' 1, one row per failure with ERRORNO, CTRL and VALUE.
                             If ErrorCode(0) = "1" Then
-                                dsgrd = ObjTTdll.FnXMLToDS(ErrorCode(1), "")
-                                For i As Integer = 0 To dsgrd.Tables(0).Rows.Count - 1
-                                    msg = objxml.FnGetMsg(dsgrd.Tables(0).Rows(i).Item("ERRORNO"), strlang, dsgrd.Tables(0).Rows(i).Item("CTRL"), tbl, _ScrXmlCaption)
+                                dsIdProofErr = ObjTTdll.FnXMLToDS(ErrorCode(1), "")
+                                For i As Integer = 0 To dsIdProofErr.Tables(0).Rows.Count - 1
+                                    msg = objxml.FnGetMsg(dsIdProofErr.Tables(0).Rows(i).Item("ERRORNO"), strlang, dsIdProofErr.Tables(0).Rows(i).Item("CTRL"), tbl, _ScrXmlCaption)
                                     ' The offending value is appended after the resolved message
                                     ' text.
-                                    msg = msg + " " + dsgrd.Tables(0).Rows(i).Item("VALUE")
-                                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsgrd.Tables(0).Rows(i).Item("ERRORNO"), "VALIDATION", msg, "")
+                                    msg = msg + " " + dsIdProofErr.Tables(0).Rows(i).Item("VALUE")
+                                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, dsIdProofErr.Tables(0).Rows(i).Item("ERRORNO"), "VALIDATION", msg, "")
                                 Next
                                 ' Forcing slot 0 to "0" marks the request as failed, the same way
                                 ' the single-field checks do.
@@ -286,12 +286,12 @@ Namespace BL_CustInfo
 
                         tbl = ""
                         ctrl = ""
-                        values = ""
-                        ret = ""
-                        ' DDN 0 means the customer has reached 18 years on the business date, and
+                        caption = ""
+                        msgText = ""
+                        ' Under18 = 0 means the customer has reached 18 years on the business date, and
                         ' 1 means not yet.
                         Dim CustDOB, BusDate As Date
-                        Dim DDN As Integer
+                        Dim Under18 As Integer
                         CustDOB = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("DOB")
                         BusDate = dsInXml.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
                         ' ConstCode is compared as the string "17". For this code V261 is raised
@@ -306,21 +306,21 @@ Namespace BL_CustInfo
                                 ' because of the Day - 1 branch, and the 8th does not.
                                 If DateDiff(DateInterval.Month, CustDOB, BusDate) = 216 Then
                                     If BusDate.Day >= CustDOB.Day Then
-                                        DDN = 0
+                                        Under18 = 0
                                     ElseIf BusDate.Day = CustDOB.Day - 1 Then
-                                        DDN = 0
+                                        Under18 = 0
                                     Else
-                                        DDN = 1
+                                        Under18 = 1
                                     End If
                                 Else
                                     ' More than 216 boundaries always means at least 18 full years
                                     ' have passed.
-                                    DDN = 0
+                                    Under18 = 0
                                 End If
                             Else
-                                DDN = 1
+                                Under18 = 1
                             End If
-                            If DDN = 0 Then
+                            If Under18 = 0 Then
                                 tbl = "CUS_tCusMst"
                                 ctrl = "DOB"
                                 ' V261 is added without a caption parameter, unlike the V0xx
@@ -331,11 +331,11 @@ Namespace BL_CustInfo
                             End If
                         Else
                             Dim retconst(2) As String
-                            Dim ConstType As String
-                            ConstType = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                            Dim ConstCode As String
+                            ConstCode = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                             ' Slot 1 of the result holds the constitution type name, which is
                             ' compared as the exact text "Individual".
-                            retconst = objDAL.FuncConstTypeValidation(struniqueid, ConstType)
+                            retconst = objDAL.FuncConstTypeValidation(struniqueid, ConstCode)
                             If retconst(1) = "Individual" Then
                                 ' Age in completed years at the business date: under 18, or 125 and over, fails.
                                 If CustDOB.AddYears(125) <= BusDate Or CustDOB.AddYears(18) > BusDate Then
@@ -350,22 +350,22 @@ Namespace BL_CustInfo
 
                         tbl = ""
                         ctrl = ""
-                        values = ""
-                        ret = ""
-                        BaseBrID = ""
-                        BaseBrID = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                        caption = ""
+                        msgText = ""
+                        KeyValue = ""
+                        KeyValue = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                         ' The introducer is validated against its own branch id, not the
                         ' customer's branch.
                         Dim IntroBrId As String = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
                         tbl = "CUS_tCusMst"
                         ctrl = "IntroducerID"
-                        If BaseBrID <> "" Then
-                            ErrorCode = objDAL.FuncIsValidIntroId(struniqueid, BaseBrID, IntroBrId)
+                        If KeyValue <> "" Then
+                            ErrorCode = objDAL.FuncIsValidIntroId(struniqueid, KeyValue, IntroBrId)
                             If ErrorCode(0) = "0" Then
-                                values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
-                                ret = ObjTTdll.FNReadResource("V048", strlang, "MSG")
+                                caption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
+                                msgText = ObjTTdll.FNReadResource("V048", strlang, "MSG")
                                 Dim outstr As String
-                                outstr = clsXMLMessage.FnAssgnMsgParam(values, ret)
+                                outstr = clsXMLMessage.FnAssgnMsgParam(caption, msgText)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", outstr, "")
                                 ErrorCode(1) = strerrmsg
                                 arrOutput(0) = "0"
@@ -377,22 +377,22 @@ Namespace BL_CustInfo
 
                     tbl = ""
                     ctrl = ""
-                    values = ""
-                    ret = ""
-                    BaseBrID = ""
+                    caption = ""
+                    msgText = ""
+                    KeyValue = ""
                     ' EmpId is validated only for WhetherStaff "TS" or "RS", and only when it is
                     ' non-empty.
                     If dsInXml.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "TS" Or dsInXml.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "RS" Then
-                        BaseBrID = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
-                        If BaseBrID <> "" Then
+                        KeyValue = dsInXml.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
+                        If KeyValue <> "" Then
                             tbl = "CUS_tCusMst"
                             ctrl = "EmpId"
-                            ErrorCode = objDAL.FuncIsValidEmpId(struniqueid, BaseBrID)
+                            ErrorCode = objDAL.FuncIsValidEmpId(struniqueid, KeyValue)
                             If ErrorCode(0) = "0" Then
-                                values = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
-                                ret = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                caption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, tbl, ctrl)
+                                msgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
                                 Dim outstr As String
-                                outstr = clsXMLMessage.FnAssgnMsgParam(values, ret)
+                                outstr = clsXMLMessage.FnAssgnMsgParam(caption, msgText)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", outstr, "")
                                 ErrorCode(1) = strerrmsg
                                 arrOutput(0) = "0"
@@ -400,8 +400,8 @@ Namespace BL_CustInfo
                             End If
                             tbl = ""
                             ctrl = ""
-                            values = ""
-                            ret = ""
+                            caption = ""
+                            msgText = ""
                         End If
                     End If
                 End If
