@@ -58,22 +58,22 @@ Namespace BL_CustInfo
         Public Function FnKeyvaldtn(ByVal struniqueid As String, ByVal strxml As String) As String()
             Try
                 Dim dsxml As DataSet
-                Dim strregstrvalue, strregendvalue, strregownercodevalue As String
-                Dim strkeyfldname, strkeymsg, stroper As String
-                Dim tarparam As Collection() = Nothing
+                Dim strKeyValue, strMsgText, strOprBrId As String
+                Dim strTblName, strCaption, strCtrlName As String
+                Dim colEntity As Collection() = Nothing
                 dsxml = New DataSet
                 Dim strresult(2) As String
                 Dim Arr(2) As String
                 ' Fills tarparam and dsxml from the request. Every table read below must have at
                 ' least a row 0, otherwise Rows(0) throws and the exception is rethrown to the
                 ' caller.
-                objxml.FuncGetXMLString(strxml, tarparam, dsxml, strerrmsg, _ScrXmlSchema)
-                strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evMnuId")
-                strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evUsrId")
-                strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evLogDt")
-                strCrtdDtTime = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evDateTime")
-                strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evUsrBrwLang")
-                mode = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evOprtnTag")
+                objxml.FuncGetXMLString(strxml, colEntity, dsxml, strerrmsg, _ScrXmlSchema)
+                strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evMnuId")
+                strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evUsrId")
+                strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evLogDt")
+                strCrtdDtTime = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evDateTime")
+                strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evUsrBrwLang")
+                mode = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evOprtnTag")
 
 
                 ' Branch validity is checked against the operating branch taken from
@@ -81,89 +81,89 @@ Namespace BL_CustInfo
                 If mode = "N" Or mode = "M" Or mode = "V" Then
 
 
-                    strregstrvalue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("BrID")
-                    strkeyfldname = "CUS_tCusMst"
-                    stroper = "BrId"
+                    strKeyValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("BrID")
+                    strTblName = "CUS_tCusMst"
+                    strCtrlName = "BrId"
 
 
-                    Dim objchk As New DAL_SAMCommon
+                    Dim objSAMCommon As New DAL_SAMCommon
                     Dim blnVal As Boolean
 
 
-                    strregownercodevalue = dsxml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
+                    strOprBrId = dsxml.Tables("TBLCONTROL").Rows(0).Item("OprBrId")
 
-                    blnVal = objchk.FnIsValidBrId(struniqueid, strregstrvalue, strregownercodevalue, strScreen)
+                    blnVal = objSAMCommon.FnIsValidBrId(struniqueid, strKeyValue, strOprBrId, strScreen)
 
                     If Not blnVal Then
 
                         ' The message is the field caption from ScrXmlCaption combined with the
                         ' resource text, so ScrXmlCaption must be set before calling.
-                        strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
-                        strregendvalue = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                        strCaption = FnReadCaption(_ScrXmlCaption, strTblName, strCtrlName)
+                        strMsgText = ObjTTdll.FNReadResource("V025", strlang, "MSG")
                         Dim StrXMLMessage As String
-                        StrXMLMessage = FnAssgnMsgParam(strkeymsg, strregendvalue)
+                        StrXMLMessage = FnAssgnMsgParam(strCaption, strMsgText)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", StrXMLMessage, "")
                         strresult(1) = strerrmsg
                         Arr(0) = "0"
                     End If
                     ' These working fields are cleared so the next check does not build its
                     ' message from stale values.
-                    strkeyfldname = ""
-                    stroper = ""
-                    strkeymsg = ""
-                    strregendvalue = ""
+                    strTblName = ""
+                    strCtrlName = ""
+                    strCaption = ""
+                    strMsgText = ""
                 End If
 
                 If mode = "M" Or mode = "V" Then
-                    Dim ObjCoceChk As Object
-                    ObjCoceChk = dsxml.Tables("CUS_tCusMst").Rows(0).Item("CusID")
+                    Dim objCusID As Object
+                    objCusID = dsxml.Tables("CUS_tCusMst").Rows(0).Item("CusID")
 
-                    strkeyfldname = "CUS_tCusMst"
-                    stroper = "CusID"
+                    strTblName = "CUS_tCusMst"
+                    strCtrlName = "CusID"
                     ' This replaces strresult with the DAL result. Element 0 of "0" means the
                     ' customer id check failed.
-                    strresult = objDAL.FunCusIDChk(struniqueid, CStr(ObjCoceChk))
+                    strresult = objDAL.FunCusIDChk(struniqueid, CStr(objCusID))
                     If strresult(0) = "0" Then
-                        strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
-                        strregendvalue = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                        strCaption = FnReadCaption(_ScrXmlCaption, strTblName, strCtrlName)
+                        strMsgText = ObjTTdll.FNReadResource("V025", strlang, "MSG")
                         Dim StrXMLMessage As String
-                        StrXMLMessage = FnAssgnMsgParam(strkeymsg, strregendvalue)
+                        StrXMLMessage = FnAssgnMsgParam(strCaption, strMsgText)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", StrXMLMessage, "")
                         strresult(1) = strerrmsg
                         Arr(0) = "0"
                     End If
                 End If
 
-                strregstrvalue = ""
+                strKeyValue = ""
 
                 ' This is the field-level validation path. It runs for any tag other than N, M or
                 ' V, including NC, MC and GC.
                 If mode <> "N" And mode <> "M" And mode <> "V" Then
 
-                    strregstrvalue = ""
-                    strkeyfldname = "TBLCONTROL"
-                    stroper = "Address"
+                    strKeyValue = ""
+                    strTblName = "TBLCONTROL"
+                    strCtrlName = "Address"
 
                     If dsxml.Tables("TBLCONTROL").Rows(0).Item("Address") = "" Then
-                        strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
-                        strregendvalue = ObjTTdll.FNReadResource("V001", strlang, "MSG")
+                        strCaption = FnReadCaption(_ScrXmlCaption, strTblName, strCtrlName)
+                        strMsgText = ObjTTdll.FNReadResource("V001", strlang, "MSG")
                         Dim StrXMLMessage As String
-                        StrXMLMessage = FnAssgnMsgParam(strkeymsg, strregendvalue)
+                        StrXMLMessage = FnAssgnMsgParam(strCaption, strMsgText)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", StrXMLMessage, "")
                         strresult(1) = strerrmsg
                         Arr(0) = "0"
                     End If
 
-                    strregstrvalue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
-                    strkeyfldname = "CUS_tCusMst"
-                    stroper = "ConstCode"
-                    If strregstrvalue <> "" Then
-                        strresult = objdalcom.FuncIsValidConstitution(struniqueid, strregstrvalue)
+                    strKeyValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                    strTblName = "CUS_tCusMst"
+                    strCtrlName = "ConstCode"
+                    If strKeyValue <> "" Then
+                        strresult = objdalcom.FuncIsValidConstitution(struniqueid, strKeyValue)
                         If strresult(0) = "0" Then
-                            strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
-                            strregendvalue = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            strCaption = FnReadCaption(_ScrXmlCaption, strTblName, strCtrlName)
+                            strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
                             Dim StrXMLMessage As String
-                            StrXMLMessage = FnAssgnMsgParam(strkeymsg, strregendvalue)
+                            StrXMLMessage = FnAssgnMsgParam(strCaption, strMsgText)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrXMLMessage, "")
                             strresult(1) = strerrmsg
                             Arr(0) = "0"
@@ -174,48 +174,48 @@ Namespace BL_CustInfo
                     ' "Member".
                     If dsxml.Tables("CUS_tCusMst").Rows(0).Item("CustomerType") = "Member" Then
 
-                        strkeyfldname = ""
-                        stroper = ""
-                        strkeymsg = ""
-                        strregstrvalue = ""
-                        strregendvalue = ""
+                        strTblName = ""
+                        strCtrlName = ""
+                        strCaption = ""
+                        strKeyValue = ""
+                        strMsgText = ""
 
-                        strregstrvalue = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
-                        strkeyfldname = "CUS_tShrAcctMst"
-                        stroper = "Constituent"
-                        If strregstrvalue <> "" Then
-                            strresult = objdalcom.FuncIsValidConstituent(struniqueid, strregstrvalue)
+                        strKeyValue = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
+                        strTblName = "CUS_tShrAcctMst"
+                        strCtrlName = "Constituent"
+                        If strKeyValue <> "" Then
+                            strresult = objdalcom.FuncIsValidConstituent(struniqueid, strKeyValue)
                             If strresult(0) = "0" Then
-                                strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
-                                strregendvalue = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                strCaption = FnReadCaption(_ScrXmlCaption, strTblName, strCtrlName)
+                                strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
                                 Dim StrXMLMessage As String
-                                StrXMLMessage = FnAssgnMsgParam(strkeymsg, strregendvalue)
+                                StrXMLMessage = FnAssgnMsgParam(strCaption, strMsgText)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrXMLMessage, "")
                                 strresult(1) = strerrmsg
                                 Arr(0) = "0"
                             End If
                         End If
 
-                        strkeyfldname = ""
-                        stroper = ""
-                        strkeymsg = ""
-                        strregstrvalue = ""
-                        strregendvalue = ""
+                        strTblName = ""
+                        strCtrlName = ""
+                        strCaption = ""
+                        strKeyValue = ""
+                        strMsgText = ""
 
-                        strregstrvalue = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
-                        strkeyfldname = "CUS_tShrAcctMst"
-                        stroper = "PrdID"
-                        If strregstrvalue <> "" Then
+                        strKeyValue = dsxml.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+                        strTblName = "CUS_tShrAcctMst"
+                        strCtrlName = "PrdID"
+                        If strKeyValue <> "" Then
 
                             ' A product id is looked up only when it is non-empty. An empty PrdID
                             ' raises no message.
-                            strresult = objDAL.FuncIsValidProduct(struniqueid, strregstrvalue)
+                            strresult = objDAL.FuncIsValidProduct(struniqueid, strKeyValue)
 
                             If strresult(0) = "0" Then
-                                strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
-                                strregendvalue = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                strCaption = FnReadCaption(_ScrXmlCaption, strTblName, strCtrlName)
+                                strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
                                 Dim StrXMLMessage As String
-                                StrXMLMessage = FnAssgnMsgParam(strkeymsg, strregendvalue)
+                                StrXMLMessage = FnAssgnMsgParam(strCaption, strMsgText)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrXMLMessage, "")
                                 strresult(1) = strerrmsg
                                 Arr(0) = "0"
@@ -225,22 +225,22 @@ Namespace BL_CustInfo
 
                     End If
 
-                    strkeyfldname = ""
-                    stroper = ""
-                    strkeymsg = ""
-                    strregstrvalue = ""
-                    strregendvalue = ""
+                    strTblName = ""
+                    strCtrlName = ""
+                    strCaption = ""
+                    strKeyValue = ""
+                    strMsgText = ""
 
-                    strregstrvalue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
-                    strkeyfldname = "CUS_tCusMst"
-                    stroper = "IntroducerID"
-                    If strregstrvalue <> "" Then
-                        strresult = objdalcom.FuncIsValidCusID(struniqueid, strregstrvalue)
+                    strKeyValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                    strTblName = "CUS_tCusMst"
+                    strCtrlName = "IntroducerID"
+                    If strKeyValue <> "" Then
+                        strresult = objdalcom.FuncIsValidCusID(struniqueid, strKeyValue)
                         If strresult(0) = "0" Then
-                            strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
-                            strregendvalue = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            strCaption = FnReadCaption(_ScrXmlCaption, strTblName, strCtrlName)
+                            strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
                             Dim StrXMLMessage As String
-                            StrXMLMessage = FnAssgnMsgParam(strkeymsg, strregendvalue)
+                            StrXMLMessage = FnAssgnMsgParam(strCaption, strMsgText)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrXMLMessage, "")
                             strresult(1) = strerrmsg
                             Arr(0) = "0"
@@ -251,45 +251,45 @@ Namespace BL_CustInfo
                     ' for these three tags.
                     If mode = "NC" Or mode = "MC" Or mode = "GC" Then
 
-                        Dim dsvalidinfo, dsvalidinfo1 As DataSet
-                        Dim strxmlvalidinfo As String
+                        Dim dsIdProof, dsIdProofErr As DataSet
+                        Dim strIdProofXml As String
 
-                        dsvalidinfo = New DataSet
-                        dsvalidinfo1 = New DataSet
-
-
-                        strkeyfldname = "CUS_tMemTypes"
-                        stroper = "IdShrtDescr"
+                        dsIdProof = New DataSet
+                        dsIdProofErr = New DataSet
 
 
-                        strxmlvalidinfo = dsxml.Tables("CUS_tMemTypes").Rows(0).Item("Description_GrdXml")
+                        strTblName = "CUS_tMemTypes"
+                        strCtrlName = "IdShrtDescr"
 
-                        dsvalidinfo = ObjTTdll.FnXMLToDS(strxmlvalidinfo, "")
+
+                        strIdProofXml = dsxml.Tables("CUS_tMemTypes").Rows(0).Item("Description_GrdXml")
+
+                        dsIdProof = ObjTTdll.FnXMLToDS(strIdProofXml, "")
                         ' The grid XML is re-serialised, and its escaped markup is turned back
                         ' into real tags. Single-level entities are replaced first, then
                         ' double-encoded quote, less-than and greater-than. The last replacement
                         ' also drops a CR LF that follows an encoded ">", so
                         ' "&amp;gt;&amp;#xD;&amp;#xA;" becomes ">".
-                        strxmlvalidinfo = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsvalidinfo), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                        strIdProofXml = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIdProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
-                        If Not strxmlvalidinfo = "" Then
+                        If Not strIdProofXml = "" Then
 
-                            strresult = objDAL.FN_FuncIsValidIDProof(struniqueid, strxmlvalidinfo)
+                            strresult = objDAL.FN_FuncIsValidIDProof(struniqueid, strIdProofXml)
 
                             ' "1" here means the DAL returned error rows. Each row supplies
                             ' ERRORNO, CTRL and VALUE, and each becomes one message with VALUE
                             ' appended after a space.
                             If strresult(0) = "1" Then
 
-                                dsvalidinfo1 = ObjTTdll.FnXMLToDS(strresult(1), "")
+                                dsIdProofErr = ObjTTdll.FnXMLToDS(strresult(1), "")
 
-                                For i As Integer = 0 To dsvalidinfo1.Tables(0).Rows.Count - 1
+                                For i As Integer = 0 To dsIdProofErr.Tables(0).Rows.Count - 1
 
                                     Dim StrXMLMessage As String
-                                    StrXMLMessage = objxml.FnGetMsg(CStr(dsvalidinfo1.Tables(0).Rows(i).Item("ERRORNO")), strlang, CStr(dsvalidinfo1.Tables(0).Rows(i).Item("CTRL")), strkeyfldname, _ScrXmlCaption)
+                                    StrXMLMessage = objxml.FnGetMsg(CStr(dsIdProofErr.Tables(0).Rows(i).Item("ERRORNO")), strlang, CStr(dsIdProofErr.Tables(0).Rows(i).Item("CTRL")), strTblName, _ScrXmlCaption)
 
-                                    StrXMLMessage = StrXMLMessage + " " + dsvalidinfo1.Tables(0).Rows(i).Item("VALUE")
-                                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, CStr(dsvalidinfo1.Tables(0).Rows(i).Item("ERRORNO")), "VALIDATION", StrXMLMessage, "")
+                                    StrXMLMessage = StrXMLMessage + " " + dsIdProofErr.Tables(0).Rows(i).Item("VALUE")
+                                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, CStr(dsIdProofErr.Tables(0).Rows(i).Item("ERRORNO")), "VALIDATION", StrXMLMessage, "")
                                 Next
 
                                 ' After the messages are added, status "1" is turned into "0" so
@@ -303,21 +303,21 @@ Namespace BL_CustInfo
                             End If
 
                         End If
-                        strkeyfldname = ""
-                        stroper = ""
-                        strkeymsg = ""
-                        strregstrvalue = ""
-                        strregendvalue = ""
+                        strTblName = ""
+                        strCtrlName = ""
+                        strCaption = ""
+                        strKeyValue = ""
+                        strMsgText = ""
 
 
-                        Dim ObjValueFile As Date
-                        Dim ObjValueCurDate As Date
-                        Dim BlnVal1 As Integer
+                        Dim dtDOB As Date
+                        Dim dtBusnsDate As Date
+                        Dim intUnder18 As Integer
 
                         ' Both values are converted to Date. A DBNull or unparseable DOB or
                         ' BusnsDate throws here.
-                        ObjValueFile = dsxml.Tables("CUS_tCusMst").Rows(0).Item("DOB")
-                        ObjValueCurDate = dsxml.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
+                        dtDOB = dsxml.Tables("CUS_tCusMst").Rows(0).Item("DOB")
+                        dtBusnsDate = dsxml.Tables("TBLCONTROL").Rows(0).Item("BusnsDate")
 
 
                         If dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode") = "17" Then
@@ -326,34 +326,34 @@ Namespace BL_CustInfo
                             ' reached 216 months (18 years). DateDiff by month counts month
                             ' boundaries only, so the day is compared separately when the
                             ' difference is exactly 216.
-                            If DateDiff(DateInterval.Month, ObjValueFile, ObjValueCurDate) >= 216 Then
+                            If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate) >= 216 Then
 
-                                If DateDiff(DateInterval.Month, ObjValueFile, ObjValueCurDate) = 216 Then
+                                If DateDiff(DateInterval.Month, dtDOB, dtBusnsDate) = 216 Then
 
 
                                     ' With a month difference of exactly 216 and a birth day of
                                     ' 15, business day 14 or later fails and day 13 passes. The
                                     ' day before the birth day already counts as reaching the
                                     ' limit.
-                                    If ObjValueCurDate.Day >= ObjValueFile.Day Then
-                                        BlnVal1 = 0
-                                    ElseIf ObjValueCurDate.Day = ((ObjValueFile.Day) - 1) Then
-                                        BlnVal1 = 0
+                                    If dtBusnsDate.Day >= dtDOB.Day Then
+                                        intUnder18 = 0
+                                    ElseIf dtBusnsDate.Day = ((dtDOB.Day) - 1) Then
+                                        intUnder18 = 0
                                     Else
-                                        BlnVal1 = 1
+                                        intUnder18 = 1
                                     End If
                                 Else
-                                    BlnVal1 = 0
+                                    intUnder18 = 0
                                 End If
                             Else
-                                BlnVal1 = 1
+                                intUnder18 = 1
                             End If
 
 
-                            If BlnVal1 = 0 Then
+                            If intUnder18 = 0 Then
 
-                                strkeyfldname = "CUS_tCusMst"
-                                stroper = "DOB"
+                                strTblName = "CUS_tCusMst"
+                                strCtrlName = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
                                 strresult(1) = strerrmsg
                                 Arr(0) = "0"
@@ -361,20 +361,20 @@ Namespace BL_CustInfo
                         Else
 
                             Dim strtypearray(2) As String
-                            Dim strconttype As String
+                            Dim strConstCode As String
 
-                            strconttype = dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                            strConstCode = dsxml.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
 
                             ' Element 1 of the result is compared against "Individual". Other
                             ' constitutions, apart from "17", get no age check.
-                            strtypearray = objDAL.FuncConstTypeValidation(struniqueid, strconttype)
+                            strtypearray = objDAL.FuncConstTypeValidation(struniqueid, strConstCode)
 
                             If strtypearray(1) = "Individual" Then
 
                                 ' Age in completed years at the business date: under 18, or 125 and over, fails.
-                                If ObjValueFile.AddYears(125) <= ObjValueCurDate Or ObjValueFile.AddYears(18) > ObjValueCurDate Then
-                                    strkeyfldname = "CUS_tCusMst"
-                                    stroper = "DOB"
+                                If dtDOB.AddYears(125) <= dtBusnsDate Or dtDOB.AddYears(18) > dtBusnsDate Then
+                                    strTblName = "CUS_tCusMst"
+                                    strCtrlName = "DOB"
                                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"), "")
                                     strresult(1) = strerrmsg
                                     Arr(0) = "0"
@@ -384,28 +384,28 @@ Namespace BL_CustInfo
 
                         End If
 
-                        strkeyfldname = ""
-                        stroper = ""
-                        strkeymsg = ""
-                        strregstrvalue = ""
-                        strregendvalue = ""
+                        strTblName = ""
+                        strCtrlName = ""
+                        strCaption = ""
+                        strKeyValue = ""
+                        strMsgText = ""
 
-                        Dim strbrcode As String
+                        Dim strIntroBrId As String
 
-                        strregstrvalue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
-                        strbrcode = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
+                        strKeyValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                        strIntroBrId = dsxml.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
 
-                        strkeyfldname = "CUS_tCusMst"
-                        stroper = "IntroducerID"
-                        If strregstrvalue <> "" Then
+                        strTblName = "CUS_tCusMst"
+                        strCtrlName = "IntroducerID"
+                        If strKeyValue <> "" Then
                             ' The introducer is validated together with the introducer's branch,
                             ' IntroBrID. An empty IntroducerID skips the check.
-                            strresult = objDAL.FuncIsValidIntroId(struniqueid, strregstrvalue, strbrcode)
+                            strresult = objDAL.FuncIsValidIntroId(struniqueid, strKeyValue, strIntroBrId)
                             If strresult(0) = "0" Then
-                                strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
-                                strregendvalue = ObjTTdll.FNReadResource("V048", strlang, "MSG")
+                                strCaption = FnReadCaption(_ScrXmlCaption, strTblName, strCtrlName)
+                                strMsgText = ObjTTdll.FNReadResource("V048", strlang, "MSG")
                                 Dim StrXMLMessage As String
-                                StrXMLMessage = FnAssgnMsgParam(strkeymsg, strregendvalue)
+                                StrXMLMessage = FnAssgnMsgParam(strCaption, strMsgText)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", StrXMLMessage, "")
                                 strresult(1) = strerrmsg
                                 Arr(0) = "0"
@@ -413,33 +413,33 @@ Namespace BL_CustInfo
                         End If
                     End If
 
-                    strkeyfldname = ""
-                    stroper = ""
-                    strkeymsg = ""
-                    strregstrvalue = ""
-                    strregendvalue = ""
+                    strTblName = ""
+                    strCtrlName = ""
+                    strCaption = ""
+                    strKeyValue = ""
+                    strMsgText = ""
 
                     ' An employee id is required to be valid only for staff types TS and RS, and
                     ' only when it is non-empty.
                     If dsxml.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "TS" Or dsxml.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "RS" Then
-                        strregstrvalue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
-                        If strregstrvalue <> "" Then
-                            strkeyfldname = "CUS_tCusMst"
-                            stroper = "EmpId"
-                            strresult = objDAL.FuncIsValidEmpId(struniqueid, strregstrvalue)
+                        strKeyValue = dsxml.Tables("CUS_tCusMst").Rows(0).Item("EmpId")
+                        If strKeyValue <> "" Then
+                            strTblName = "CUS_tCusMst"
+                            strCtrlName = "EmpId"
+                            strresult = objDAL.FuncIsValidEmpId(struniqueid, strKeyValue)
                             If strresult(0) = "0" Then
-                                strkeymsg = FnReadCaption(_ScrXmlCaption, strkeyfldname, stroper)
-                                strregendvalue = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                strCaption = FnReadCaption(_ScrXmlCaption, strTblName, strCtrlName)
+                                strMsgText = ObjTTdll.FNReadResource("V002", strlang, "MSG")
                                 Dim StrXMLMessage As String
-                                StrXMLMessage = FnAssgnMsgParam(strkeymsg, strregendvalue)
+                                StrXMLMessage = FnAssgnMsgParam(strCaption, strMsgText)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrXMLMessage, "")
                                 strresult(1) = strerrmsg
                                 Arr(0) = "0"
                             End If
-                            strkeyfldname = ""
-                            stroper = ""
-                            strkeymsg = ""
-                            strregendvalue = ""
+                            strTblName = ""
+                            strCtrlName = ""
+                            strCaption = ""
+                            strMsgText = ""
                         End If
                     End If
                 End If
@@ -451,7 +451,7 @@ Namespace BL_CustInfo
                 Else
                     Arr(0) = "-1"
                 End If
-                Arr(1) = objxml.FuncSetXMLString(tarparam, dsxml, strerrmsg)
+                Arr(1) = objxml.FuncSetXMLString(colEntity, dsxml, strerrmsg)
                 Return Arr
             Catch
                 Throw
@@ -467,16 +467,16 @@ Namespace BL_CustInfo
             Try
                 Dim dsxml As DataSet
                 Dim strBrID, strCusId As String
-                Dim tarparam As Collection() = Nothing
+                Dim colEntity As Collection() = Nothing
                 dsxml = New DataSet
                 Dim strresult(2), Arr(2) As String
-                objxml.FuncGetXMLString(strxml, tarparam, dsxml, strerrmsg, _ScrXmlSchema)
-                strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evMnuId")
-                strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evUsrId")
-                strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evLogDt")
-                strCrtdDtTime = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evDateTime")
-                strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evUsrBrwLang")
-                mode = objTHEMEPROCBSGEN.FnRtnEntColValue(tarparam, "evOprtnTag")
+                objxml.FuncGetXMLString(strxml, colEntity, dsxml, strerrmsg, _ScrXmlSchema)
+                strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evMnuId")
+                strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evUsrId")
+                strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evLogDt")
+                strCrtdDtTime = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evDateTime")
+                strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evUsrBrwLang")
+                mode = objTHEMEPROCBSGEN.FnRtnEntColValue(colEntity, "evOprtnTag")
                 strBrID = dsxml.Tables("CUS_tCusMst").Rows(0).Item("BrID")
                 strCusId = dsxml.Tables("Cus_tCusMst").Rows(0).Item("CusId")
                 strresult = objDAL.Fn_schkExists(strUniqueid, strBrID, strCusId)
@@ -484,7 +484,7 @@ Namespace BL_CustInfo
                     strresult(0) = "0"
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "PROCESS", ObjTTdll.FNReadResource("V017", strlang, "MSG"), "")
                     strresult(1) = strerrmsg
-                    strresult(1) = objxml.FuncSetXMLString(tarparam, dsxml, strerrmsg)
+                    strresult(1) = objxml.FuncSetXMLString(colEntity, dsxml, strerrmsg)
                 End If
 
                 If strresult(0) = "0" Then
@@ -494,7 +494,7 @@ Namespace BL_CustInfo
                 End If
                 ' Arr(1) is always rebuilt from the request and strerrmsg, so element 1 set above
                 ' is not what the caller receives.
-                Arr(1) = objxml.FuncSetXMLString(tarparam, dsxml, strerrmsg)
+                Arr(1) = objxml.FuncSetXMLString(colEntity, dsxml, strerrmsg)
                 Return Arr
             Catch
                 Throw
@@ -510,46 +510,46 @@ Namespace BL_CustInfo
             Try
                 Dim dsxml As DataSet
                 Dim strChkSum As String
-                Dim tarparam As Collection() = Nothing
+                Dim colEntity As Collection() = Nothing
                 dsxml = New DataSet
                 Dim dsSum As New DataSet
-                Dim sarry(2), Arr(2) As String
-                objxml.FuncGetXMLString(strxml, tarparam, dsxml, strerrmsg, _ScrXmlSchema)
+                Dim strresult(2), Arr(2) As String
+                objxml.FuncGetXMLString(strxml, colEntity, dsxml, strerrmsg, _ScrXmlSchema)
 
                 strChkSum = dsxml.Tables("CUS_tCusMst").Rows(0).Item("CheckSum")
-                sarry = objDAL.FuncCUS_sSelCheckSum(strUniqueid, strChkSum, cusid)
+                strresult = objDAL.FuncCUS_sSelCheckSum(strUniqueid, strChkSum, cusid)
                 ' An empty result from the checksum lookup counts as no duplicate.
-                If Not sarry(1) = "" Then
-                    dsSum = ObjTTdll.FnXMLToDS(sarry(1), "")
+                If Not strresult(1) = "" Then
+                    dsSum = ObjTTdll.FnXMLToDS(strresult(1), "")
                     If AllowOverride = False Then
                         If dsSum.Tables.Count > 0 Then
                             If dsSum.Tables(0).Rows.Count > 0 Then
-                                sarry(0) = "0"
+                                strresult(0) = "0"
                                 ' This message is read in "en-US" rather than the user's language,
                                 ' and it is filed under BREXCEPTIONS, not VALIDATION.
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V091", "BREXCEPTIONS", ObjTTdll.FNReadResource("V091", "en-US", "MSG"), "")
-                                sarry(1) = strerrmsg
-                                sarry(1) = objxml.FuncSetXMLString(tarparam, dsxml, strerrmsg)
+                                strresult(1) = strerrmsg
+                                strresult(1) = objxml.FuncSetXMLString(colEntity, dsxml, strerrmsg)
                             Else
-                                sarry(0) = "-1"
+                                strresult(0) = "-1"
                             End If
                         Else
-                            sarry(0) = "-1"
+                            strresult(0) = "-1"
                         End If
 
                     Else
                         If AllowOverride = True Then
                             ' With override allowed the DAL array goes back unchanged. Element 1
                             ' is then the raw duplicate-rows XML, not a message.
-                            Return sarry
+                            Return strresult
                         Else
-                            sarry(0) = "-1"
+                            strresult(0) = "-1"
                         End If
                     End If
                 Else
-                    sarry(0) = "-1"
+                    strresult(0) = "-1"
                 End If
-                Return sarry
+                Return strresult
             Catch
                 Throw
             End Try
