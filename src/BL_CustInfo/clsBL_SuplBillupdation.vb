@@ -72,21 +72,21 @@ Namespace BL_CustInfo
                 mode = objTHEMEPROCBSGEN.FnRtnEntColValue(Entity, "evOprtnTag")
 
                 'VALIDATING BRANCH
-                Dim BrchID, TbName, ColName, MsgParam, errNo As String
+                Dim BrchID, TbName, ColName, MsgParam, MsgText As String
                 ' The branch check runs only for modes "N", "M" and "V". The customer's BrID is
                 ' checked against the operating branch held in TBLCONTROL.
                 If mode = "N" Or mode = "M" Or mode = "V" Then
                     BrchID = ds.Tables("CUS_tCusMst").Rows(0)("BrID")
                     TbName = "CUS_tCusMst"
                     ColName = "BrId"
-                    Dim objCustInfo As New DAL_SAMCommon
+                    Dim objSAMCommon As New DAL_SAMCommon
                     Dim blnValid As Boolean
-                    Dim BrID As String = ds.Tables("TBLCONTROL").Rows(0)("OprBrId")
-                    blnValid = objCustInfo.FnIsValidBrId(struniqueid, BrchID, BrID, strScreen)
+                    Dim OprBrId As String = ds.Tables("TBLCONTROL").Rows(0)("OprBrId")
+                    blnValid = objSAMCommon.FnIsValidBrId(struniqueid, BrchID, OprBrId, strScreen)
                     If blnValid = False Then
                         MsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName, ColName)
-                        errNo = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                        Dim ErrMsg As String = clsXMLMessage.FnAssgnMsgParam(MsgParam, errNo)
+                        MsgText = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                        Dim ErrMsg As String = clsXMLMessage.FnAssgnMsgParam(MsgParam, MsgText)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", ErrMsg)
                         ArrValidate(1) = strerrmsg
                         Arr(0) = "0"
@@ -95,7 +95,7 @@ Namespace BL_CustInfo
                     TbName = ""
                     ColName = ""
                     MsgParam = ""
-                    errNo = ""
+                    MsgText = ""
                 End If
 
                 ' The customer ID is checked only for modes "M" and "V". A "0" in the first slot
@@ -108,8 +108,8 @@ Namespace BL_CustInfo
                     ArrValidate = objDAL.FunCusIDChk(struniqueid, CusID)
                     If ArrValidate(0) = "0" Then
                         MsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName, ColName)
-                        errNo = ObjTTdll.FNReadResource("V025", strlang, "MSG")
-                        Dim ErrMsg As String = clsXMLMessage.FnAssgnMsgParam(MsgParam, errNo)
+                        MsgText = ObjTTdll.FNReadResource("V025", strlang, "MSG")
+                        Dim ErrMsg As String = clsXMLMessage.FnAssgnMsgParam(MsgParam, MsgText)
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", ErrMsg)
                         ArrValidate(1) = strerrmsg
                         Arr(0) = "0"
@@ -118,34 +118,34 @@ Namespace BL_CustInfo
                 BrchID = ""
 
                 ''Validating common fields Start
-                Dim BRId1 As String
+                Dim KeyValue As String
                 ' The common-field checks run only for modes outside "N", "M" and "V". The
                 ' ID-proof and age checks further down narrow this to "NC", "MC" and "GC".
                 If ((mode <> "N") And (mode <> "M") And (mode <> "V")) Then
-                    BRId1 = ""
-                    Dim TbName1, ColName1, MsgParam1, errNo1 As String
+                    KeyValue = ""
+                    Dim TbName1, ColName1, MsgParam1, MsgText1 As String
                     TbName1 = "TBLCONTROL"
                     ColName1 = "Address"
                     ' An empty address is reported as V001. The TBLCONTROL row must exist, or
                     ' Rows(0) throws.
                     If ds.Tables("TBLCONTROL").Rows(0).Item("Address") = "" Then
                         MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
-                        errNo1 = ObjTTdll.FNReadResource("V001", strlang, "MSG")
-                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(MsgParam1, errNo1))
+                        MsgText1 = ObjTTdll.FNReadResource("V001", strlang, "MSG")
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V001", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(MsgParam1, MsgText1))
                         ArrValidate(1) = strerrmsg
                         Arr(0) = "0"
                     End If
 
-                    BRId1 = ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
+                    KeyValue = ds.Tables("CUS_tCusMst").Rows(0).Item("ConstCode")
                     TbName1 = "CUS_tCusMst"
                     ColName1 = "ConstCode"
 
-                    If BRId1 <> "" Then
-                        ArrValidate = objdalcom.FuncIsValidConstitution(struniqueid, BRId1)
+                    If KeyValue <> "" Then
+                        ArrValidate = objdalcom.FuncIsValidConstitution(struniqueid, KeyValue)
                         If ArrValidate(0) = "0" Then
                             MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
-                            errNo1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            Dim ErrMsg1 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, errNo1)
+                            MsgText1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            Dim ErrMsg1 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, MsgText1)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", ErrMsg1)
                             ArrValidate(1) = strerrmsg
                             Arr(0) = "0"
@@ -159,19 +159,19 @@ Namespace BL_CustInfo
                         TbName1 = ""
                         ColName1 = ""
                         MsgParam1 = ""
-                        errNo1 = ""
-                        BRId1 = ""
+                        MsgText1 = ""
+                        KeyValue = ""
 
-                        BRId1 = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
+                        KeyValue = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("Constituent")
                         TbName1 = "CUS_tShrAcctMst"
                         ColName1 = "Constituent"
 
-                        If BRId1 <> "" Then
-                            ArrValidate = objdalcom.FuncIsValidConstituent(struniqueid, BRId1)
+                        If KeyValue <> "" Then
+                            ArrValidate = objdalcom.FuncIsValidConstituent(struniqueid, KeyValue)
                             If ArrValidate(0) = "0" Then
                                 MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
-                                errNo1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                                Dim ErrMsg2 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, errNo1)
+                                MsgText1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                Dim ErrMsg2 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, MsgText1)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", ErrMsg2)
                                 ArrValidate(1) = strerrmsg
                                 Arr(0) = "0"
@@ -180,18 +180,18 @@ Namespace BL_CustInfo
                         TbName1 = ""
                         ColName1 = ""
                         MsgParam1 = ""
-                        errNo1 = ""
-                        BRId1 = ""
-                        BRId1 = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
+                        MsgText1 = ""
+                        KeyValue = ""
+                        KeyValue = ds.Tables("CUS_tShrAcctMst").Rows(0).Item("PrdID")
                         TbName1 = "CUS_tShrAcctMst"
                         ColName1 = "PrdID"
 
-                        If BRId1 <> "" Then
-                            ArrValidate = objDAL.FuncIsValidProduct(struniqueid, BRId1)
+                        If KeyValue <> "" Then
+                            ArrValidate = objDAL.FuncIsValidProduct(struniqueid, KeyValue)
                             If ArrValidate(0) = "0" Then
                                 MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
-                                errNo1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                                Dim ErrMsg2 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, errNo1)
+                                MsgText1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                Dim ErrMsg2 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, MsgText1)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", ErrMsg2)
                                 ArrValidate(1) = strerrmsg
                                 Arr(0) = "0"
@@ -203,19 +203,19 @@ Namespace BL_CustInfo
                     TbName1 = ""
                     ColName1 = ""
                     MsgParam1 = ""
-                    errNo1 = ""
-                    BRId1 = ""
-                    BRId1 = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                    MsgText1 = ""
+                    KeyValue = ""
+                    KeyValue = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                     TbName1 = "CUS_tCusMst"
                     ColName1 = "IntroducerID"
 
-                    If BRId1 <> "" Then
+                    If KeyValue <> "" Then
 
-                        ArrValidate = objdalcom.FuncIsValidCusID(struniqueid, BRId1)
+                        ArrValidate = objdalcom.FuncIsValidCusID(struniqueid, KeyValue)
                         If ArrValidate(0) = "0" Then
                             MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
-                            errNo1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                            Dim ErrMsg2 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, errNo1)
+                            MsgText1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                            Dim ErrMsg2 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, MsgText1)
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", ErrMsg2)
                             ArrValidate(1) = strerrmsg
                             Arr(0) = "0"
@@ -225,7 +225,7 @@ Namespace BL_CustInfo
 
                     Dim DOB As Date
                     Dim BusinessDate As Date
-                    Dim intA As Integer
+                    Dim intUnder18 As Integer
                     If mode = "NC" Or mode = "MC" Or mode = "GC" Then
                         Dim dsIdProof As New DataSet
                         Dim dsError As New DataSet
@@ -265,8 +265,8 @@ Namespace BL_CustInfo
                         TbName1 = ""
                         ColName1 = ""
                         MsgParam1 = ""
-                        errNo1 = ""
-                        BRId1 = ""
+                        MsgText1 = ""
+                        KeyValue = ""
                         ' Age is measured against the business date in TBLCONTROL, not the system
                         ' clock. A DOB or BusnsDate that cannot convert to Date throws.
                         DOB = ds.Tables("CUS_tCusMst").Rows(0).Item("DOB")
@@ -279,24 +279,24 @@ Namespace BL_CustInfo
                                 If DateDiff(DateInterval.Month, DOB, BusinessDate) = 216 Then
                                     ' When the business date's day is one less than the birth day,
                                     ' the limit still counts as reached. For example, born on the
-                                    ' 10th and checked on the 9th of the 216th month gives intA =
+                                    ' 10th and checked on the 9th of the 216th month gives intUnder18 =
                                     ' 0 and an error.
                                     If BusinessDate.Day >= DOB.Day Then
-                                        intA = 0
+                                        intUnder18 = 0
                                     ElseIf BusinessDate.Day = DOB.Day - 1 Then
-                                        intA = 0
+                                        intUnder18 = 0
                                     Else
-                                        intA = 1
+                                        intUnder18 = 1
                                     End If
                                 Else
-                                    intA = 0
+                                    intUnder18 = 0
                                 End If
 
                             Else
-                                intA = 1
+                                intUnder18 = 1
                             End If
 
-                            If intA = 0 Then
+                            If intUnder18 = 0 Then
                                 TbName1 = "CUS_tCusMst"
                                 ColName1 = "DOB"
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V261", "VALIDATION", ObjTTdll.FNReadResource("V261", strlang, "MSG"))
@@ -323,20 +323,20 @@ Namespace BL_CustInfo
                         TbName1 = ""
                         ColName1 = ""
                         MsgParam1 = ""
-                        errNo1 = ""
-                        BRId1 = ""
-                        BRId1 = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
+                        MsgText1 = ""
+                        KeyValue = ""
+                        KeyValue = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroducerID")
                         ' The introducer is validated together with the introducer's branch.
                         ' Failure is reported as V048, not V002.
                         Dim IntroBrID As String = ds.Tables("CUS_tCusMst").Rows(0).Item("IntroBrID")
                         TbName1 = "CUS_tCusMst"
                         ColName1 = "IntroducerID"
-                        If BRId1 <> "" Then
-                            ArrValidate = objDAL.FuncIsValidIntroId(struniqueid, BRId1, IntroBrID)
+                        If KeyValue <> "" Then
+                            ArrValidate = objDAL.FuncIsValidIntroId(struniqueid, KeyValue, IntroBrID)
                             If ArrValidate(0) = "0" Then
                                 MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
-                                errNo1 = ObjTTdll.FNReadResource("V048", strlang, "MSG")
-                                Dim ErrMsg2 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, errNo1)
+                                MsgText1 = ObjTTdll.FNReadResource("V048", strlang, "MSG")
+                                Dim ErrMsg2 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, MsgText1)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V048", "VALIDATION", ErrMsg2)
                                 ArrValidate(1) = strerrmsg
                                 Arr(0) = "0"
@@ -347,20 +347,20 @@ Namespace BL_CustInfo
                     TbName1 = ""
                     ColName1 = ""
                     MsgParam1 = ""
-                    errNo1 = ""
-                    BRId1 = ""
+                    MsgText1 = ""
+                    KeyValue = ""
                     ' An employee ID is checked only when WhetherStaff is "TS" or "RS", and only
                     ' if one was entered.
                     If ds.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "TS" Or ds.Tables("CUS_tCusMst").Rows(0).Item("WhetherStaff") = "RS" Then
-                        BRId1 = ds.Tables("CUS_tCusMst").Rows(0)("EmpId")
-                        If BRId1 <> "" Then
+                        KeyValue = ds.Tables("CUS_tCusMst").Rows(0)("EmpId")
+                        If KeyValue <> "" Then
                             TbName1 = "CUS_tCusMst"
                             ColName1 = "EmpId"
-                            ArrValidate = objDAL.FuncIsValidEmpId(struniqueid, BRId1)
+                            ArrValidate = objDAL.FuncIsValidEmpId(struniqueid, KeyValue)
                             If ArrValidate(0) = "0" Then
                                 MsgParam1 = clsXMLMessage.FnReadCaption(_ScrXmlCaption, TbName1, ColName1)
-                                errNo1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
-                                Dim ErrMsg2 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, errNo1)
+                                MsgText1 = ObjTTdll.FNReadResource("V002", strlang, "MSG")
+                                Dim ErrMsg2 As String = clsXMLMessage.FnAssgnMsgParam(MsgParam1, MsgText1)
                                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", ErrMsg2)
                                 ArrValidate(1) = strerrmsg
                                 Arr(0) = "0"
@@ -368,7 +368,7 @@ Namespace BL_CustInfo
                             TbName1 = ""
                             ColName1 = ""
                             MsgParam1 = ""
-                            errNo1 = ""
+                            MsgText1 = ""
                         End If
                     End If
 
@@ -448,7 +448,7 @@ Namespace BL_CustInfo
             Try
                 Dim Entity() As Collection = Nothing
                 Dim ds As New DataSet()
-                Dim ChkSumforDSs As New DataSet
+                Dim dsChkSum As New DataSet
                 Dim ArrValidate(2) As String
                 Dim ArrRes(2) As String
                 Dim strChkSumValue As String
@@ -460,12 +460,12 @@ Namespace BL_CustInfo
                 ArrValidate = objDAL.FuncCUS_sSelCheckSum(strUniqueid, strChkSumValue, cusid)
                 ' An empty slot 1 means no matches, and the result is "-1".
                 If ArrValidate(1) <> "" Then
-                    ChkSumforDSs = ObjTTdll.FnXMLToDS(ArrValidate(1))
+                    dsChkSum = ObjTTdll.FnXMLToDS(ArrValidate(1))
                     ' Matching rows without override give "0" and V091 under BREXCEPTIONS. A
                     ' result with no tables or no rows gives "-1".
                     If AllowOverride = False Then
-                        If ChkSumforDSs.Tables.Count > 0 Then
-                            If ChkSumforDSs.Tables(0).Rows.Count > 0 Then
+                        If dsChkSum.Tables.Count > 0 Then
+                            If dsChkSum.Tables(0).Rows.Count > 0 Then
                                 ArrValidate(0) = "0"
                                 ' V091 is always read in "en-US", because this method never reads
                                 ' the user's browser language.
