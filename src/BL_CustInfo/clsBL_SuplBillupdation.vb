@@ -394,18 +394,18 @@ Namespace BL_CustInfo
         ''' Looks up the customer by branch and customer ID. A "0" from the DAL is reported as V017
         ''' under PROCESS, and the method returns "0".
         ''' </summary>
-        Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String() '---Declaration of the function with Unique Id and XMl Value as a parameter
+        Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String()
 
             Try
 
 
                 Dim Entity() As Collection = Nothing
-                Dim ds As New DataSet '---Creation of the new ds
+                Dim ds As New DataSet
                 Dim ArrErrStr(2) As String
                 Dim ArrResult(2) As String
                 Dim Branch As String
                 Dim Cusid As String
-                objxml.FuncGetXMLString(strxml, Entity, ds, strerrmsg, _ScrXmlSchema) '-----Calling the Function part of the XMLMessage.vb
+                objxml.FuncGetXMLString(strxml, Entity, ds, strerrmsg, _ScrXmlSchema)
                 strScreen = objTHEMEPROCBSGEN.FnRtnEntColValue(Entity, "evMnuId")
                 strcrtdby = objTHEMEPROCBSGEN.FnRtnEntColValue(Entity, "evUsrId")
                 strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(Entity, "evLogDt")
@@ -497,11 +497,9 @@ Namespace BL_CustInfo
 
         Property ScrXmlCaption() As String
             Get
-                'Declare the Get Property
                 ScrXmlCaption = _ScrXmlCaption
             End Get
             Set(ByVal value As String)
-                'Declare the Set Property
                 _ScrXmlCaption = value
             End Set
         End Property
