@@ -260,7 +260,7 @@ Namespace BL_CustInfo
                         ' Nested Replace calls apply innermost first. For example, "&lt;Row&gt;"
                         ' becomes "<Row>", "&amp;quot;" becomes a double quote, and an escaped ">"
                         ' followed by an escaped CR LF collapses to a single ">".
-                        strgrd = Replace(Replace(Replace(Replace(Replace((ObjTTdll.FnDSToXML(ds)), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+                        strgrd = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(ds), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                         If strgrd <> "" Then
                             ErrorCode = objDAL.FN_FuncIsValidIDProof(struniqueid, strgrd)
                             ' Slot 0 "1" means the DAL returned a list of failures as XML in slot

@@ -337,7 +337,7 @@ Namespace BL_CustInfo
                                     ' limit.
                                     If dtBusnsDate.Day >= dtDOB.Day Then
                                         intUnder18 = 0
-                                    ElseIf dtBusnsDate.Day = ((dtDOB.Day) - 1) Then
+                                    ElseIf dtBusnsDate.Day = dtDOB.Day - 1 Then
                                         intUnder18 = 0
                                     Else
                                         intUnder18 = 1
