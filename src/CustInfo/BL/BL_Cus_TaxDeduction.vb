@@ -147,7 +147,7 @@ Public Class BL_Cus_TaxDeduction
     Private Function FnBuildHdrXML(ByVal strUniqueID As String, ByVal strBsnsXML As String, ByVal strOprBrID As String) As DataSet
         Try
             Dim strKeys As String = "BrID,PrdID,AcctID"
-            Dim intHdrCnt As Integer = CInt(dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt"))
+            Dim intHdrCount As Integer = CInt(dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt"))
             Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strKeys, strOprBrID, "", "", ""), "")
         Catch ex As Exception
             Throw

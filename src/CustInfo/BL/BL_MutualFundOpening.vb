@@ -144,8 +144,8 @@ Public Class BL_MutualFundOpening
     Private Function FnBuildHdrXML(ByVal strUniqueID As String, ByVal strBsnsXML As String, ByVal strOprBrID As String) As DataSet
         Try
             Dim StrFldName As String = "BrID,PrdID,AcctID"
-            Dim intHdrCnt As Integer
-            intHdrCnt = dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt")
+            Dim intHdrCount As Integer
+            intHdrCount = dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt")
             Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, StrFldName, strOprBrID, "", "", ""), "")
         Catch ex As Exception
             Throw

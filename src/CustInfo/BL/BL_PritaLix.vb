@@ -173,15 +173,15 @@ Public Class BL_PritaLix
     ''' </summary>
     Private Function FnBuildHdrXML(ByVal strUniqueID As String, ByVal strBsnsXML As String, ByVal strOprBrID As String) As DataSet
         Try
-            Dim intHdrCnt As Integer
+            Dim intHdrCount As Integer
             '***Branch ID and Department ID are the fields that is used to restrict Screen data based on Log IN branch
             '***Branch ID and Department ID fields constitutes the header level.All other fields will be referred as
             'The detail level
             '***Referred for both Header and Detail
-            Dim strHdrFlds As String = "BrID,PrdID,AcctID"
-            intHdrCnt = CInt(dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt"))
+            Dim strPKFields As String = "BrID,PrdID,AcctID"
+            intHdrCount = CInt(dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt"))
             'Generate header-detail xml and return dataset
-            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strHdrFlds, strOprBrID, "", "", ""), "")
+            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strPKFields, strOprBrID, "", "", ""), "")
         Catch ex As Exception
             Throw
         End Try
