@@ -279,7 +279,7 @@ Public Class BL_CDSCRecon
 
                         ' This call reports errors with "1" and an XML list in (1); each row has
                         ' ERRORNO, CTRL and VALUE.
-                        strRetValKey = objDAL.FN_FuncIsValidIDProof(struniqueid, strIdXml)
+                        strRetValKey = objDAL.FuncIsValidIDProof(struniqueid, strIdXml)
                         ' Unlike the other checks, "1" means failure here. It is turned into "0"
                         ' once the messages are appended.
                         If strRetValKey(0) = "1" Then

@@ -252,7 +252,7 @@ Public Class BL_CustomerMob_Upt
 
                     If (strIDProof) <> "" Then
 
-                        strKeyValues = objDAL.FN_FuncIsValidIDProof(struniqueid, strIDProof)
+                        strKeyValues = objDAL.FuncIsValidIDProof(struniqueid, strIDProof)
                         'This code is when grid have data
                         If strKeyValues(0) = "1" Then
                             dsIDProofErr = ObjTTdll.FnXMLToDS(strKeyValues(1), "")

@@ -230,7 +230,7 @@ Public Class ClsBL_Mastercreationforvendors
                     ' goes to the DAL.
                     strIdProofXml = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIdProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                     If strIdProofXml <> "" Then
-                        strret = objDAL.FN_FuncIsValidIDProof(struniqueid, strIdProofXml)
+                        strret = objDAL.FuncIsValidIDProof(struniqueid, strIdProofXml)
                         ' "1" here means the DAL returned error rows (ERRORNO, CTRL, VALUE) as
                         ' XML. Each row becomes a message, and the result is then folded into the
                         ' "0" failure flag.

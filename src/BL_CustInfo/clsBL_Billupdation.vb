@@ -232,7 +232,7 @@ Public Class clsBL_Billupdation
                     strGrid = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIdProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
                     If strGrid <> "" Then
-                        strArr = objDAL.FN_FuncIsValidIDProof(struniqueid, strGrid)
+                        strArr = objDAL.FuncIsValidIDProof(struniqueid, strGrid)
                         ' Here "1" means the DAL found problems and returned them as XML rows with
                         ' ERRORNO, CTRL and VALUE. This is the opposite sense from the other DAL
                         ' checks, where "0" means failure. strArr(0) is then set to "0" so the

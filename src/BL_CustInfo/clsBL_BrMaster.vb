@@ -216,7 +216,7 @@ Public Class clsBL_BrMaster
                     ' LF collapses to a single ">".
                     strIDProof = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIDProofXml), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                     If Not strIDProof = "" Then
-                        strmsg = objDAL.FN_FuncIsValidIDProof(struniqueid, strIDProof)
+                        strmsg = objDAL.FuncIsValidIDProof(struniqueid, strIDProof)
                         ' Here "1" means the result XML holds error rows. Each row gives an error
                         ' number, the control it concerns and the offending value, and each
                         ' becomes its own message. The status is then set to "0" so the failure is

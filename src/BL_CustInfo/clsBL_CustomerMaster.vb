@@ -250,7 +250,7 @@ Namespace BL_CustInfo
 
                         If strIDproof <> "" Then
 
-                            errDescription = objDAL.FN_FuncIsValidIDProof(struniqueid, strIDproof)
+                            errDescription = objDAL.FuncIsValidIDProof(struniqueid, strIDproof)
                             ' "1" means the DAL returned a list of failing ID proofs as XML in
                             ' errDescription(1). Each row must have ERRORNO, CTRL and VALUE
                             ' columns. After the loop the flag is set to "0" so that the test

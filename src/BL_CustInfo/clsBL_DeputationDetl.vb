@@ -272,7 +272,7 @@ Public Class clsBL_DeputationDetl
 
                         Dim dsIdProofErr As New DataSet
 
-                        Result = objDAL.FN_FuncIsValidIDProof(struniqueid, strIdProofXml)
+                        Result = objDAL.FuncIsValidIDProof(struniqueid, strIdProofXml)
 
                         ' "1" here means the DAL found ID-proof problems and returned them as XML
                         ' rows. Each row becomes one message, and the status is then forced to "0"

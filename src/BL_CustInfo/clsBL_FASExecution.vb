@@ -206,7 +206,7 @@ Public Class clsBL_FASExecution
                     ' This lets the DAL receive the grid as plain XML.
                     strIDProofXml = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIDProofGrid), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                     If strIDProofXml <> "" Then
-                        strMessage = objDAL.FN_FuncIsValidIDProof(struniqueid, strIDProofXml)
+                        strMessage = objDAL.FuncIsValidIDProof(struniqueid, strIDProofXml)
                         ' This call reverses the usual convention. "1" means errors were found,
                         ' and slot 1 then holds XML rows with ERRORNO, CTRL and VALUE.
                         If strMessage(0) = "1" Then

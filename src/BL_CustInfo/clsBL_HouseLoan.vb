@@ -229,7 +229,7 @@ Public Class clsBL_HouseLoan
                     ' into markup before the ID-proof check receives it.
                     tmpStr = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIdProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                     If tmpStr <> "" Then
-                        ErrArray = objDAL.FN_FuncIsValidIDProof(struniqueid, tmpStr)
+                        ErrArray = objDAL.FuncIsValidIDProof(struniqueid, tmpStr)
                         ' Here "1" from the DAL means failures were found. ErrArray(1) then holds
                         ' a row list with ERRORNO, CTRL and VALUE, one message per row.
                         If ErrArray(0) = "1" Then

@@ -231,7 +231,7 @@ Public Class clsBL_LoanMaster
                     ' pattern also drops an encoded CR/LF that follows a '>'.
                     strIdProofXml = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIDProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                     If strIdProofXml <> "" Then
-                        arrRetString = objDAL.FN_FuncIsValidIDProof(struniqueid, strIdProofXml)
+                        arrRetString = objDAL.FuncIsValidIDProof(struniqueid, strIdProofXml)
                         If arrRetString(0) = "1" Then
                             dsMsg = ObjTTdll.FnXMLToDS(arrRetString(1))
                             ' Each error row gives an ERRORNO, the control it concerns (CTRL) and

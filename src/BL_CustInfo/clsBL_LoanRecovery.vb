@@ -234,7 +234,7 @@ Public Class clsBL_LoanRecovery
                     xmlstrAddID = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsAddID), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
                     If xmlstrAddID <> "" Then
-                        strMsg = objDAL.FN_FuncIsValidIDProof(struniqueid, xmlstrAddID)
+                        strMsg = objDAL.FuncIsValidIDProof(struniqueid, xmlstrAddID)
                         ' The ID proof lookup is inverted: "1" means errors were found. In that
                         ' case strMsg(1) holds rows with ERRORNO, CTRL and VALUE, and the code
                         ' converts this to the usual "0" failure.

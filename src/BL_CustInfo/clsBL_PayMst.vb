@@ -262,7 +262,7 @@ Namespace BL_CustInfo
                         ' followed by an escaped CR LF collapses to a single ">".
                         strgrd = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(ds), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                         If strgrd <> "" Then
-                            ErrorCode = objDAL.FN_FuncIsValidIDProof(struniqueid, strgrd)
+                            ErrorCode = objDAL.FuncIsValidIDProof(struniqueid, strgrd)
                             ' Slot 0 "1" means the DAL returned a list of failures as XML in slot
                             ' 1, one row per failure with ERRORNO, CTRL and VALUE.
                             If ErrorCode(0) = "1" Then

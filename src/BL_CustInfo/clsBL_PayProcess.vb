@@ -274,7 +274,7 @@ Namespace BL_CustInfo
 
                         If Not strIdProofXml = "" Then
 
-                            strresult = objDAL.FN_FuncIsValidIDProof(struniqueid, strIdProofXml)
+                            strresult = objDAL.FuncIsValidIDProof(struniqueid, strIdProofXml)
 
                             ' "1" here means the DAL returned error rows. Each row supplies
                             ' ERRORNO, CTRL and VALUE, and each becomes one message with VALUE

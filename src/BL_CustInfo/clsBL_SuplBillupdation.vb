@@ -243,7 +243,7 @@ Namespace BL_CustInfo
                         ' an escaped CR LF collapses to ">", so the DAL receives plain markup.
                         strIdProofValue = Replace(Replace(Replace(Replace(Replace(strIdProofValue, "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                         If strIdProofValue <> "" Then
-                            ArrValidate = objDAL.FN_FuncIsValidIDProof(struniqueid, strIdProofValue)
+                            ArrValidate = objDAL.FuncIsValidIDProof(struniqueid, strIdProofValue)
                             ' Here "1" means the DAL found problems and put an error table in slot
                             ' 1. Each row's ERRORNO, CTRL and VALUE becomes one message. Slot 0 is
                             ' then forced to "0" so the rest of the method treats it as a failure.

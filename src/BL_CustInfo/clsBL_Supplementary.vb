@@ -235,7 +235,7 @@ Public Class clsBL_Supplementary
                     ' before the XML goes to the ID-proof check.
                     strcomXml = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(lobjDataSet), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                     If strcomXml <> "" Then
-                        arrError = objDAL.FN_FuncIsValidIDProof(struniqueid, strcomXml)
+                        arrError = objDAL.FuncIsValidIDProof(struniqueid, strcomXml)
                         ' "1" means arrError(1) holds an XML list of failures with ERRORNO, CTRL
                         ' and VALUE columns. Each row becomes a message, then arrError(0) is
                         ' forced to "0" so the block below marks the output as failed.

@@ -205,7 +205,7 @@ Public Class clsBL_SurrenderLev
                     ' characters before the DAL parses the text.
                     strDescri = Replace(Replace(Replace(Replace(Replace(ObjTTdll.FnDSToXML(dsIDProof), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                     If strDescri <> "" Then
-                        arrError = objDAL.FN_FuncIsValidIDProof(struniqueid, strDescri)
+                        arrError = objDAL.FuncIsValidIDProof(struniqueid, strDescri)
                         ' Here "1" means the DAL returned a list of errors. Each row holds
                         ' ERRORNO, CTRL and VALUE. Each row becomes its own message, with VALUE
                         ' added after the localized text.

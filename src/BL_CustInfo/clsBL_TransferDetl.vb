@@ -303,7 +303,7 @@ Namespace BL_CustInfo
                         strIDProofXmlData = ObjTTdll.FnDSToXML(dsIDProof)
 
                         ' Un-escapes the grid XML that arrives inside Description_GrdXml, at both
-                        ' single and double escape depth, so FN_FuncIsValidIDProof receives tags
+                        ' single and double escape depth, so FuncIsValidIDProof receives tags
                         ' rather than entity text.
                         strIDProofXmlData = Replace(strIDProofXmlData, "&lt;", "<")
                         strIDProofXmlData = Replace(strIDProofXmlData, "&gt;", ">")
@@ -314,8 +314,8 @@ Namespace BL_CustInfo
                         strIDProofXmlData = Replace(strIDProofXmlData, "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
                         If strIDProofXmlData <> "" Then
-                            errormessage = objDAL.FN_FuncIsValidIDProof(struniqueid, strIDProofXmlData)
-                            ' Unlike the other DAL checks here, "1" from FN_FuncIsValidIDProof
+                            errormessage = objDAL.FuncIsValidIDProof(struniqueid, strIDProofXmlData)
+                            ' Unlike the other DAL checks here, "1" from FuncIsValidIDProof
                             ' means errors were found. Element (1) then holds XML rows with
                             ' ERRORNO, CTRL and VALUE columns.
                             If errormessage(0) = "1" Then

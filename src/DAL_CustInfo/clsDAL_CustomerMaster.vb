@@ -20,7 +20,7 @@ Namespace DAL_CustInfo
         ''' IdShrtDescr. Returns "1" and XML rows of ERRORNO, CTRL and VALUE for the rows that do
         ''' not, "-1" when all do.
         ''' </summary>
-        Public Function FN_FuncIsValidIDProof(ByVal strUniqueID As String, ByVal strIDProofXML As String) As String()
+        Public Function FuncIsValidIDProof(ByVal strUniqueID As String, ByVal strIDProofXML As String) As String()
             Dim xmlErrors As New XElement("ERRORS")
             For Each dtGrid As DataTable In New StrManip().FnXMLToDS(strIDProofXML).Tables
                 For Each drGrid As DataRow In dtGrid.Rows
