@@ -36,7 +36,7 @@ Namespace CUS.BL
         Dim objDAL As New clsDAL_CusDirDet
         Dim objTHEMEPROCBSGEN As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
         ''' <summary>
-        ''' Element 0 is "-1" when all checks pass, "1" when only FncheckFlds flags the record, and
+        ''' Element 0 is "-1" when all checks pass, "1" when only FnchkFlds flags the record, and
         ''' "0" when the branch or customer is missing. Element 1 is the rebuilt XML.
         ''' </summary>
         Public Function FnRecValdtn(ByVal StrUnqID As String, ByVal XMLmsg As String) As String()
@@ -76,14 +76,14 @@ Namespace CUS.BL
                 End If
                 CusID = dsOM.Tables("SAM_tCustDirectorAcctLink").Rows(0).Item("CusID")
 
-                StrLclRet = objDAL.FncheckFlds(StrUnqID, Brid, CusID)
+                StrLclRet = objDAL.FnchkFlds(StrUnqID, Brid, CusID)
                 If StrLclRet(0) = "1" Then
                     StrRet(1) = StrLclRet(1)
                     intretval = 1
                 Else
                     intretval = "-1"
                 End If
-                ' Example: the branch is found, the customer is missing and FncheckFlds returns
+                ' Example: the branch is found, the customer is missing and FnchkFlds returns
                 ' "1". IntResult is then 0, so element 0 is "0", and the missing link outranks the
                 ' DAL flag.
                 If (intretval = "-1" And IntResult = -1) Then

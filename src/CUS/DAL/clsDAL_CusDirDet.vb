@@ -35,15 +35,8 @@ Namespace CUS.DAL
         ''' "1" and the XML of the branch's customer link to a director when there is one, "-1"
         ''' when there is no link yet.
         ''' </summary>
-        Public Function FncheckFlds(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strCusID As String) As String()
-            Return FnSavedRows("SELECT BrID, CusID FROM SAM_tCustDirectorAcctLink WHERE BrID = @p0 AND CusID = @p1", strBrID, strCusID)
-        End Function
-
-        ''' <summary>
-        ''' The same check under the name the second validation calls.
-        ''' </summary>
         Public Function FnchkFlds(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strCusID As String) As String()
-            Return FncheckFlds(strUniqueID, strBrID, strCusID)
+            Return FnSavedRows("SELECT BrID, CusID FROM SAM_tCustDirectorAcctLink WHERE BrID = @p0 AND CusID = @p1", strBrID, strCusID)
         End Function
     End Class
 End Namespace
