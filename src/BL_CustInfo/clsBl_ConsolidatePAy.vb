@@ -129,22 +129,22 @@ Public Class clsBl_ConsolidatePAy
             Dim dsxml As New DataSet
             Dim StrRet(2) As String
             Dim StrLclRet(2) As String
-            Dim dssava, dsreturn As New DataSet
-            Dim intgava As Integer
+            Dim dsAddGrd, dsreturn As New DataSet
+            Dim intRow As Integer
             objXMLMsg.FuncGetXMLString((strxml), ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
             Dim lang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             Dim TblNm As String = "SAM_tAddDetl"
             ' Throws if SAM_tAddDetl has no rows. The Catch below rethrows the error.
-            Dim strgvad As String = dsxml.Tables("SAM_tAddDetl").Rows(0).Item("Address_GrdXml")
-            dssava = objthedll.FnXMLToDS(strgvad, "")
-            Dim strgva As String = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dssava), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
-            StrLclRet = objdb.FnChkAsset(strunqid, strgva)
+            Dim strAddGrdXml As String = dsxml.Tables("SAM_tAddDetl").Rows(0).Item("Address_GrdXml")
+            dsAddGrd = objthedll.FnXMLToDS(strAddGrdXml, "")
+            Dim strAddXml As String = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dsAddGrd), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+            StrLclRet = objdb.FnChkAsset(strunqid, strAddXml)
             If StrLclRet(0) = "1" Then
                 dsreturn = objthedll.FnXMLToDS(StrLclRet(1), "")
-                For intgava = 0 To dsreturn.Tables(0).Rows.Count - 1
-                    Dim strmsg As String = objXMLMsg.FnGetMsg(dsreturn.Tables(0).Rows(intgava).Item("ERRORNO"), lang, dsreturn.Tables(0).Rows(intgava).Item("CTRL"), TblNm, Me._ScrXmlCaption)
-                    strmsg = strmsg + " " + dsreturn.Tables(0).Rows(intgava).Item("VALUE")
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsreturn.Tables(0).Rows(intgava).Item("ERRORNO"), "VALIDATION", strmsg, "")
+                For intRow = 0 To dsreturn.Tables(0).Rows.Count - 1
+                    Dim strmsg As String = objXMLMsg.FnGetMsg(dsreturn.Tables(0).Rows(intRow).Item("ERRORNO"), lang, dsreturn.Tables(0).Rows(intRow).Item("CTRL"), TblNm, Me._ScrXmlCaption)
+                    strmsg = strmsg + " " + dsreturn.Tables(0).Rows(intRow).Item("VALUE")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsreturn.Tables(0).Rows(intRow).Item("ERRORNO"), "VALIDATION", strmsg, "")
                 Next
                 StrLclRet(0) = "0"
                 StrLclRet(1) = strerrmsg
