@@ -6,8 +6,8 @@ Imports WELNONO.BL_CustInfo
 
 Namespace BL_CustInfo
 ''' <summary>
-''' Checks branch and customer entries on other-bank account details, and rebuilds address-history
-''' XML. The message text and result arrays are instance fields; FnRecValdtn resets its status and
+''' Checks branch and customer entries on other-bank account details, and the rows of the address
+''' grid. The message text and result arrays are instance fields; FnRecValdtn resets its status and
 ''' result array at the start of each call.
 ''' </summary>
 Public Class clsBl_DAdetails
@@ -52,10 +52,10 @@ Public Class clsBl_DAdetails
 
             Dim Ret As Boolean
             Dim OprBrId As String
-            Dim VldtBrId As String
+            Dim TblName As String
             Dim screenid As String
             Dim fldName As String
-            Dim str1 As String
+            Dim strBrMsg As String
             Dim strLang As String
 
             ' This must run first, because it fills dsOM and ColnEntVar, which every lookup below
@@ -73,7 +73,7 @@ Public Class clsBl_DAdetails
             If dsOM.Tables("CUS_tCusMst").Rows(0)("BrID") <> "" Then
                 screenid = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evMnuId")
                 OprBrId = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrID")
-                VldtBrId = "CUS_tOthBnkAcct"
+                TblName = "CUS_tOthBnkAcct"
                 fldName = "BrId"
 
                 Ret = CmDal.FnIsValidBrId(strunqid, Brid, OprBrId, screenid)
@@ -81,10 +81,10 @@ Public Class clsBl_DAdetails
                 If Ret = False Then
                     ' The field caption becomes the message parameter of V025, which is read in
                     ' the user's browser language.
-                    StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, VldtBrId, fldName)
+                    StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblName, fldName)
                     strerrmsg1 = objthedll.FNReadResource("V025", strLang, "MSG")
-                    str1 = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", str1, "")
+                    strBrMsg = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strBrMsg, "")
                     StrLclRet(1) = strerrmsg
                     StrRet(0) = "0"
                     StrRet(1) = strerrmsg
@@ -93,7 +93,7 @@ Public Class clsBl_DAdetails
                 End If
 
                 ' These are cleared so the customer check starts from empty message parts.
-                VldtBrId = ""
+                TblName = ""
                 fldName = ""
                 StrMsgParam = ""
                 strerrmsg1 = ""
@@ -105,8 +105,8 @@ Public Class clsBl_DAdetails
                     StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me.ScrXmlCaption, "CUS_tOthBnkAcct", "CusId")
                     ' V002 is always read in en-US, not in the user's language.
                     strerrmsg1 = objthedll.FNReadResource("V002", "en-US", "MSG")
-                    Dim Str3 As String = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", Str3, "")
+                    Dim strCusMsg As String = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strCusMsg, "")
                     StrLclRet(1) = strerrmsg
                     StrRet(1) = strerrmsg
                     StrLclRet(0) = "0"
@@ -136,13 +136,13 @@ Public Class clsBl_DAdetails
     End Function
 
     ''' <summary>
-    ''' Reads the address grid XML from the first SAM_tAddDetl row and turns any history rows into
-    ''' validation messages.
+    ''' Reads the address grid XML from the first SAM_tAddDetl row and turns the rows the asset check
+    ''' rejects into validation messages.
     ''' </summary>
     Public Function FnRecordValidation(ByVal strunqid As String, ByVal strxml As String) As String()
         Try
             Dim ColnEntVar() As Collection
-            Dim dsAddrDtls, dsAddGrdImage, dsAddhist As New DataSet
+            Dim dsAddrDtls, dsAddGrdImage, dsAddErrors As New DataSet
 
             Dim strNewImage, strOldImage As String
             Dim i As Integer
@@ -162,14 +162,14 @@ Public Class clsBl_DAdetails
             strNewImage = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dsAddGrdImage), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
             aryXMLStr = objdb.FnChkAsset(strunqid, strNewImage)
             If aryXMLStr(0) = "1" Then
-                dsAddhist = objthedll.FnXMLToDS(aryXMLStr(1), "")
+                dsAddErrors = objthedll.FnXMLToDS(aryXMLStr(1), "")
 
-                ' Each history row gives one message: the text for ERRORNO and CTRL, then a space,
+                ' Each error row gives one message: the text for ERRORNO and CTRL, then a space,
                 ' then VALUE.
-                For i = 0 To dsAddhist.Tables(0).Rows.Count - 1
-                    strmsg = objXMLMsg.FnGetMsg(dsAddhist.Tables(0).Rows(i)("ERRORNO"), strlang, dsAddhist.Tables(0).Rows(i)("CTRL"), strTblName, _ScrXmlCaption)
-                    strmsg = strmsg + " " + dsAddhist.Tables(0).Rows(i)("VALUE")
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsAddhist.Tables(0).Rows(i)("ERRORNO"), "VALIDATION", strmsg, "")
+                For i = 0 To dsAddErrors.Tables(0).Rows.Count - 1
+                    strmsg = objXMLMsg.FnGetMsg(dsAddErrors.Tables(0).Rows(i)("ERRORNO"), strlang, dsAddErrors.Tables(0).Rows(i)("CTRL"), strTblName, _ScrXmlCaption)
+                    strmsg = strmsg + " " + dsAddErrors.Tables(0).Rows(i)("VALUE")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsAddErrors.Tables(0).Rows(i)("ERRORNO"), "VALIDATION", strmsg, "")
                 Next
                 aryXMLStr(0) = "0"
                 aryXMLStr(1) = strerrmsg
