@@ -58,7 +58,7 @@ Public Class clsBl_EmpCareer
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Dim res As Boolean
         Dim ObjCommon As DAL_SAMCommon
-        Dim strOprBrId, strTblNme, StrCntrlId, strMnuId, Lang, StrPkValue As String
+        Dim strOprBrId, strTblNme, StrCntrlId, strMnuId, Lang, strMsg As String
         Try
             dsOM = New DataSet
             strretval = "-1"
@@ -89,8 +89,8 @@ Public Class clsBl_EmpCareer
                 If (res = False) Then
                     StrMsgParam = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblNme, StrCntrlId)
                     strerrmsg1 = objthedll.FNReadResource("V025", Lang, "MSG") 'get the err msg.. starts
-                    StrPkValue = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", StrPkValue, "")
+                    strMsg = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strMsg, "")
                     StrLclRet(1) = strerrmsg
                     StrRet(0) = "0"
                     StrRet(1) = strerrmsg
@@ -111,8 +111,8 @@ Public Class clsBl_EmpCareer
                     ' This message is read in en-US, while V025 above uses the user's browser
                     ' language.
                     strerrmsg1 = objthedll.FNReadResource("V002", "en-US", "MSG") 'get the err msg.. starts
-                    StrPkValue = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrPkValue, "")
+                    strMsg = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsg, "")
                     StrLclRet(1) = strerrmsg
                     StrRet(1) = strerrmsg
                     StrLclRet(0) = "0"
@@ -177,7 +177,7 @@ Public Class clsBl_EmpCareer
         Dim dsOM, ds_Address_Grd, ds_Address_Grd1 As DataSet
         Dim x As Integer
         Dim strMsg, strTmpMsg, lang As String
-        Dim StrCusId(2), StrLclRet(2) As String
+        Dim StrResult(2), StrLclRet(2) As String
         Try
             dsOM = New DataSet
             ds_Address_Grd = New DataSet
@@ -217,18 +217,18 @@ Public Class clsBl_EmpCareer
 
 
             If StrLclRet(0) = "0" Then
-                StrCusId(0) = "0"
+                StrResult(0) = "0"
             Else
-                StrCusId(0) = "-1"
+                StrResult(0) = "-1"
             End If
 
-            StrCusId(1) = strerrmsg
+            StrResult(1) = strerrmsg
             ' Element 1 ends as the screen XML rebuilt from dsOM with the messages, not the raw
             ' message text set above.
-            StrCusId(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
+            StrResult(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
 
 
-            Return StrCusId
+            Return StrResult
         Catch ex As Exception
             ' As in FnRecValdtn, errors here propagate to the caller.
             Throw
