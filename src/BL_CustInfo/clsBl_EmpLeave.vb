@@ -66,13 +66,13 @@ Public Class clsBl_EmpLeave
             Brid = dsOM.Tables("CUS_tCusMst").Rows(0)("BrID")
             CusId = dsOM.Tables("CUS_tOthBnkAcct").Rows(0)("CusId")
             If dsOM.Tables("CUS_tCusMst").Rows(0)("BrID") <> "" Then
-                Dim thnIsChk As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evMnuId")
+                Dim strMnuId As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evMnuId")
                 ' The operating branch from TBLCONTROL and the menu id go with the record's branch
                 ' into the branch check.
                 strActBrID = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrID")
                 strTblName = "CUS_tOthBnkAcct"
                 strClmName = "BrId"
-                BrVal = ObjDALSAMCommon.FnIsValidBrId(strunqid, Brid, strActBrID, thnIsChk)
+                BrVal = ObjDALSAMCommon.FnIsValidBrId(strunqid, Brid, strActBrID, strMnuId)
                 If BrVal = False Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strClmName)
                     strerrmsg1 = objthedll.FNReadResource("V025", strBrwLang, "MSG")
