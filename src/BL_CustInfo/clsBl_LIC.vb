@@ -38,7 +38,7 @@ Public Class clsBl_LIC
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal XMLmsg As String) As String()
         Try
-            Dim IsExist As Boolean
+            Dim IsValid As Boolean
             dsOM = New DataSet()
             strretval = "-1"
             StrRet = New String(2) {}
@@ -55,8 +55,8 @@ Public Class clsBl_LIC
                 Dim OprBrID As String = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrID")
                 Dim Coltablename As String = "CUS_tOthBnkAcct"
                 Dim Colname As String = "BrId"
-                IsExist = objSAMcom.FnIsValidBrId(strunqid, Brid, OprBrID, mnuId)
-                If Not IsExist Then
+                IsValid = objSAMcom.FnIsValidBrId(strunqid, Brid, OprBrID, mnuId)
+                If Not IsValid Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Coltablename, Colname)
                     strerrmsg1 = objthedll.FNReadResource("V025", lang, "MSG")
                     Dim strerrstring1 As String = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
@@ -126,7 +126,7 @@ Public Class clsBl_LIC
             Dim Strret(2), ValidateXML(2) As String
             objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsBRW, strerrmsg, _ScrXmlSchema)
             lang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
-            Dim Sec As String = "SAM_tAddDetl"
+            Dim TblName As String = "SAM_tAddDetl"
             grdXML = dsBRW.Tables("SAM_tAddDetl").Rows(0)("Address_GrdXml")
             dsaddList = objthedll.FnXMLToDS(grdXML, "")
             ' Replace &lt; and &gt; first, then the doubly escaped forms. For example,
@@ -137,7 +137,7 @@ Public Class clsBl_LIC
             If ValidateXML(0) = "1" Then
                 dssam = objthedll.FnXMLToDS(ValidateXML(1), "")
                 For row = 0 To dssam.Tables(0).Rows.Count - 1
-                    strerr = objXMLMsg.FnGetMsg(dssam.Tables(0).Rows(row)("ERRORNO"), lang, dssam.Tables(0).Rows(row)("CTRL"), Sec, _ScrXmlCaption)
+                    strerr = objXMLMsg.FnGetMsg(dssam.Tables(0).Rows(row)("ERRORNO"), lang, dssam.Tables(0).Rows(row)("CTRL"), TblName, _ScrXmlCaption)
                     ' The message is the caption-based text, then a space, then the row's VALUE.
                     strerr = (strerr & " ") + dssam.Tables(0).Rows(row)("VALUE")
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dssam.Tables(0).Rows(row)("ERRORNO"), "VALIDATION", strerr, "")
