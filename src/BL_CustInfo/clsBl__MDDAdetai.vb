@@ -55,7 +55,7 @@ Public Class clsBl__MDDAdetai
             Dim ApprovedBy As String
             Dim strOprBrId, CopyCheck As String
             Dim blnisvalid As Boolean
-            Dim objrandom As New DAL_SAMCommon
+            Dim objSAMCommon As New DAL_SAMCommon
             Dim strMsg As String
             Dim strTabName, strfieldname As String
             dsOM = New DataSet
@@ -74,7 +74,7 @@ Public Class clsBl__MDDAdetai
                 ' The branch is checked against the operating branch in TBLCONTROL and the screen
                 ' ID. On failure the V025 text uses the caption of CUS_tOthBnkAcct.BrId in the
                 ' user's language.
-                blnisvalid = objrandom.FnIsValidBrId(strunqid, Brid, strOprBrId, strscrid)
+                blnisvalid = objSAMCommon.FnIsValidBrId(strunqid, Brid, strOprBrId, strscrid)
                 If blnisvalid = False Then
                     StrMsgParam = objXMLMsg.FnReadCaption(_ScrXmlCaption, strTabName, strfieldname)
                     strerrmsg1 = objthedll.FNReadResource("V025", strlang, "MSG")
