@@ -48,9 +48,9 @@ Public Class clsBl_MonBenefit
                 strOprBrID = dsOM.Tables("TBLCONTROL").Rows(0).Item("OprBrID")
                 TblName = "CUS_tOthBnkAcct"
                 PrimColName = "BrId"
-                Dim bln As Boolean
-                bln = objDalCommon.FnIsValidBrId(strunqid, Brid, strOprBrID, strMnuId)
-                If Not bln Then
+                Dim blnValid As Boolean
+                blnValid = objDalCommon.FnIsValidBrId(strunqid, Brid, strOprBrID, strMnuId)
+                If Not blnValid Then
                     StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, TblName, PrimColName)
                     strerrmsg1 = objthedll.FNReadResource("V025", evUsrBrwLang, "MSG")
                     Dim strmsg As String
@@ -116,30 +116,30 @@ Public Class clsBl_MonBenefit
 
         Try
             Dim ColnEntVar() As Microsoft.VisualBasic.Collection
-            Dim Ores As New DataSet
+            Dim dsRecords As New DataSet
             Dim ResSet() As String = New String(2) {}
-            Dim oOperation() As String = New String(2) {}
+            Dim ChkResult() As String = New String(2) {}
             Dim ds As New DataSet
             Dim OErrors As New DataSet
             Dim row As Integer
             Dim xmlDS As String, xmlstr As String, colVal As String
             Dim strCntryMobCode As String
 
-            objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, Ores, strerrmsg, _ScrXmlSchema)
+            objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsRecords, strerrmsg, _ScrXmlSchema)
             Dim evUsrBrwLang As String
             evUsrBrwLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
             Dim TblNm As String = "SAM_tAddDetl"
 
-            xmlstr = CStr(Ores.Tables("SAM_tAddDetl").Rows(0)("Address_GrdXml"))
+            xmlstr = CStr(dsRecords.Tables("SAM_tAddDetl").Rows(0)("Address_GrdXml"))
             ds = objthedll.FnXMLToDS(xmlstr)
             ' Single-escaped angle brackets and double-escaped quotes and brackets are turned back
             ' into markup. A double-escaped ">" followed by carriage return and line feed becomes
             ' a plain ">", so those line breaks are dropped.
             xmlDS = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(ds), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
-            oOperation = objDAL.FnChkAsset(strunqid, xmlDS)
-            If oOperation(0) = "1" Then
-                OErrors = objthedll.FnXMLToDS(oOperation(1))
+            ChkResult = objDAL.FnChkAsset(strunqid, xmlDS)
+            If ChkResult(0) = "1" Then
+                OErrors = objthedll.FnXMLToDS(ChkResult(1))
                 ' Each error row must carry ERRORNO, CTRL and VALUE. The message is the localized
                 ' text for ERRORNO, then a space, then the raw VALUE.
                 For row = 0 To OErrors.Tables(0).Rows.Count - 1
@@ -148,11 +148,11 @@ Public Class clsBl_MonBenefit
 
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, OErrors.Tables(0).Rows(row).Item("ERRORNO"), "VALIDATION", errmsg)
                 Next row
-                oOperation(0) = "0"
-                oOperation(1) = strerrmsg
+                ChkResult(0) = "0"
+                ChkResult(1) = strerrmsg
             End If
             ' The status is "0" when errors were appended and "-1" otherwise.
-            If oOperation(0) = "0" Then
+            If ChkResult(0) = "0" Then
                 ResSet(0) = "0"
             Else
                 ResSet(0) = "-1"
@@ -160,7 +160,7 @@ Public Class clsBl_MonBenefit
             ResSet(1) = strerrmsg
             ' The caller gets the screen data re-serialized with the accumulated messages, not the
             ' bare message text.
-            ResSet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, Ores, strerrmsg)
+            ResSet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRecords, strerrmsg)
             Return ResSet
         Catch Ex As Exception
             ' The rethrow keeps the original stack trace, so failures here reach the caller.
