@@ -58,15 +58,15 @@ Public Class clsBl_PerBenefit
                 Dim objsamco As New DAL_SAMCommon
                 Dim strMnUID As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evMnuId")
                 Dim strOprBrId As String = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrID")
-                Dim rettype As String
+                Dim strIsValid As String
                 Dim StrTable As String = "CUS_tOthBnkAcct"
                 Dim StrClmn As String = "BrId"
                 ' FnIsValidBrId checks the record's branch against the operating branch from
                 ' TBLCONTROL for this menu id.
-                rettype = objsamco.FnIsValidBrId(strunqid, Brid, strOprBrId, strMnUID)
+                strIsValid = objsamco.FnIsValidBrId(strunqid, Brid, strOprBrId, strMnUID)
                 ' The string result is compared as a Boolean, so only a value converting to False
                 ' counts as an invalid branch.
-                If (rettype = False) Then
+                If (strIsValid = False) Then
                     ' V025 is filled with the caption of CUS_tOthBnkAcct.BrId in the user's
                     ' language.
                     StrMsgParam = clsXMLMessage.FnReadCaption(ScrXmlCaption, StrTable, StrClmn)
@@ -142,15 +142,15 @@ Public Class clsBl_PerBenefit
             Dim strfrmnm As String
             Dim Lang As String
 
-            Dim ColAgrmtMst() As Collection
-            objXMLMsg.FuncGetXMLString(strxml, ColAgrmtMst, ds, strerrmsg, ScrXmlSchema)
+            Dim ColnEntVar() As Collection
+            objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, ScrXmlSchema)
             Dim StrRetval(2) As String
             Dim strrec(2) As String
             Dim dsaddr As New DataSet : dsaddr = New DataSet
-            Dim dsvera As New DataSet : dsvera = New DataSet
+            Dim dsErrors As New DataSet : dsErrors = New DataSet
 
-            Lang = objbnksysgen.FnRtnEntColValue(ColAgrmtMst, "evUsrBrwLang")
-            Dim cssec As String = "SAM_tAddDetl"
+            Lang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
+            Dim TblName As String = "SAM_tAddDetl"
             Dim strGrid As String = ds.Tables("SAM_tAddDetl").Rows(0)("Address_GrdXml")
             dsaddr = objdeve.FnXMLToDS(strGrid, "")
             Dim addressXML As String
@@ -160,13 +160,13 @@ Public Class clsBl_PerBenefit
             addressXML = Replace(Replace(Replace(Replace(Replace(objdeve.FnDSToXML(dsaddr), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
             strrec = objDAL.FnChkAsset(strunqid, addressXML)
             If strrec(0) = "1" Then
-                dsvera = objdeve.FnXMLToDS(strrec(1), "")
+                dsErrors = objdeve.FnXMLToDS(strrec(1), "")
                 ' Each error row must carry ERRORNO, CTRL and VALUE. The message text for CTRL is
                 ' followed by a space and the offending value.
-                For j = 0 To dsvera.Tables(0).Rows.Count - 1
-                    str = objXMLMsg.FnGetMsg(dsvera.Tables(0).Rows(j)("ERRORNO"), Lang, dsvera.Tables(0).Rows(j)("CTRL"), cssec, ScrXmlCaption)
-                    str = str & " " & dsvera.Tables(0).Rows(j)("VALUE")
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsvera.Tables(0).Rows(j)("ERRORNO"), "VALIDATION", str, "")
+                For j = 0 To dsErrors.Tables(0).Rows.Count - 1
+                    str = objXMLMsg.FnGetMsg(dsErrors.Tables(0).Rows(j)("ERRORNO"), Lang, dsErrors.Tables(0).Rows(j)("CTRL"), TblName, ScrXmlCaption)
+                    str = str & " " & dsErrors.Tables(0).Rows(j)("VALUE")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsErrors.Tables(0).Rows(j)("ERRORNO"), "VALIDATION", str, "")
                 Next
                 strrec(0) = "0"
                 strrec(1) = strerrmsg
@@ -180,7 +180,7 @@ Public Class clsBl_PerBenefit
 
             StrRetval(1) = strerrmsg
             ' Element 1 ends up as the screen XML rebuilt with all collected messages.
-            StrRetval(1) = objXMLMsg.FuncSetXMLString(ColAgrmtMst, ds, strerrmsg)
+            StrRetval(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
             Return StrRetval
         Catch ex As Exception
             Throw

@@ -60,13 +60,13 @@ Namespace BL_CustInfo
                     ' The operating branch comes from the first TBLCONTROL row and is checked
                     ' together with the menu id.
                     Dim strOprBrId As String = dsOM.Tables("TBLCONTROL").Rows(0)("OprBrID")
-                    Dim rettype As String
+                    Dim strIsValid As String
                     Dim StrTable As String = "CUS_tOthBnkAcct"
                     Dim StrClmn As String = "BrId"
-                    rettype = objsamco.FnIsValidBrId(strunqid, Brid, strOprBrId, strMnUID)
+                    strIsValid = objsamco.FnIsValidBrId(strunqid, Brid, strOprBrId, strMnUID)
                     ' The string result is converted to Boolean for this test, so only a value
                     ' converting to False counts as invalid.
-                    If (rettype = False) Then
+                    If (strIsValid = False) Then
                         ' V025 uses the caption of CUS_tOthBnkAcct.BrId, read in the user's
                         ' browser language.
                         StrMsgParam = clsXMLMessage.FnReadCaption(ScrXmlCaption, StrTable, StrClmn)
@@ -143,15 +143,15 @@ Namespace BL_CustInfo
                 Dim strfrmnm As String
                 Dim Lang As String
 
-                Dim ColAgrmtMst() As Collection
-                objXMLMsg.FuncGetXMLString(strxml, ColAgrmtMst, ds, strerrmsg, ScrXmlSchema)
+                Dim ColnEntVar() As Collection
+                objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, ScrXmlSchema)
                 Dim StrRetval(2) As String
                 Dim strrec(2) As String
                 Dim dsaddr As New DataSet : dsaddr = New DataSet
-                Dim dsvera As New DataSet : dsvera = New DataSet
+                Dim dsErrors As New DataSet : dsErrors = New DataSet
 
-                Lang = objbnksysgen.FnRtnEntColValue(ColAgrmtMst, "evUsrBrwLang")
-                Dim cssec As String = "SAM_tAddDetl"
+                Lang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
+                Dim TblName As String = "SAM_tAddDetl"
                 Dim strGrid As String = ds.Tables("SAM_tAddDetl").Rows(0)("Address_GrdXml")
                 dsaddr = objdeve.FnXMLToDS(strGrid, "")
                 Dim addressXML As String
@@ -161,13 +161,13 @@ Namespace BL_CustInfo
                 addressXML = Replace(Replace(Replace(Replace(Replace(objdeve.FnDSToXML(dsaddr), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
                 strrec = objdb.FnChkAsset(strunqid, addressXML)
                 If strrec(0) = "1" Then
-                    dsvera = objdeve.FnXMLToDS(strrec(1), "")
+                    dsErrors = objdeve.FnXMLToDS(strrec(1), "")
                     ' Every error row must supply ERRORNO, CTRL and VALUE. Each message is the
                     ' CTRL caption text, a space, then VALUE.
-                    For j = 0 To dsvera.Tables(0).Rows.Count - 1
-                        str = objXMLMsg.FnGetMsg(dsvera.Tables(0).Rows(j)("ERRORNO"), Lang, dsvera.Tables(0).Rows(j)("CTRL"), cssec, ScrXmlCaption)
-                        str = str & " " & dsvera.Tables(0).Rows(j)("VALUE")
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsvera.Tables(0).Rows(j)("ERRORNO"), "VALIDATION", str, "")
+                    For j = 0 To dsErrors.Tables(0).Rows.Count - 1
+                        str = objXMLMsg.FnGetMsg(dsErrors.Tables(0).Rows(j)("ERRORNO"), Lang, dsErrors.Tables(0).Rows(j)("CTRL"), TblName, ScrXmlCaption)
+                        str = str & " " & dsErrors.Tables(0).Rows(j)("VALUE")
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsErrors.Tables(0).Rows(j)("ERRORNO"), "VALIDATION", str, "")
                     Next
                     strrec(0) = "0"
                     strrec(1) = strerrmsg
@@ -181,7 +181,7 @@ Namespace BL_CustInfo
 
                 StrRetval(1) = strerrmsg
                 ' Element 1 is replaced by the screen XML carrying the collected messages.
-                StrRetval(1) = objXMLMsg.FuncSetXMLString(ColAgrmtMst, ds, strerrmsg)
+                StrRetval(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                 Return StrRetval
             Catch ex As Exception
                 Throw
