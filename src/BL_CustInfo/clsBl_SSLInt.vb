@@ -123,22 +123,22 @@ Public Class clsBl_SSLInt
 #Region "Grid level Validation"
 
     Public Function FnRecordValidation(ByVal strunqid As String, ByVal strxml As String) As String()
-        Dim dsOrgMsg, dsMembDtls, dsstring As DataSet
+        Dim dsOrgMsg, dsAddGrd, dsErrors As DataSet
         Dim intA, intRow As Int32
         Dim strBrId As String
         Dim Column As String, TableN As String
         Dim strLang As String
         Dim strLclErrMsg, retVal As String
         Dim arrRet, arrRetVal As String()
-        Dim strMembDtls As String
+        Dim strAddGrd As String
 
         Try
 
             dsOrgMsg = New DataSet
             arrRetVal = New String(2) {}
             arrRet = New String(2) {}
-            dsMembDtls = New DataSet
-            dsstring = New DataSet
+            dsAddGrd = New DataSet
+            dsErrors = New DataSet
             objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsOrgMsg, strerrmsg, _ScrXmlSchema)
 
             strLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
@@ -146,26 +146,26 @@ Public Class clsBl_SSLInt
             TableN = "SAM_tAddDetl"
 
             ' The address grid arrives as XML text inside the first row of SAM_tAddDetl.
-            strMembDtls = dsOrgMsg.Tables("SAM_tAddDetl").Rows(0)("Address_GrdXml")
+            strAddGrd = dsOrgMsg.Tables("SAM_tAddDetl").Rows(0)("Address_GrdXml")
 
-            dsMembDtls = objthedll.FnXMLToDS(strMembDtls, "")
+            dsAddGrd = objthedll.FnXMLToDS(strAddGrd, "")
             ' Order matters: single escapes are replaced first, then the double-escaped ones,
             ' which the first two replacements cannot match. Example:
             ' "&amp;lt;a&amp;gt;&amp;#xD;&amp;#xA;" becomes "<a>", dropping the escaped line
             ' break, and "&amp;quot;" becomes a double quote.
-            strMembDtls = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dsMembDtls), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+            strAddGrd = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dsAddGrd), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", Chr(34)), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
 
 
-            arrRetVal = objdb.FnChkAsset(strunqid, strMembDtls)
+            arrRetVal = objdb.FnChkAsset(strunqid, strAddGrd)
             If arrRetVal(0) = "1" Then
-                dsstring = objthedll.FnXMLToDS(arrRetVal(1), "")
+                dsErrors = objthedll.FnXMLToDS(arrRetVal(1), "")
                 Dim strLclMsg As String
                 ' Each row of the first table must have ERRORNO, CTRL and VALUE columns. The
                 ' message is the caption-based text for ERRORNO followed by a space and the VALUE.
-                For i As Integer = 0 To dsstring.Tables(0).Rows.Count - 1
-                    strLclMsg = objXMLMsg.FnGetMsg(dsstring.Tables(0).Rows(i).Item("ERRORNO"), strLang, dsstring.Tables(0).Rows(i).Item("CTRL"), TableN, _ScrXmlCaption)
-                    strLclMsg = strLclMsg & " " & dsstring.Tables(0).Rows(i).Item("VALUE")
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsstring.Tables(0).Rows(i).Item("ERRORNO"), "VALIDATION", strLclMsg, "")
+                For i As Integer = 0 To dsErrors.Tables(0).Rows.Count - 1
+                    strLclMsg = objXMLMsg.FnGetMsg(dsErrors.Tables(0).Rows(i).Item("ERRORNO"), strLang, dsErrors.Tables(0).Rows(i).Item("CTRL"), TableN, _ScrXmlCaption)
+                    strLclMsg = strLclMsg & " " & dsErrors.Tables(0).Rows(i).Item("VALUE")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsErrors.Tables(0).Rows(i).Item("ERRORNO"), "VALIDATION", strLclMsg, "")
                 Next
 
                 ' Once the messages are collected, the status turns to "0" so the caller sees a
