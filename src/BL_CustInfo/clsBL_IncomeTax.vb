@@ -125,7 +125,6 @@ Public Class clsBl_IncomeTax
             FnRecValdtn = StrRet
 
         Catch ex As Exception
-            ' The exception is rethrown to the caller.
             Dim strMsg As String = Err.Description
             Throw
         End Try

@@ -113,7 +113,6 @@ Public Class clsBl_ConsolidatePAy
             End If
             Return StrRet
         Catch ex As Exception
-            ' Any error is rethrown to the caller.
             Dim strerrmsg2 As String = Err.Description
             Throw
         End Try

@@ -189,7 +189,6 @@ Public Class clsBl_DAdetails
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsAddrDtls, strerrmsg)
             Return StrRet
         Catch ex As Exception
-            ' As in FnRecValdtn, errors here reach the caller.
             Throw
         End Try
     End Function

@@ -142,7 +142,6 @@ Public Class clsBl_EmpCareer
         Catch ex As Exception
             Dim StrError As String
             StrError = Err.Description
-            ' Any failure is rethrown to the caller.
             Throw
 
         End Try
@@ -230,7 +229,6 @@ Public Class clsBl_EmpCareer
 
             Return StrResult
         Catch ex As Exception
-            ' As in FnRecValdtn, errors here propagate to the caller.
             Throw
         End Try
 

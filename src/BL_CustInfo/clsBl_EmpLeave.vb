@@ -125,7 +125,6 @@ Public Class clsBl_EmpLeave
             End If
             Return StrRet
         Catch ex As Exception
-            ' Any exception is rethrown to the caller.
             Dim strerror As String = Err.Description
             Throw
         End Try
@@ -177,7 +176,6 @@ Public Class clsBl_EmpLeave
             strRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ObjectData, strerrmsg)
             Return strRet
         Catch ex As Exception
-            ' As in FnRecValdtn, errors here reach the caller.
             Throw
         End Try
     End Function

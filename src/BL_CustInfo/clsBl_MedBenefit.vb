@@ -132,7 +132,6 @@ Public Class clsBl_MedBenefit
             End If
             Return StrRet
         Catch ex As Exception
-            ' Any exception is rethrown to the caller.
             Dim strerror As String
             strerror = Err.Description
             Throw

@@ -119,7 +119,6 @@ Public Class clsBl_PerBenefit
             End If
             Return StrRet
         Catch ex As Exception
-            ' The error is rethrown to the caller.
             Dim loc As String = Err.Description
             Throw
 

@@ -120,7 +120,6 @@ Namespace BL_CustInfo
                 End If
                 Return StrRet
             Catch ex As Exception
-                ' Errors are rethrown to the caller.
                 Dim loc As String = Err.Description
                 Throw
 

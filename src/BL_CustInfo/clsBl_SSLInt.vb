@@ -184,7 +184,6 @@ Public Class clsBl_SSLInt
             Return arrRet
 
         Catch
-            ' As in FnRecValdtn, errors here are rethrown.
             Throw
         End Try
     End Function

@@ -131,7 +131,6 @@ Public Class clsBl__MDDAdetai
             End If
             Return StrRet
         Catch ex As Exception
-            ' Any exception is rethrown to the caller.
             Dim strerror As String
             strerror = Err.Description
             Throw
