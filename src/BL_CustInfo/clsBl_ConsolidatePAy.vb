@@ -46,7 +46,7 @@ Public Class clsBl_ConsolidatePAy
             strretval = "-1"
             StrRet = New String(2) {}
             Dim ObjSam As New DAL_SAMCommon
-            objXMLMsg.FuncGetXMLString((XMLmsg), ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
+            objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             Dim lang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             ' These reads throw if a table is absent or empty. The Catch below rethrows the
             ' error.
@@ -98,14 +98,14 @@ Public Class clsBl_ConsolidatePAy
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else
-                intretval = CInt("-1")
+                intretval = -1
             End If
             ' Example: an invalid branch sets strretval to "0", giving StrRet(0) = "0". With no
             ' failures, strretval stays "-1" and StrRet(0) = "-1".
-            If intretval = CDbl("-1") And strretval = "-1" Then
+            If intretval = -1 And strretval = "-1" Then
                 StrRet(0) = "-1"
             Else
-                If intretval = CDbl("1") And strretval = "-1" Then
+                If intretval = 1 And strretval = "-1" Then
                     StrRet(0) = "1"
                 Else
                     StrRet(0) = "0"
@@ -130,7 +130,7 @@ Public Class clsBl_ConsolidatePAy
             Dim StrLclRet(2) As String
             Dim dsAddGrd, dsreturn As New DataSet
             Dim intRow As Integer
-            objXMLMsg.FuncGetXMLString((strxml), ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
+            objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
             Dim lang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             Dim TblNm As String = "SAM_tAddDetl"
             ' Throws if SAM_tAddDetl has no rows. The Catch below rethrows the error.
@@ -154,7 +154,7 @@ Public Class clsBl_ConsolidatePAy
                 StrRet(0) = "-1"
             End If
             StrRet(1) = strerrmsg
-            StrRet(1) = objXMLMsg.FuncSetXMLString((ColnEntVar), dsxml, strerrmsg)
+            StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
             Return StrRet
         Catch ex As Exception
             Throw
