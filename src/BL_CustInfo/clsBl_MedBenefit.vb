@@ -185,9 +185,9 @@ Public Class clsBl_MedBenefit
                 For i = 0 To dsres.Tables(0).Rows.Count - 1
                     ' Each result row needs ERRORNO, CTRL and VALUE columns. Captions are looked
                     ' up against SAM_tAddDetl.
-                    strMsg = objXMLMsg.FnGetMsg((dsres.Tables(0).Rows(i).Item("ERRORNO")), strlang, (dsres.Tables(0).Rows(i).Item("CTRL")), CTable, _ScrXmlCaption)
+                    strMsg = objXMLMsg.FnGetMsg(dsres.Tables(0).Rows(i).Item("ERRORNO"), strlang, dsres.Tables(0).Rows(i).Item("CTRL"), CTable, _ScrXmlCaption)
                     strMsg = strMsg + " " + dsres.Tables(0).Rows(i).Item("VALUE")
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, (dsres.Tables(0).Rows(i).Item("ERRORNO")), "VALIDATION", strMsg, "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsres.Tables(0).Rows(i).Item("ERRORNO"), "VALIDATION", strMsg, "")
                 Next
                 StrReturnstring(0) = "0"
                 StrReturnstring(1) = strerrmsg
