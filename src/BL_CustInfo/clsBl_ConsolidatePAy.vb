@@ -46,7 +46,7 @@ Public Class clsBl_ConsolidatePAy
             strretval = "-1"
             StrRet = New String(2) {}
             Dim ObjSam As New DAL_SAMCommon
-            objXMLMsg.FuncGetXMLString((XMLmsg), ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
+            objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
             Dim lang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             ' These reads throw if a table is absent or empty. The Catch below rethrows the
             ' error.
@@ -98,14 +98,14 @@ Public Class clsBl_ConsolidatePAy
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else
-                intretval = CInt("-1")
+                intretval = -1
             End If
             ' Example: an invalid branch sets strretval to "0", giving StrRet(0) = "0". With no
             ' failures, strretval stays "-1" and StrRet(0) = "-1".
-            If intretval = CDbl("-1") And strretval = "-1" Then
+            If intretval = -1 And strretval = "-1" Then
                 StrRet(0) = "-1"
             Else
-                If intretval = CDbl("1") And strretval = "-1" Then
+                If intretval = 1 And strretval = "-1" Then
                     StrRet(0) = "1"
                 Else
                     StrRet(0) = "0"
@@ -113,7 +113,6 @@ Public Class clsBl_ConsolidatePAy
             End If
             Return StrRet
         Catch ex As Exception
-            ' Any error is rethrown to the caller.
             Dim strerrmsg2 As String = Err.Description
             Throw
         End Try
@@ -129,22 +128,22 @@ Public Class clsBl_ConsolidatePAy
             Dim dsxml As New DataSet
             Dim StrRet(2) As String
             Dim StrLclRet(2) As String
-            Dim dssava, dsreturn As New DataSet
-            Dim intgava As Integer
-            objXMLMsg.FuncGetXMLString((strxml), ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
+            Dim dsAddGrd, dsreturn As New DataSet
+            Dim intRow As Integer
+            objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsxml, strerrmsg, _ScrXmlSchema)
             Dim lang As String = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             Dim TblNm As String = "SAM_tAddDetl"
             ' Throws if SAM_tAddDetl has no rows. The Catch below rethrows the error.
-            Dim strgvad As String = dsxml.Tables("SAM_tAddDetl").Rows(0).Item("Address_GrdXml")
-            dssava = objthedll.FnXMLToDS(strgvad, "")
-            Dim strgva As String = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dssava), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
-            StrLclRet = objdb.FnChkAsset(strunqid, strgva)
+            Dim strAddGrdXml As String = dsxml.Tables("SAM_tAddDetl").Rows(0).Item("Address_GrdXml")
+            dsAddGrd = objthedll.FnXMLToDS(strAddGrdXml, "")
+            Dim strAddXml As String = Replace(Replace(Replace(Replace(Replace(objthedll.FnDSToXML(dsAddGrd), "&lt;", "<"), "&gt;", ">"), "&amp;quot;", """"), "&amp;lt;", "<"), "&amp;gt;&amp;#xD;&amp;#xA;", ">")
+            StrLclRet = objdb.FnChkAsset(strunqid, strAddXml)
             If StrLclRet(0) = "1" Then
                 dsreturn = objthedll.FnXMLToDS(StrLclRet(1), "")
-                For intgava = 0 To dsreturn.Tables(0).Rows.Count - 1
-                    Dim strmsg As String = objXMLMsg.FnGetMsg(dsreturn.Tables(0).Rows(intgava).Item("ERRORNO"), lang, dsreturn.Tables(0).Rows(intgava).Item("CTRL"), TblNm, Me._ScrXmlCaption)
-                    strmsg = strmsg + " " + dsreturn.Tables(0).Rows(intgava).Item("VALUE")
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsreturn.Tables(0).Rows(intgava).Item("ERRORNO"), "VALIDATION", strmsg, "")
+                For intRow = 0 To dsreturn.Tables(0).Rows.Count - 1
+                    Dim strmsg As String = objXMLMsg.FnGetMsg(dsreturn.Tables(0).Rows(intRow).Item("ERRORNO"), lang, dsreturn.Tables(0).Rows(intRow).Item("CTRL"), TblNm, Me._ScrXmlCaption)
+                    strmsg = strmsg + " " + dsreturn.Tables(0).Rows(intRow).Item("VALUE")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsreturn.Tables(0).Rows(intRow).Item("ERRORNO"), "VALIDATION", strmsg, "")
                 Next
                 StrLclRet(0) = "0"
                 StrLclRet(1) = strerrmsg
@@ -155,7 +154,7 @@ Public Class clsBl_ConsolidatePAy
                 StrRet(0) = "-1"
             End If
             StrRet(1) = strerrmsg
-            StrRet(1) = objXMLMsg.FuncSetXMLString((ColnEntVar), dsxml, strerrmsg)
+            StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsxml, strerrmsg)
             Return StrRet
         Catch ex As Exception
             Throw

@@ -56,7 +56,7 @@ Public Class clsBl_MedBenefit
             Dim ApprovedBy As String
             Dim strOprBrId, CopyCheck As String
             Dim blnisvalid As Boolean
-            Dim objrandom As New DAL_SAMCommon
+            Dim objSAMCommon As New DAL_SAMCommon
             Dim strMsg As String
             Dim strTabName, strfieldname As String
             dsOM = New DataSet
@@ -75,7 +75,7 @@ Public Class clsBl_MedBenefit
                 ' The branch is checked against the operating branch in TBLCONTROL and the screen
                 ' ID. On failure the V025 text uses the caption of CUS_tOthBnkAcct.BrId in the
                 ' user's language.
-                blnisvalid = objrandom.FnIsValidBrId(strunqid, Brid, strOprBrId, strscrid)
+                blnisvalid = objSAMCommon.FnIsValidBrId(strunqid, Brid, strOprBrId, strscrid)
                 If blnisvalid = False Then
                     StrMsgParam = objXMLMsg.FnReadCaption(_ScrXmlCaption, strTabName, strfieldname)
                     strerrmsg1 = objthedll.FNReadResource("V025", strlang, "MSG")
@@ -132,7 +132,6 @@ Public Class clsBl_MedBenefit
             End If
             Return StrRet
         Catch ex As Exception
-            ' Any exception is rethrown to the caller.
             Dim strerror As String
             strerror = Err.Description
             Throw
@@ -186,9 +185,9 @@ Public Class clsBl_MedBenefit
                 For i = 0 To dsres.Tables(0).Rows.Count - 1
                     ' Each result row needs ERRORNO, CTRL and VALUE columns. Captions are looked
                     ' up against SAM_tAddDetl.
-                    strMsg = objXMLMsg.FnGetMsg((dsres.Tables(0).Rows(i).Item("ERRORNO")), strlang, (dsres.Tables(0).Rows(i).Item("CTRL")), CTable, _ScrXmlCaption)
+                    strMsg = objXMLMsg.FnGetMsg(dsres.Tables(0).Rows(i).Item("ERRORNO"), strlang, dsres.Tables(0).Rows(i).Item("CTRL"), CTable, _ScrXmlCaption)
                     strMsg = strMsg + " " + dsres.Tables(0).Rows(i).Item("VALUE")
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, (dsres.Tables(0).Rows(i).Item("ERRORNO")), "VALIDATION", strMsg, "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, dsres.Tables(0).Rows(i).Item("ERRORNO"), "VALIDATION", strMsg, "")
                 Next
                 StrReturnstring(0) = "0"
                 StrReturnstring(1) = strerrmsg
